@@ -138,6 +138,40 @@ Partial Public Class ClsAcadLateBind
             Return ex.Message
         End Try
     End Function
+    ''' <summary>
+    ''' Adds one row per entity of the block, then goes on into the block of each block reference
+    ''' (into an Xref only when chkListBlockDefinitions_IncludeXref is checked). Rows of a nested
+    ''' block carry its name in "Nested block name".
+    ''' </summary>
+    Private Sub List_EntitiesInBlock_Recursive(ByRef dtFiles_Reults As DataTable,
+                                               ByVal oBlock As Object,
+                                               ByRef chkListBlockDefinitions_IncludeXref As CheckBox,
+                                               Optional ByVal sNestedBlockName As String = "")
+        Dim oEntity As Object
+        For Each oEntity In oBlock
+            Dim iDTFilesReults As DataRow = dtFiles_Reults.Rows.Add
+            iDTFilesReults.Item("Path and File Name") = GetActiveDocFullName
+            iDTFilesReults.Item("Status") = "Read OK."
+            iDTFilesReults.Item("Date") = Now
+            iDTFilesReults.Item("Nested block name") = sNestedBlockName
+            iDTFilesReults.Item("Object name") = oEntity.ObjectName
+            iDTFilesReults.Item("Color") = oEntity.color
+            iDTFilesReults.Item("Layer") = oEntity.Layer
+            iDTFilesReults.Item("Line type") = oEntity.Linetype
+            iDTFilesReults.Item("Linetype scale") = oEntity.LinetypeScale
+            iDTFilesReults.Item("Line weight") = oEntity.Lineweight
+            iDTFilesReults.Item("Plot style name") = oEntity.PlotStyleName
+            iDTFilesReults.Item("Hidden") = Not oEntity.Visible
+            If oEntity.ObjectName = "AcDbBlockReference" Then
+                iDTFilesReults.Item("Insert units") = oEntity.InsUnits
+                iDTFilesReults.Item("Insert units factor") = oEntity.InsUnitsFactor
+                Dim oNestedBlock As Object = m_oActiveDoc.Blocks.Item(oEntity.Name)
+                If oNestedBlock.IsXRef = False OrElse chkListBlockDefinitions_IncludeXref.Checked Then
+                    List_EntitiesInBlock_Recursive(dtFiles_Reults, oNestedBlock, chkListBlockDefinitions_IncludeXref, oNestedBlock.Name)
+                End If
+            End If
+        Next oEntity
+    End Sub
     Private Function ConvertBlockUnits(ByVal iUnits As Integer) As String
         Select Case iUnits
             Case 11

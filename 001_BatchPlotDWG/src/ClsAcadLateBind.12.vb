@@ -47,7 +47,7 @@ Partial Public Class ClsAcadLateBind
 
                 ' Index 0 of each of these arrays is an unused placeholder. Every loop over them
                 ' starts at LBound + 1, and new entries are appended with ReDim Preserve.
-                Dim Blks_to_Del_Names(0) As String 'To store the block names to be deleted (list of names of blocks copied from source)
+                Dim Blks_to_Del_Names(0) As String 'To store the block names to be deleted (the target's definitions, renamed with the suffix)
                 Dim Blks_to_Insert_Names(0) As String 'Names of the block definitions copied from source, used for inserting
                 Dim Blks_to_Replace(0) As Object
                 Dim oBlkRef
@@ -166,6 +166,9 @@ Partial Public Class ClsAcadLateBind
                                                 ' later reuse.
                                                 ReDim Preserve Blks_to_Insert_Names(UBound(Blks_to_Insert_Names) + 1)
                                                 Blks_to_Insert_Names(UBound(Blks_to_Insert_Names)) = oBlkRef.EffectiveName
+                                                ' The target's own definition is kept under the suffixed name, which its
+                                                ' references (and so EffectiveName) now carry, before the source's is copied in.
+                                                RenameExistingDefinition(strBlockName, txtReplaceBlocks_Suffix)
                                                 ReDim Preserve Blks_to_Del_Names(UBound(Blks_to_Del_Names) + 1)
                                                 Blks_to_Del_Names(UBound(Blks_to_Del_Names)) = oBlkRef.EffectiveName
 

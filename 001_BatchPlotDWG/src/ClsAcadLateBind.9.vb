@@ -179,7 +179,8 @@ Partial Public Class ClsAcadLateBind
                 oTable_Row("oEntity").YScaleFactor = oTable_Row("oEntity").XScaleFactor
                 oTable_Row("oEntity").ZScaleFactor = oTable_Row("oEntity").XScaleFactor
 
-                'to use to Draw rectangle
+                'to use to Draw rectangle, measured again where the block now stands
+                oTable_Row("oEntity").GetBoundingBox(MinExtPoint, MaxExtPoint)
                 MinExtPoint(0) = MinExtPoint(0) * VerticalSpacing
                 MinExtPoint(1) = MinExtPoint(1) * VerticalSpacing
                 MinExtPoint(2) = MinExtPoint(2) * VerticalSpacing

@@ -42,7 +42,6 @@ Public Class ClsAcadPlotLateBind
     Private Const ac4_1 As Integer = 28
     Private Const ac6in_1ft As Integer = 14
     Private Const ac8_1 As Integer = 29
-    Public Const acScaleToFit As Integer = 0
     Private Const ac0degrees As Integer = 0
     Private Const ac90degrees As Integer = 1
     Private Const ac180degrees As Integer = 2
@@ -122,7 +121,7 @@ Public Class ClsAcadPlotLateBind
             Return oActiveDoc.ActiveLayout.PlotType
         End Get
         Set(ByVal value As Integer)
-            ' In model space (GetActiveSpace 0) a request for 2 is sent as 5. In paper space (1) a
+            ' In paper space (GetActiveSpace 0) a request for 2 is sent as 5. In model space (1) a
             ' request for 5 is sent as 2.
             If value = 2 And GetActiveSpace = 0 Then
                 value = 5

@@ -547,7 +547,7 @@ Partial Public Class Form1
         m_cBatch.bUseInitialFileLocationExport = radUseInitialFileForExport.Checked
 
         'Log
-        clsLogToFile.WriteToErrorLog(clsLogToFile.Title.Log, tabFileSelection.SelectedTab.Text & ", File count = " & m_cBatch.dtFiles.Rows.Count.ToString & ", " & tabAction.SelectedTab.Text, "")
+        clsLogToFile.WriteToErrorLog(clsLogToFile.Title.Info, tabFileSelection.SelectedTab.Text & ", File count = " & m_cBatch.dtFiles.Rows.Count.ToString & ", " & tabAction.SelectedTab.Text, "")
 
         Logger.Info(ToString, "", 0)
 

@@ -19,8 +19,6 @@ Partial Public Class Form1
         'Then the function loops through all the files and searches or replaces text in each one of them.
         '======================
 
-        Dim bDebugTextArea As Boolean = False
-
         ' Only "Sel." is tested, so the five columns are added together or not at all. Adding them
         ' before the Clone below gives the results table the same columns.
         If m_cBatch.dtFiles.Columns.Contains("Sel.") = False Then
@@ -88,7 +86,7 @@ Partial Public Class Form1
             ' These two literals must match the status texts written above exactly, or failed
             ' files are searched anyway.
             If CStr(m_cBatch.dtFiles.Rows(iRow)("Status")) <> "File not found." AndAlso CStr(m_cBatch.dtFiles.Rows(iRow)("Status")) <> "Cannot open file." Then
-                If m_oDBX.SearchReplaceText(dtResultsByFile, iLayoutTotal, iLayoutCount, sLookupDataFromExcel, sReplaceDataFromExcel, chkCaseSensitive.CheckState, chkWholeWord.Checked, chkTextModelSpace.Checked, chkTextPaperSpace.Checked, chkTextBlockDefinitions.Checked, chkAttributesModelSpace.Checked, chkAttributesPaperSpace.Checked, bDebugTextArea, radReplace_Text__Replace.Checked) = True Then
+                If m_oDBX.SearchReplaceText(dtResultsByFile, iLayoutTotal, iLayoutCount, sLookupDataFromExcel, sReplaceDataFromExcel, chkCaseSensitive.Checked, chkWholeWord.Checked, chkTextModelSpace.Checked, chkTextPaperSpace.Checked, chkTextBlockDefinitions.Checked, chkAttributesModelSpace.Checked, chkAttributesPaperSpace.Checked, Not radReplace_Text__1Pair.Checked, radReplace_Text__Replace.Checked) = True Then
                     ' In preview mode the search result is recorded but the drawing is never
                     ' saved.
                     If radReplace_Text__Replace.Checked = True Then

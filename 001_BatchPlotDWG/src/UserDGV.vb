@@ -177,7 +177,7 @@ Public Class UserDGV
     ''' Only cell values move. The row objects stay where they are, one column at a time.
     ''' </summary>
     Private Sub MoveRow(srcRow As Integer, tarRow As Integer)
-        For c = 0 To DataGridView1.Rows(srcRow).Cells.Count - 1
+        For c As Integer = 0 To DataGridView1.Rows(srcRow).Cells.Count - 1
 
             ShiftRows(srcRow, tarRow, c)
 

@@ -42,6 +42,23 @@ Partial Public Class ClsAcadLateBind
     Public Const acView As Integer = 3
     Public Const acWindow As Integer = 4
     Public Const acLayout As Integer = 5
+    Public Const acScaleToFit As Integer = 0
+    Protected Shared ReadOnly conPi As Double = 4 * Math.Atan(1)
+
+    ' The enums clsBatch passes, with the values of the constants above.
+    Public Enum AcActiveSpace
+        acPaperSpace = ClsAcadLateBind.acPaperSpace
+        acModelSpace = ClsAcadLateBind.acModelSpace
+    End Enum
+    Public Enum AcPlotType
+        acLimits = ClsAcadLateBind.acLimits
+        acLayout = ClsAcadLateBind.acLayout
+    End Enum
+    ' 0 degrees is portrait and 90 degrees landscape, as ClsAcadPlotLateBind's ac0degrees and ac90degrees.
+    Public Enum AcPlotRotation
+        acPlotPortrait = 0
+        acPlotLandscape = 1
+    End Enum
 
     ' -----  SelectionSetType -----
     Private Const acSelectionSetAll As Integer = 5              'All the objects on the screen
@@ -523,7 +540,7 @@ Partial Public Class ClsAcadLateBind
                 LogDataNet.Logger.Info("IsProcessRunning(""acad""): " & IsProcessRunning("acad").ToString, "", 0)
                 If IsProcessRunning("acad") > 0 Then
                     LogDataNet.Logger.Info("BEFORE GetObject(, ""AutoCAD.Application.25.0"")", "", 0)
-                    m_oAcadApp = GetObject(, "AutoCAD.Application.24.1")
+                    m_oAcadApp = GetObject(, "AutoCAD.Application.25.0")
                     LogDataNet.Logger.Info("AFTER GetObject(, ""AutoCAD.Application.25.0"")", "", 0)
                     m_oAcadApp.Visible = AcVisiblity
                     Exit For

@@ -487,7 +487,7 @@ Public Class clsBatch
                 ' Paper size failures are caught here, so they only replace the status text and do
                 ' not stop the rest of the settings.
                 Try
-                    set_PaperSize(5, 300, m_sPaperName)
+                    PaperSize(5, 300) = m_sPaperName
                 Catch ex As Exception
                     drFile.Item("Status") = ex.ToString
                     clsLogToFile.WriteToErrorLog(clsLogToFile.Title.Exception, ex.ToString, "")
@@ -669,13 +669,14 @@ Public Class clsBatch
                 Set_PlotterName(m_sPrinterName, 5, 300)
                 ' Unlike printing, the result of setting the plotter is not checked here, and
                 ' paper size is set even if the plotter was refused.
-                set_PaperSize(5, 300, m_sPaperName)
+                PaperSize(5, 300) = m_sPaperName
 
                 '
                 ' Set Orientation
                 '
                 SelectOrientation(m_oForm1)
 
+                PlotArea = iPlotArea
                 If Not iPlotArea = AcPlotType.acLimits AndAlso Not iPlotArea = AcPlotType.acLayout Then
                     CenterPlot = m_oForm1.chkCenterPlot.Checked
                 End If
@@ -976,6 +977,7 @@ Public Class clsBatch
                 '
                 ' Purge
                 '
+                sOverallErrorDescription = ""
                 If m_oForm1.chkPurgeAll.Checked Then sOverallErrorDescription = PurgeAll()
 
                 '
@@ -1158,7 +1160,7 @@ Public Class clsBatch
         End If
 
         m_cExcel.MyWorkBook = m_oForm1.txtRenameBlockDefinitions_ExcelFile.Text
-        m_cExcel.MySheet = m_oForm1.txtRenameBlockDefinitions_Sheet.Text
+        m_cExcel.MySheet = CShort(m_oForm1.txtRenameBlockDefinitions_Sheet.Text)
         ' Old and new names are read from two columns of the given workbook sheet into separate
         ' tables, before the loop, so the sheet is read once for all drawings.
         m_cExcel.ReadColumn(m_oForm1.txtRenameBlockDefinitions_OldNameColumn.Text, dtOldKey, 0, 0)
@@ -1867,9 +1869,9 @@ Public Class clsBatch
                             ' example, C:\old\base.dwg keeps base.dwg.
                             dr_Results.Item("New Xref Path") = clsUtil.Path_FixTrailingSeparator(m_oForm1.txtXref_RePath__New_Path.Text, "") & Path.GetFileName(dr.Item("FullPath").ToString)
                             System.Windows.Forms.Application.DoEvents()
-                            ' The xref is looked up by its file name without extension, and the
-                            ' same name is given as the new name, so only the path changes.
-                            sOverallErrorDescription = m_oDBX.Change_Xref_Path(Path.GetFileNameWithoutExtension(dr.Item("FullPath").ToString), Path.GetFileNameWithoutExtension(dr.Item("FullPath").ToString), clsUtil.Path_FixTrailingSeparator(m_oForm1.txtXref_RePath__New_Path.Text, "") & Path.GetFileName(dr.Item("FullPath").ToString))
+                            ' The xref is looked up by its block name, and the same name is given
+                            ' as the new name, so only the path changes.
+                            sOverallErrorDescription = m_oDBX.Change_Xref_Path(dr.Item("FileName").ToString, dr.Item("FileName").ToString, clsUtil.Path_FixTrailingSeparator(m_oForm1.txtXref_RePath__New_Path.Text, "") & Path.GetFileName(dr.Item("FullPath").ToString))
                             If sOverallErrorDescription = "" Then
                                 ' The drawing is saved after each xref that changed. A later
                                 ' failure does not undo earlier changes.

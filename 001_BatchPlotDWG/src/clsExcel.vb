@@ -1457,7 +1457,8 @@ Public Class clsExcel
 #Region "Dispose"
     ''' <summary>
     ''' Runs the collector twice first so unreferenced wrappers are finalized, then releases sheet,
-    ''' workbook and application in child-to-parent order. Excel is not quit here.
+    ''' workbook and application in child-to-parent order, each only when it is a COM object.
+    ''' Excel is not quit here.
     ''' </summary>
     Public Sub Dispose()
         GC.Collect()
@@ -1465,13 +1466,13 @@ Public Class clsExcel
         GC.Collect()
         GC.WaitForPendingFinalizers()
 
-        If Not m_oMySheet Is Nothing Then
+        If Not m_oMySheet Is Nothing AndAlso Marshal.IsComObject(m_oMySheet) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(m_oMySheet)
         End If
-        If Not m_oMyWorkBook Is Nothing Then
+        If Not m_oMyWorkBook Is Nothing AndAlso Marshal.IsComObject(m_oMyWorkBook) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(m_oMyWorkBook)
         End If
-        If Not m_oExcelApp Is Nothing Then
+        If Not m_oExcelApp Is Nothing AndAlso Marshal.IsComObject(m_oExcelApp) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(m_oExcelApp)
         End If
 

@@ -6,6 +6,7 @@ Public Class clsIonicZip
     ''' in the list.
     ''' </summary>
     Public Event DoneWithFile(ByVal iFileCount As Integer, ByVal strFileName As String)
+    Private m_oZip As New Ionic.Zip.ZipFile
 
     Public Function DoZip(ByVal sFullPathFilesToZip() As String, ByVal sDestinationZipFile As String) As String
         Dim sFullPathFileToZip As String = ""
@@ -36,6 +37,7 @@ Public Class clsIonicZip
     Public Function AddFileSpecificPath(ByVal sFullPathFileToZip As String, ByVal sDirectoryPathInArchiveIfAny As String) As String
         If System.IO.File.Exists(sFullPathFileToZip) = True Then
             Try
+                m_oZip.AddFile(sFullPathFileToZip, sDirectoryPathInArchiveIfAny)
                 Return ""
             Catch ex As Exception
                 Return ex.Message
@@ -49,6 +51,7 @@ Public Class clsIonicZip
         ' File.Exists also returns False for a null or empty path, giving "File Not Found".
         If System.IO.File.Exists(sFullPathFileToZip) = True Then
             Try
+                m_oZip.AddFile(sFullPathFileToZip, "")
                 Return ""
             Catch ex As Exception
                 Return ex.Message
@@ -61,6 +64,7 @@ Public Class clsIonicZip
     Public Function AddFileOriginalPath(ByVal sFullPathFileToZip As String) As String
         If System.IO.File.Exists(sFullPathFileToZip) = True Then
             Try
+                m_oZip.AddFile(sFullPathFileToZip)
                 Return ""
             Catch ex As Exception
                 Return ex.Message
@@ -72,6 +76,9 @@ Public Class clsIonicZip
 
     Public Function SaveZip(ByVal sDestinationZipFile As String) As String
         Try
+            m_oZip.Save(sDestinationZipFile)
+            ' The next archive starts empty.
+            m_oZip = New Ionic.Zip.ZipFile
             Return ""
         Catch ex As Exception
             Return ex.Message

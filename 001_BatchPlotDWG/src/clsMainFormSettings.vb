@@ -40,10 +40,18 @@ Public Class clsMainFormSettings
                     True _
                     )
                 .Properties.Add(newProperty)
+                ' Mono keeps a value read from the file for a setting not yet added, with a property of
+                ' no type (reading it throws); it is put back here under this property.
+                Dim oFileValue As SettingsPropertyValue = .PropertyValues(SetngNameStr)
+                If oFileValue IsNot Nothing Then
+                    .PropertyValues.Remove(SetngNameStr)
+                    .PropertyValues.Add(New SettingsPropertyValue(newProperty))
+                    .PropertyValues(SetngNameStr).SerializedValue = oFileValue.SerializedValue
+                End If
 
                 ' Reading the item loads any value already saved. The default is put in only when
-                ' nothing is stored.
-                If .Item(SetngNameStr) Is Nothing Then _
+                ' nothing is stored (a value type then reads as its empty value, e.g. Size 0 x 0).
+                If .Item(SetngNameStr) Is Nothing OrElse .PropertyValues(SetngNameStr).UsingDefaultValue Then _
                     .PropertyValues(SetngNameStr).PropertyValue = DfltValueObj
             End If
 

@@ -26,6 +26,7 @@ Friend Class clsObjectDBXLateBind
             Dim dVersion As Double
 
             Select Case iYearVersion
+                Case 2024 : dVersion = 25.0#
                 Case 2021 : dVersion = 24.0#
                 Case 2020 : dVersion = 23.1#
                 Case 2019 : dVersion = 23.0#
@@ -242,7 +243,7 @@ Friend Class clsObjectDBXLateBind
                 On Error Resume Next
                 'addition to workaround AutoCAD bug
                 oExtRef = oBlk
-                dtXrefs.Rows.Add(oExtRef, oExtRef.Path, oExtRef.Handle)
+                dtXrefs.Rows.Add(oExtRef, oExtRef.Path, oExtRef.Name, oExtRef.Handle)
                 On Error GoTo 0
             Else
                 'check its block references
@@ -1748,32 +1749,25 @@ Friend Class clsObjectDBXLateBind
 
         If sLookupData <> String.Empty Then
 
-            ' Len(sTextNew) is read once when the loop starts, so there are at most original
-            ' length + 1 passes even when the replacement makes the text longer.
-            For index As Integer = 0 To Len(sTextNew)
-
-                ' A shorter replacement can leave index past the end of the text. Regex.Match
-                ' throws when the start position is beyond the input length, so index is clamped
-                ' first.
-                If sTextNew.Length < index Then index = sTextNew.Length
+            Dim index As Integer = 0
+            Do While index <= Len(sTextNew)
 
                 oMatch = myRegEx.Match(sTextNew, index)
 
 
                 If oMatch.Success And sLookupData <> "" Then
 
-                    ' A match has been found
-                    ' continue with the next search, starting from the found match
-                    index = oMatch.Index
-
                     bAlreadyCounted = True
 
-                    ' Count 1 with start 0 rewrites the first match in the whole string. Example:
+                    ' Count 1 from the match's start rewrites just the match found. Example:
                     ' "A-A-A" with lookup "A" and replacement "B" becomes "B-A-A", then "B-B-A",
                     ' then "B-B-B". That is three passes, three log rows and lTextMatches + 3, but
                     ' lTextEntities + 1. sReplaceData is a .NET replacement pattern, so "$" starts
                     ' a substitution and "$$" writes one "$".
-                    sTextNew = myRegEx.Replace(sTextNew, sReplaceData, 1, 0)
+                    Dim iLength As Integer = Len(sTextNew)
+                    sTextNew = myRegEx.Replace(sTextNew, sReplaceData, 1, oMatch.Index)
+                    ' continue with the next search after the replacement
+                    index = oMatch.Index + oMatch.Length + Len(sTextNew) - iLength
 
                     If bReplace_Text__Replace Then
 
@@ -1797,9 +1791,9 @@ Friend Class clsObjectDBXLateBind
                     lTextMatches = lTextMatches + 1
 
                 Else
-                    Exit For
+                    Exit Do
                 End If
-            Next
+            Loop
 
         Else
             ' An empty lookup lists the entity unchanged. It adds one row with equal old and new
@@ -2004,8 +1998,8 @@ Friend Class clsObjectDBXLateBind
     ''' <summary>
     ''' Sets TextString of the first entity whose Handle equals sHandle. It searches all layouts,
     ''' Model included, and then ordinary definitions. Handles are compared as strings, so case must
-    ''' match what Handle returns. Attribute references belong to their inserts and are not visited
-    ''' here. After a stop the remaining entities are passed over and the result is False.
+    ''' match what Handle returns. Attribute references are reached through their inserts in the
+    ''' layouts. After a stop the remaining entities are passed over and the result is False.
     ''' </summary>
     Public Function SearchReplaceByHandle(ByRef sHandle As String, ByRef sTextNew As String) As Boolean
         'outer loop
@@ -2021,6 +2015,15 @@ Friend Class clsObjectDBXLateBind
                         oBlock.TextString = sTextNew
 
                         Return True
+                    End If
+                    ' Attribute references belong to their inserts.
+                    If oBlock.ObjectName = "AcDbBlockReference" AndAlso oBlock.HasAttributes Then
+                        For Each oAtt In oBlock.GetAttributes
+                            If oAtt.Handle = sHandle Then
+                                oAtt.TextString = sTextNew
+                                Return True
+                            End If
+                        Next
                     End If
                 End If
             Next

@@ -130,7 +130,7 @@ namespace QuariRo.Publish
         {
             try
             {
-                XDocument xdoc = XDocument.Load(Path.GetDirectoryName(System.Reflection.Assembly.GetCallingAssembly().CodeBase) + "\\" + "QuariRo.Publish.dll.config");
+                XDocument xdoc = XDocument.Load(Path.GetDirectoryName(System.Reflection.Assembly.GetCallingAssembly().Location) + "\\" + "QuariRo.Publish.dll.config");
                 //LINQ to XML 
                 //Search the appSettings elements for the PublishURL, Account and License keys and take their values.
                 if (string.IsNullOrEmpty(PublishURL))

@@ -1,0 +1,35 @@
+''' <summary>
+''' Trial and registration dialog. It shows the days left and the request code, and stores the key
+''' the user received where t.ein reads it; it makes no key and checks none itself.
+''' </summary>
+Public Class tfr
+    Private Sub tfr_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If t.lZileramase > 0 Then
+            lblDaysLeft.Text = "Trial days left: " & t.lZileramase.ToString
+        Else
+            lblDaysLeft.Text = "The trial period has ended. Please register to go on using the program."
+        End If
+        ' The same code Form1_FormClosing sends with the usage record.
+        txtRequestCode.Text = t.SymmCrypto.e(t.hs, t.chi)
+    End Sub
+
+    Private Sub btnRegister_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRegister.Click
+        If txtKey.Text.Trim = "" Then
+            MsgBox("Please enter the key you received.")
+            txtKey.Focus()
+            Exit Sub
+        End If
+        ' Setting "01" under the key name t.vb builds, the one t.ein reads.
+        SaveSetting(t.SymmCrypto.e(My.Application.Info.AssemblyName & My.Application.Info.Version.Major.ToString, t.chi), "position", "01", txtKey.Text.Trim)
+        If t.ein() Then
+            MsgBox("Thank you for registering!")
+        Else
+            MsgBox("The key does not fit this computer's request code.")
+        End If
+        Me.Close()
+    End Sub
+
+    Private Sub btnClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClose.Click
+        Me.Close()
+    End Sub
+End Class
