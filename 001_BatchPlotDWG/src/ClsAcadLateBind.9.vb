@@ -169,12 +169,13 @@ Partial Public Class ClsAcadLateBind
                 ' axis.
                 Point2(0) = Point1(0) - MinExtPoint(0)
                 ' Point2 keeps its value between rows, so the target Y is a running total
-                ' (Point1(1) and MinExtPoint(1) cancel). Heights 3 then 5 put the lower-left
-                ' corners at Y=5 and then Y=12, each a 2-unit gap.
-                Point2(1) = (Point2(1) + Point1(1)) - MinExtPoint(1) + VertexHeight + 2
+                ' (Point1(1) and MinExtPoint(1) cancel), grown by each placed block's height and a
+                ' 2-unit gap. Heights 3 then 5 put the lower-left corners at Y=0 and then Y=5.
+                Point2(1) = (Point2(1) + Point1(1)) - MinExtPoint(1)
                 Point2(2) = Point1(2) - MinExtPoint(2)
 
                 oTable_Row("oEntity").Move(Point1, Point2)
+                Point2(1) = Point2(1) + VertexHeight + 2
 
                 oTable_Row("oEntity").YScaleFactor = oTable_Row("oEntity").XScaleFactor
                 oTable_Row("oEntity").ZScaleFactor = oTable_Row("oEntity").XScaleFactor

@@ -154,7 +154,7 @@ Partial Public Class Form1
             m_cBatch = New clsBatch(Me)
 
             ' One style object is shared by both grids, so a change to it affects both.
-            Dim style As New DataGridViewCellStyle()
+            Dim style As New DataGridViewCellStyle(UserDGV_DragDrop.DataGridView1.DefaultCellStyle)
             style.SelectionBackColor = Color.SkyBlue
 
             Dim HLColumn = New DataGridViewLinkColumn()

@@ -53,6 +53,7 @@ Partial Public Class Form1
             UserDGV1_BatchResults.DataGridView1.DataSource = Nothing
         End If
 
+        Dim lstAutoWorkbooks As New List(Of String)
         If tabFileSelection.SelectedTab.Text = "Drag and Drop" Then
 
             If UserDGV_DragDrop.DataGridView1.RowCount = 0 Then
@@ -175,10 +176,21 @@ Partial Public Class Form1
                 Exit Sub
             End If
 
-            ' This mode starts from an empty table with only the "Path and File Name" column; no
-            ' drawings are added here.
+            ' The drawings listed in every workbook of the folder, each read with the settings
+            ' above; the workbooks read are moved to the second folder after the run.
             m_cBatch.dtFiles = New DataTable
             m_cBatch.dtFiles.Columns.Add("Path and File Name", GetType(String))
+            For Each sWorkbook As String In Directory.GetFiles(txtLoad_List_from_Excel_Auto__Select_Folder.Text, "*.xls*")
+                Dim dtList As DataTable = clsExcel.ReadCellsFromExcelFile(sWorkbook, CInt(txtLoad_List_from_Excel_Auto__ReadSheetNumber.Text), txtLoad_List_from_Excel_Auto__ReadLookUpColumn.Text, CInt(txtLoad_List_from_Excel_Auto__ReadStartAtRow.Text))
+                If dtList IsNot Nothing Then
+                    m_cBatch.dtFiles.Merge(dtList)
+                    lstAutoWorkbooks.Add(sWorkbook)
+                End If
+            Next
+            If Not radLoad_List_from_Excel_Auto__Duplicates.Checked Then
+                m_cBatch.dtFiles = m_cBatch.dtFiles.DefaultView.ToTable(True, "Path and File Name")
+            End If
+            Activate()
 
         ElseIf tabFileSelection.SelectedTab.Text = "Search Folders" Then
 
@@ -755,6 +767,9 @@ Partial Public Class Form1
         If tabFileSelection.SelectedTab.Text = "Load List from Excel" Then
             MarkCellsInExcelFile(m_cBatch.dtFiles)
         End If
+        For Each sWorkbook As String In lstAutoWorkbooks
+            File.Move(sWorkbook, Path.Combine(txtLoad_List_from_Excel_Auto__Move_Excel_After.Text, Path.GetFileName(sWorkbook)))
+        Next
 
         'if 'All Open Drawings' is selected and 'Close drawings after processing' is checked then close all documents.
 

@@ -560,42 +560,20 @@ Partial Public Class Form1
 
 #Region "Load List from Excel"
     Private Sub btnLoad_List_from_Excel_Auto__Select_Folder_Click(sender As Object, e As EventArgs) Handles btnLoad_List_from_Excel_Auto__Select_Folder.Click
-        Dim str() As Object
-
-        If Me.m_cExcel.ConnectToExcel(True, True, True, True) <> 1 Then
-            MsgBox("Excel is not running! Open an Excel file and try again.")
-            Exit Sub
+        FolderBrowserDialog1.ShowNewFolderButton = False
+        FolderBrowserDialog1.SelectedPath = txtLoad_List_from_Excel_Auto__Select_Folder.Text
+        FolderBrowserDialog1.Description = "Select a Folder"
+        If FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
+            txtLoad_List_from_Excel_Auto__Select_Folder.Text = clsUtil.Path_FixTrailingSeparator(FolderBrowserDialog1.SelectedPath, "")
         End If
-
-        str = Me.m_cExcel.GetAllWorkbooks()
-        Dim prompt As New frmExcelFileSelection(str)
-        prompt.ShowDialog()
-        If prompt.Tag IsNot Nothing Then
-            Me.txtLoad_List_from_Excel_Auto__Select_Folder.Text = prompt.Tag.ToString
-        End If
-        prompt.Dispose()
-
-        Me.Activate()
-
     End Sub
     Private Sub btnLoad_List_from_Excel_Auto__Select_Folder_Move_Excel_Click(sender As Object, e As EventArgs) Handles btnLoad_List_from_Excel_Auto__Select_Folder_Move_Excel.Click
-        Dim str() As Object
-
-        If Me.m_cExcel.ConnectToExcel(True, True, True, True) <> 1 Then
-            MsgBox("Excel is not running! Open an Excel file and try again.")
-            Exit Sub
+        FolderBrowserDialog1.ShowNewFolderButton = True
+        FolderBrowserDialog1.SelectedPath = txtLoad_List_from_Excel_Auto__Move_Excel_After.Text
+        FolderBrowserDialog1.Description = "Select a Folder"
+        If FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
+            txtLoad_List_from_Excel_Auto__Move_Excel_After.Text = clsUtil.Path_FixTrailingSeparator(FolderBrowserDialog1.SelectedPath, "")
         End If
-
-        str = Me.m_cExcel.GetAllWorkbooks()
-        Dim prompt As New frmExcelFileSelection(str)
-        prompt.ShowDialog()
-        If prompt.Tag IsNot Nothing Then
-            Me.txtLoad_List_from_Excel_Auto__Move_Excel_After.Text = prompt.Tag.ToString
-        End If
-        prompt.Dispose()
-
-        Me.Activate()
-
     End Sub
 #End Region
 

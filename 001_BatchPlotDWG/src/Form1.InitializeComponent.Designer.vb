@@ -1595,14 +1595,14 @@ Partial Class Form1
         Me.GroupBox33.Controls.Add(Me.txtReplace_Text__Note)
         Me.GroupBox33.Location = New Point(6, 248)
         Me.GroupBox33.Name = "GroupBox33"
-        Me.GroupBox33.Size = New Size(772, 80)
+        Me.GroupBox33.Size = New Size(772, 140)
         Me.GroupBox33.Text = "Note"
         '
         'txtReplace_Text__Note
         '
         Me.txtReplace_Text__Note.Location = New Point(6, 16)
         Me.txtReplace_Text__Note.Name = "txtReplace_Text__Note"
-        Me.txtReplace_Text__Note.Size = New Size(760, 58)
+        Me.txtReplace_Text__Note.Size = New Size(760, 118)
         Me.txtReplace_Text__Note.Multiline = True
         Me.txtReplace_Text__Note.ReadOnly = True
         Me.txtReplace_Text__Note.ScrollBars = ScrollBars.Vertical
@@ -2213,7 +2213,7 @@ Partial Class Form1
         Me.Label43.AutoSize = True
         Me.Label43.Location = New Point(176, 77)
         Me.Label43.Name = "Label43"
-        Me.Label43.Text = "Page setups of the active drawing:"
+        Me.Label43.Text = "Reads the page setups of the active drawing into the list below."
         '
         'UserDGV1_ImportPageSetup
         '

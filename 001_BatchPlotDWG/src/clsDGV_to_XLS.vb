@@ -418,9 +418,9 @@ Public Class clsDGV_to_XLS
                     End If
 
                     ' The address joins the previous column's value and this one, e.g. "docs" and
-                    ' "a.pdf" give "docs/a.pdf"; at index 0 the lookup of index -1 throws and the
-                    ' rest of the row is skipped.
-                    If iLinkOnColumn2 = iColumnTitles Then
+                    ' "a.pdf" give "docs/a.pdf"; column 0 has no previous column and gets no second
+                    ' link.
+                    If iLinkOnColumn2 = iColumnTitles AndAlso iColumnTitles > 0 Then
                         objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Hyperlinks.Add( _
                             Anchor:=objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1), _
                             Address:=row.Cells(sColumnTitles(iColumnTitles - 1)).Value.ToString & "/" & row.Cells(sColumnTitles(iColumnTitles)).Value.ToString, _

@@ -31,12 +31,12 @@ Public Class frmDwgFileSelection
             Me.Tag = Mid(ListBox1.Text, 2)
         End If
         bFileAlreadyOpenInAutoCAD = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Tag = Nothing
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub btnBrowse_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
@@ -51,7 +51,7 @@ Public Class frmDwgFileSelection
             End If
 
             bFileAlreadyOpenInAutoCAD = False
-            Me.Hide()
+            Me.Close()
         End If
     End Sub
 End Class

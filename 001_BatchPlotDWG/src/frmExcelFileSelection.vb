@@ -15,11 +15,11 @@ Public Class frmExcelFileSelection
 
     Private Sub ListBox1_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedValueChanged
         Me.Tag = ListBox1.Text
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Tag = Nothing
-        Me.Hide()
+        Me.Close()
     End Sub
 End Class

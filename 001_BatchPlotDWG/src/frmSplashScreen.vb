@@ -12,4 +12,10 @@ Public Class frmSplashScreen
         ' while the main thread shows a message box.
         Me.DialogResult = DialogResult.OK
     End Sub
+
+    Private Sub frmSplashScreen_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        ' Form1 never disposes the splash. Under Mono its finalizer would wait for the list of open
+        ' forms, which Application.Exit holds while Form1_FormClosing waits for the finalizers.
+        GC.SuppressFinalize(Me)
+    End Sub
 End Class

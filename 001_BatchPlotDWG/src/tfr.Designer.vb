@@ -53,6 +53,7 @@ Partial Class tfr
         Me.txtRequestCode.Name = "txtRequestCode"
         Me.txtRequestCode.ReadOnly = True
         Me.txtRequestCode.Size = New System.Drawing.Size(500, 20)
+        Me.txtRequestCode.TabStop = False
         Me.txtRequestCode.TabIndex = 2
         '
         'Label2

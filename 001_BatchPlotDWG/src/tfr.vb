@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Trial and registration dialog. It shows the days left and the request code, and stores the key
-''' the user received where t.ein reads it; it makes no key and checks none itself.
+''' the user received where t.ein reads it; it makes no key and checks none.
 ''' </summary>
 Public Class tfr
     Private Sub tfr_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -21,12 +21,14 @@ Public Class tfr
         End If
         ' Setting "01" under the key name t.vb builds, the one t.ein reads.
         SaveSetting(t.SymmCrypto.e(My.Application.Info.AssemblyName & My.Application.Info.Version.Major.ToString, t.chi), "position", "01", txtKey.Text.Trim)
-        If t.ein() Then
-            MsgBox("Thank you for registering!")
-        Else
-            MsgBox("The key does not fit this computer's request code.")
-        End If
+        MsgBox("The key is saved. It is checked the next time the program starts.")
         Me.Close()
+    End Sub
+
+    Private Sub tfr_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        ' Callers never dispose this dialog. Under Mono its finalizer would wait for the list of open
+        ' forms, which Application.Exit holds while Form1_FormClosing waits for the finalizers.
+        GC.SuppressFinalize(Me)
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClose.Click

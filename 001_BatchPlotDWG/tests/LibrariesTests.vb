@@ -5,14 +5,15 @@ Public Class LibrariesTests
     <Fact>
     Public Sub Log_StartsANewFilePastTheSize_AndKeepsOnlyTheRetainCount()
         Dim sDir As String = Path.Combine(Path.GetTempPath(), "LibrariesTests_log_" & Guid.NewGuid.ToString("N"))
-        LogDataNet.Logger.Add(New LogDataNet.Logging.LogFileListener("LibTest", sDir, "yyyy-MM-dd", 1, 2))
+        Dim oListener As New LogDataNet.Logging.LogFileListener("LibTest", sDir, "yyyy-MM-dd", 1, 2)
+        LogDataNet.Logger.Add(oListener)
         Dim sEntry As New String("x"c, 200000)
         For i As Integer = 1 To 20
             LogDataNet.Logger.Info(sEntry, "", 0)
         Next
         LogDataNet.Logger.Warn("last entry", "", 0)
 
-        Dim sCurrent As String = LogDataNet.Logger.GetLogPathAndFileName()
+        Dim sCurrent As String = oListener.GetLogPathAndFileName()
         Dim sFiles() As String = Directory.GetFiles(sDir, "LibTest_*.log")
         Assert.Equal(2, sFiles.Length)
         Assert.Contains(sCurrent, sFiles)
