@@ -221,7 +221,9 @@ Partial Public Class Form1
 
 
             txtReplaceBlocks_TargetDrawing.Text = m_cBatch.GetActiveDocFullName
-        ElseIf tabAction.SelectedTab.Text = "Import Page Setup" Then
+        ElseIf tabAction.SelectedTab.Text = "Import Page Setup" AndAlso sender IsNot tabFilesSelection_BatchResults Then
+            ' Not on showing the results: Start does that, and listing again would drop the chosen
+            ' page setups and reset Cancel to Exit, which ends the batch.
             btnImport_Page_Setup__List_Page_Setups_Click(Nothing, Nothing)
         ElseIf tabAction.SelectedTab.Text = "BarCodes" Then
             ' The list is filled only the first time the tab is shown.

@@ -31,12 +31,14 @@ Public Class frmDwgFileSelection
             Me.Tag = Mid(ListBox1.Text, 2)
         End If
         bFileAlreadyOpenInAutoCAD = True
-        Me.Close()
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.Hide()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Tag = Nothing
-        Me.Close()
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Me.Hide()
     End Sub
 
     Private Sub btnBrowse_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
@@ -51,7 +53,8 @@ Public Class frmDwgFileSelection
             End If
 
             bFileAlreadyOpenInAutoCAD = False
-            Me.Close()
+            Me.DialogResult = Windows.Forms.DialogResult.OK
+            Me.Hide()
         End If
     End Sub
 End Class

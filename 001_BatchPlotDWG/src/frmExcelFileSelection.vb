@@ -15,11 +15,13 @@ Public Class frmExcelFileSelection
 
     Private Sub ListBox1_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedValueChanged
         Me.Tag = ListBox1.Text
-        Me.Close()
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.Hide()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Tag = Nothing
-        Me.Close()
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Me.Hide()
     End Sub
 End Class
