@@ -2,8 +2,8 @@
 ' drives late bound (clsExcel, clsDGV_to_XLS). Only the members the program calls are here.
 ' Workbooks are .xlsx files read and written through ClosedXML. A running session is a process named
 ' EXCEL (started by stubs/excel) with its workbooks on its command line; GetObject attaches to it.
-' When the program ends, each workbook that was changed is written to its file, and each added one
-' into $BATCHPLOT_EXCEL_OUT (or /tmp/excel-out) as <Name>.xlsx.
+' When the program ends, each workbook it changed is written to its file; an added one (Book1, ...)
+' goes into $BATCHPLOT_EXCEL_OUT (or /tmp/excel-out) as <Name>.xlsx.
 Imports System.Runtime.InteropServices
 Imports ClosedXML.Excel
 
@@ -59,14 +59,12 @@ Public Class Application
 
     Private Sub WriteBack(sender As Object, e As EventArgs)
         Dim sOut As String = If(Environment.GetEnvironmentVariable("BATCHPLOT_EXCEL_OUT"), "/tmp/excel-out")
-        For Each oBook As Workbook In m_oWorkbooks.List
+        For Each oBook As Workbook In m_oWorkbooks.List.Where(Function(w) w.Changed)
             If oBook.FileName Is Nothing Then
                 Directory.CreateDirectory(sOut)
                 oBook.FileName = Path.Combine(sOut, oBook.Name & ".xlsx")
-                oBook.Save()
-            ElseIf oBook.Changed Then
-                oBook.Save()
             End If
+            oBook.Save()
         Next
         If m_oSession IsNot Nothing Then m_oSession.StandardInput.Close()
     End Sub
