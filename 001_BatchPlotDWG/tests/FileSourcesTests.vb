@@ -1,0 +1,319 @@
+Imports BatchPlotDWG
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ClosedXML.Excel
+
+''' <summary>
+''' The file sources (Drag and Drop with Paste and the numeric sort, Search Folders, Load List from
+''' Excel and its Auto mode, All Open Drawings, Active Drawing), the Excel export with links and
+''' BarCodes, through Form1's own handlers on the AutoCAD and Excel stand-ins; then the rules they
+''' rest on. The form is not shown, so Form1_Load has not run: m_cBatch and the link column of the
+''' Drag and Drop grid are set here as it sets them.
+''' </summary>
+Public Class FileSourcesTests
+    Implements IDisposable
+
+    Private ReadOnly m_oSession As New AcadTestSession
+    Private ReadOnly m_oForm As New Form1
+    Private ReadOnly m_oBatch As New clsBatch(m_oForm)
+
+    Public Sub New()
+        GetType(Form1).GetProperty("m_cBatch", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(m_oForm, m_oBatch)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_oForm.Dispose()
+        m_oSession.Dispose()
+    End Sub
+
+    Private Function C(Of T As Control)(sName As String) As T
+        Return DirectCast(m_oForm.Controls.Find(sName, True)(0), T)
+    End Function
+
+    Private Function Invoke(sName As String, ParamArray aoArgs() As Object) As Object
+        Return GetType(Form1).GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(m_oForm, aoArgs)
+    End Function
+
+    Private Sub SelectTab(sTabs As String, sText As String)
+        C(Of TabControl)(sTabs).SelectedTab = C(Of TabControl)(sTabs).TabPages.Cast(Of TabPage).First(Function(p) p.Text = sText)
+    End Sub
+
+    ' Raises a protected event method (OnDragDrop, OnCellDoubleClick ...) of a control.
+    Private Shared Sub Raise(oControl As Control, sMethod As String, e As EventArgs)
+        oControl.GetType().GetMethod(sMethod, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(oControl, {e})
+    End Sub
+
+    Private Shared Function Rows(dgv As DataGridView) As String()
+        Return dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray()
+    End Function
+
+    ' A workbook as a person makes it: a title in A1, the values down one column from a row.
+    Private Function Workbook(sFile As String, sColumn As String, iRow As Integer, ParamArray asValues() As String) As String
+        Using oBook As New XLWorkbook()
+            Dim oSheet As IXLWorksheet = oBook.AddWorksheet("Drawings")
+            oSheet.Cell("A1").Value = "List"
+            For i As Integer = 0 To asValues.Length - 1
+                oSheet.Cell(iRow + i, sColumn).Value = asValues(i)
+            Next
+            oBook.SaveAs(sFile)
+        End Using
+        Return sFile
+    End Function
+
+    ' What the running Excel stand-in holds for the workbook (ClosedXML underneath).
+    Private Shared Function Book(sName As String) As XLWorkbook
+        Dim oBook As Object = RunningObjectTable.GetObject(, "Excel.Application").Workbooks(sName)
+        Return DirectCast(oBook.GetType().GetField("Book", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oBook), XLWorkbook)
+    End Function
+
+    Private Shared ReadOnly Lime As Integer = Drawing.Color.Lime.ToArgb()
+
+    Private Shared Function Fill(oSheet As IXLWorksheet, sCell As String) As Integer
+        Return oSheet.Cell(sCell).Style.Fill.BackgroundColor.Color.ToArgb()
+    End Function
+
+    ' Closes the message box a job ends with.
+    Private Shared Function MessageCloser() As Timer
+        Dim oCloser As New Timer With {.Interval = 200}
+        AddHandler oCloser.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+        oCloser.Start()
+        Return oCloser
+    End Function
+
+    ' Start Batch with the Zip action (one archive), which needs no running acad process.
+    Private Function StartZip(sSource As String) As String
+        m_oSession.Start(m_oBatch)
+        SelectTab("tabFileSelection", sSource)
+        SelectTab("tabAction", "Zip")
+        C(Of RadioButton)("radUseThisName").Checked = True
+        C(Of TextBox)("txtZipFileName").Text = "set"
+        C(Of TextBox)("txtZipFileLocation").Text = m_oSession.Folder & "/"
+        Invoke("btnStartBatch_Click", Nothing, EventArgs.Empty)
+        Using oZip As New Ionic.Zip.ZipFile(Path.Combine(m_oSession.Folder, "set.zip"))
+            Return String.Join(" ", oZip.EntryFileNames.OrderBy(Function(s) s))
+        End Using
+    End Function
+
+#Region "Jobs"
+
+    <Fact>
+    Public Sub DragAndDrop_ListsDroppedAndPastedFiles_AndDoubleClickRemovesOne()
+        Dim dgv As DataGridView = C(Of UserDGV)("UserDGV_DragDrop").DataGridView1
+        dgv.Columns.Add("Path and File Name", "Path and File Name")
+        dgv.AllowUserToAddRows = False
+        Raise(dgv, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {"/d/10.dwg", "/d/9.dxf"}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+        Clipboard.SetText("/d/a.dwt" & vbCrLf & vbCrLf & " /d/b.dwg " & vbCrLf)
+        Invoke("btnPaste_Click", Nothing, EventArgs.Empty)
+        Raise(dgv, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 1))
+
+        Assert.Equal({"/d/10.dwg", "/d/a.dwt", "/d/b.dwg"}, Rows(dgv))
+    End Sub
+
+    <Fact>
+    Public Sub SearchFolders_ListsTheDrawingsOfTheFolderAndItsSubFolders()
+        For Each sFile As String In {"b.dwg", "a.dxf", "t.dwt", "notes.txt", "sub/c.dwg"}
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(m_oSession.Folder, sFile)))
+            File.WriteAllText(Path.Combine(m_oSession.Folder, sFile), "")
+        Next
+        C(Of UserDGV)("UserDGV1_SearchFolders").DataGridView1.Columns.Add("Path and File Name", "Path and File Name")
+        C(Of UserDGV)("UserDGV1_SearchFolders").DataGridView1.AllowUserToAddRows = False
+        C(Of TextBox)("txtSelectFolderSearchFoldersTab").Text = m_oSession.Folder
+        C(Of CheckBox)("chkUseSubFolders").Checked = True
+        ' OK in the folder picker, which keeps the folder typed in the box.
+        Dim oOk As New Timer With {.Interval = 200}
+        AddHandler oOk.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.DialogResult = DialogResult.OK)
+        oOk.Start()
+        Invoke("btnSearchFolders_SelectFolder_Click", Nothing, EventArgs.Empty)
+        oOk.Stop()
+
+        Dim s As String = m_oSession.Folder
+        Assert.Equal({s & "/sub\c.dwg", s & "\a.dxf", s & "\b.dwg", s & "\t.dwt"}, Rows(C(Of UserDGV)("UserDGV1_SearchFolders").DataGridView1).OrderBy(Function(x) x, StringComparer.Ordinal))
+    End Sub
+
+    <Fact>
+    Public Sub LoadListFromExcel_ProcessesTheListedDrawings_AndColoursTheirCells()
+        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dwg", "")
+        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(m_oSession.Folder, "sources-list.xlsx"), "C", 3, sA, sB, sA)
+        C(Of TextBox)("txtReadSheetNumber").Text = "1"
+        C(Of TextBox)("txtReadLookUpColumn").Text = "C"
+        C(Of TextBox)("txtReadStartAtRow").Text = "3"
+        C(Of RadioButton)("optFileLocationInExcelLoadList").Checked = True
+        C(Of RadioButton)("optDuplicatesExcelNo").Checked = True
+
+        Assert.Equal("a.dwg b.dwg", StartZip("Load List from Excel"))
+        Dim oSheet As IXLWorksheet = Book("sources-list.xlsx").Worksheet(1)
+        Assert.Equal({Lime, Lime}, {"C3", "C4"}.Select(Function(c) Fill(oSheet, c)))
+        Assert.Equal(XLFillPatternValues.None, oSheet.Cell("C5").Style.Fill.PatternType)
+    End Sub
+
+    <Fact>
+    Public Sub LoadListFromExcelAuto_ProcessesTheDrawingsOfEachWorkbook_AndMovesTheWorkbooks()
+        Dim sIn As String = Path.Combine(m_oSession.Folder, "in"), sDone As String = Path.Combine(m_oSession.Folder, "done")
+        Directory.CreateDirectory(sIn)
+        Directory.CreateDirectory(sDone)
+        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dxf", ""), sC As String = m_oSession.Drawing("c.dwg", "")
+        Workbook(Path.Combine(sIn, "one.xlsx"), "B", 2, sA, sB)
+        Workbook(Path.Combine(sIn, "two.xlsx"), "B", 2, sC, sA)
+        C(Of TextBox)("txtLoad_List_from_Excel_Auto__Select_Folder").Text = sIn & "/"
+        C(Of TextBox)("txtLoad_List_from_Excel_Auto__Move_Excel_After").Text = sDone & "/"
+        C(Of TextBox)("txtLoad_List_from_Excel_Auto__ReadSheetNumber").Text = "1"
+        C(Of TextBox)("txtLoad_List_from_Excel_Auto__ReadLookUpColumn").Text = "B"
+        C(Of TextBox)("txtLoad_List_from_Excel_Auto__ReadStartAtRow").Text = "2"
+        C(Of RadioButton)("radLoad_List_from_Excel_Auto__Duplicates").Checked = False
+
+        Assert.Equal("a.dwg b.dxf c.dwg", StartZip("Load List from Excel Auto"))
+        Assert.Equal(3, m_oBatch.dtFiles.Rows.Count)
+        Assert.Empty(Directory.GetFiles(sIn))
+        Assert.Equal({"one.xlsx", "two.xlsx"}, Directory.GetFiles(sDone).Select(Function(s) Path.GetFileName(s)).OrderBy(Function(s) s))
+    End Sub
+
+    <Fact>
+    Public Sub AllOpenDrawings_ListsEachOpenDrawing_AndClosesThemAfter()
+        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dwg", "")
+        m_oSession.Start(m_oBatch, sA, sB)
+
+        Dim s As String = m_oSession.Folder
+        Assert.Equal({s & "\a.dwg", s & "\b.dwg"}, m_oBatch.GetAllOpenDocumentFullNames.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        m_oBatch.CloseAllDocuments(False)
+        Assert.Equal(0, m_oSession.App.Documents.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ActiveDrawing_IsTheActiveDocumentOfTheSession()
+        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dwg", "")
+        m_oSession.Start(m_oBatch, sA, sB)
+
+        Assert.True(m_oBatch.SetOrAddActiveDoc())
+        Assert.Equal(sA, m_oBatch.GetActiveDocFullName)
+    End Sub
+
+    <Fact>
+    Public Sub ExportToExcel_LeftClick_WritesEveryColumn_WithALinkOnTheFirst()
+        Dim dgv As New DataGridView With {.AllowUserToAddRows = False}
+        dgv.Columns.Add("Path and File Name", "Path and File Name")
+        dgv.Columns.Add("Status", "Status")
+        dgv.Columns.Add("Date", "Date")
+        dgv.Rows.Add("/d/A101.dwg", "Printed OK.", "2024-05-06")
+        dgv.Rows.Add("/d/B202.dwg", "File not found.", "2024-05-07")
+        Dim oCloser As Timer = MessageCloser()
+        Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, 0, 0)
+        oCloser.Stop()
+
+        Dim oSheet As IXLWorksheet = Book(RunningObjectTable.GetObject(, "Excel.Application").ActiveWorkbook.Name).Worksheet("1")
+        Assert.Equal({"/d/B202.dwg", "File not found.", "2024-05-07"}, {oSheet.Cell("A3").GetText(), oSheet.Cell("B3").GetText(), oSheet.Cell("C3").GetText()})
+        Assert.Equal("/d/B202.dwg", oSheet.Cell("A3").GetHyperlink().ExternalAddress.OriginalString)
+        Assert.False(oSheet.Cell("B3").HasHyperlink)
+    End Sub
+
+    <Fact>
+    Public Sub BarCodes_DrawsThePicture_ShowsTheWritersMessage_AndCopiesThePicture()
+        SelectTab("tabAction", "BarCodes")
+        ' What the tab change runs (Mono's TabControl raises no SelectedIndexChanged before its window exists).
+        Invoke("tabAction_Changed", Nothing, EventArgs.Empty)
+        Dim oType As ComboBox = C(Of ComboBox)("cboBarCodes_Type")
+        oType.SelectedIndex = 3
+        C(Of TextBox)("txtBarCodes_Text_to_encode").Text = "Sheet A101"
+        Assert.Equal({"", "QR code"}, {C(Of Label)("lblBarCodes_Error").Text, oType.Text})
+        Assert.NotNull(C(Of PictureBox)("picBarCodes").Image)
+        Invoke("BarCodes_CopyToClipboard_Click", Nothing, EventArgs.Empty)
+        Assert.True(Clipboard.ContainsImage())
+
+        oType.SelectedIndex = 1
+        C(Of TextBox)("txtBarCodes_Text_to_encode").Text = "café"
+        Assert.Equal("Bad character in input: ASCII value=233", C(Of Label)("lblBarCodes_Error").Text)
+        Assert.Null(C(Of PictureBox)("picBarCodes").Image)
+    End Sub
+
+#End Region
+
+#Region "Rules"
+
+    ''' <summary>
+    ''' In one folder, file names with a leading number sort by that number; in other folders, or
+    ''' without a number, by text.
+    ''' </summary>
+    <Fact>
+    Public Sub NumericSort_ByTheLeadingNumberInOneFolder_ElseByText()
+        Dim asFiles() As String = {"/d/10.dwg", "/d/b.dwg", "/d/9.dwg", "/c/20.dwg", "/d/a.dwg", "/d/1.dwg"}
+        Dim oColumn As New DataGridViewTextBoxColumn
+        Array.Sort(asFiles, New Comparison(Of String)(Function(x, y)
+                                                           Dim e As New DataGridViewSortCompareEventArgs(oColumn, x, y, 0, 0)
+                                                           Invoke("dgvDragDrop_SortCompare", Nothing, e)
+                                                           Return e.SortResult
+                                                       End Function))
+        Assert.Equal({"/c/20.dwg", "/d/1.dwg", "/d/9.dwg", "/d/10.dwg", "/d/a.dwg", "/d/b.dwg"}, asFiles)
+    End Sub
+
+    ''' <summary>Cells copied from a spreadsheet come as RTF rows; every non-blank cell is one file.</summary>
+    <Fact>
+    Public Sub Paste_RtfCells_EachNonBlankCellIsOneRow()
+        Dim sRtf As String = "{\rtf1\ansi{\fonttbl{\f0 Calibri;}}" & vbCrLf &
+            "\trowd\trgaph30\cellx2000\cellx4000\pard\intbl\f0 C:\\d\\a.dwg\cell C:\\d\\b.dwg\cell \row" & vbCrLf &
+            "\trowd\trgaph30\cellx2000\cellx4000\pard\intbl\f0 C:\\d\\c.dxf\cell \cell \row}"
+        Dim dt As DataTable = Invoke("GetTableFromRtfString", sRtf)
+        Assert.Equal({"C:\d\a.dwg", "C:\d\b.dwg", "C:\d\c.dxf", ""}, dt.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray).Select(Function(o) CStr(o)))
+    End Sub
+
+    ''' <summary>Without sub folders only the chosen folder is searched, for .dwg, .dxf and .dwt.</summary>
+    <Fact>
+    Public Sub SearchFolders_WithoutSubFolders_OnlyTheFolder()
+        For Each sFile As String In {"b.dwg", "notes.txt", "sub/c.dwg"}
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(m_oSession.Folder, sFile)))
+            File.WriteAllText(Path.Combine(m_oSession.Folder, sFile), "")
+        Next
+        C(Of CheckBox)("chkUseSubFolders").Checked = False
+        C(Of Button)("btnExit").Text = "Cancel"
+        Dim aoArgs() As Object = {m_oSession.Folder, New String() {"*.dwg", "*.dxf", "*.dwt"}, New String() {Nothing}}
+        Invoke("RecursiveSearch", aoArgs)
+        Assert.Equal({Nothing, m_oSession.Folder & "\b.dwg"}, DirectCast(aoArgs(2), String()))
+    End Sub
+
+    ''' <summary>
+    ''' File names in the cells get the chosen folder in front; duplicates are kept or dropped as
+    ''' chosen.
+    ''' </summary>
+    <Fact>
+    Public Sub LoadListFromExcel_FolderInFront_DuplicatesKeptOrSkipped()
+        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(m_oSession.Folder, "sources-names.xlsx"), "A", 2, "a.dwg", "b.dwg", "a.dwg")
+        C(Of TextBox)("txtReadSheetNumber").Text = "1"
+        C(Of TextBox)("txtReadLookUpColumn").Text = "1"
+        C(Of TextBox)("txtReadStartAtRow").Text = "2"
+        C(Of RadioButton)("optUseFolderLoadList").Checked = True
+        C(Of TextBox)("txtLoadListfromExcel_UseFolder").Text = "/d/"
+        C(Of RadioButton)("optDuplicatesExcelYes").Checked = True
+        Assert.Equal({"/d/a.dwg", "/d/b.dwg", "/d/a.dwg"}, DirectCast(Invoke("ReadCellsFromExcelFile"), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        C(Of RadioButton)("optDuplicatesExcelNo").Checked = True
+        Assert.Equal({"/d/a.dwg", "/d/b.dwg"}, DirectCast(Invoke("ReadCellsFromExcelFile"), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+    End Sub
+
+    ''' <summary>After the run a cell is green when its drawing was processed, magenta when it could
+    ''' not be opened, red when not found; other results leave it as it was.</summary>
+    <Fact>
+    Public Sub LoadListFromExcel_CellColourFollowsTheResult()
+        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(m_oSession.Folder, "sources-marks.xlsx"), "B", 2, "a", "b", "c", "d")
+        C(Of TextBox)("txtReadSheetNumber").Text = "1"
+        C(Of TextBox)("txtReadLookUpColumn").Text = "B"
+        C(Of TextBox)("txtReadStartAtRow").Text = "2"
+        Invoke("ReadCellsFromExcelFile")
+        Dim dt As New DataTable
+        dt.Columns.Add("Status")
+        For Each sStatus As String In {"Exported OK.", "Cannot open file.", "File not found.", "File Not Found"}
+            dt.Rows.Add(sStatus)
+        Next
+        Assert.True(Invoke("MarkCellsInExcelFile", dt))
+
+        Dim oSheet As IXLWorksheet = Book("sources-marks.xlsx").Worksheet(1)
+        Assert.Equal({Lime, Drawing.Color.Magenta.ToArgb(), Drawing.Color.Red.ToArgb()}, {"B2", "B3", "B4"}.Select(Function(c) Fill(oSheet, c)))
+        Assert.Equal(XLFillPatternValues.None, oSheet.Cell("B5").Style.Fill.PatternType)
+    End Sub
+
+    <Fact>
+    Public Sub BarCodes_WithoutAType_AsksForOne()
+        C(Of ComboBox)("cboBarCodes_Type").Text = ""
+        C(Of TextBox)("txtBarCodes_Text_to_encode").Text = "A101"
+        Assert.Equal("Please select a barcode type.", C(Of Label)("lblBarCodes_Error").Text)
+    End Sub
+
+#End Region
+
+End Class
