@@ -62,4 +62,25 @@ Public Class FormTests
         End Using
     End Sub
 
+    ' The Help button's text and tooltip after a version check of an update file naming sVersion.
+    Private Shared Function HelpAfterCheck(sVersion As String) As String
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "FormTests_Setup_" & sVersion)
+        If sVersion <> "" Then File.WriteAllText(sFile & ".xml", "<XML_DIZ_INFO><Program_Info><Program_Version>" & sVersion &
+                                                 "</Program_Version><Program_Change_Info>Faster plots.</Program_Change_Info></Program_Info></XML_DIZ_INFO>")
+        Using oHelp As New HelpAndVersion
+            oHelp.Check(sFile)
+            Dim oTip As ToolTip = DirectCast(GetType(HelpAndVersion).GetProperty("ToolTip1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(oHelp), ToolTip)
+            Dim oButton As Control = oHelp.Controls.Find("btnHelp", True)(0)
+            Return oButton.Text & "|" & oTip.GetToolTip(oButton)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub HelpButton_TellsOfANewerVersion_ElseOfTheLatest_ElseThatItCouldNotCheck()
+        Dim oVersion As Version = GetType(HelpAndVersion).Assembly.GetName().Version
+        Assert.StartsWith("New version available|A new version is available: 99.0", HelpAfterCheck("99.0"))
+        Assert.Contains("|This is the latest version available: ", HelpAfterCheck(oVersion.Major & "." & oVersion.Minor))
+        Assert.Contains("|The program could not check", HelpAfterCheck(""))
+    End Sub
+
 End Class
