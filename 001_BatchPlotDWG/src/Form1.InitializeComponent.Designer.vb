@@ -1621,14 +1621,14 @@ Partial Class Form1
         Me.Label14.AutoSize = True
         Me.Label14.Location = New Point(8, 20)
         Me.Label14.Name = "Label14"
-        Me.Label14.Text = "Sets in each drawing the system variables listed in 'System Variables.xml'."
+        Me.Label14.Text = "Reads from each drawing the value of each system variable listed in 'System Variables.xml'."
         '
         'Label15
         '
         Me.Label15.AutoSize = True
         Me.Label15.Location = New Point(8, 40)
         Me.Label15.Name = "Label15"
-        Me.Label15.Text = "The file lies in the program's folder: edit it to choose the variables and their values."
+        Me.Label15.Text = "The file lies in the program's folder: edit it to choose the variables to read."
         '
         'GroupBox1
         '

@@ -280,7 +280,8 @@ Public Class UserDGV
     Dim oldRowIndex As Integer = 0
 
     Public Sub dataGridView1_CurrentCellChanged(ByVal sender As Object, ByVal e As EventArgs) Handles DataGridView1.CurrentCellChanged
-        If oldRowIndex <> -1 Then
+        ' The old row may be gone already (removed, or the list cleared).
+        If oldRowIndex <> -1 AndAlso oldRowIndex < DataGridView1.RowCount Then
             DataGridView1.InvalidateRow(oldRowIndex)
         End If
         oldRowIndex = DataGridView1.CurrentCellAddress.Y

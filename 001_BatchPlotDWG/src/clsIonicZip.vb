@@ -11,6 +11,8 @@ Public Class clsIonicZip
     Public Function DoZip(ByVal sFullPathFilesToZip() As String, ByVal sDestinationZipFile As String) As String
         Dim sFullPathFileToZip As String = ""
         Dim sMessage As String = ""
+        ' Files added by an earlier call that returned early are dropped.
+        m_oZip = New Ionic.Zip.ZipFile
         Try
             Dim iFilesAdded As Integer = 0
             For Each sFullPathFileToZip In sFullPathFilesToZip

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Trial and registration dialog. It shows the days left and the request code, and stores the key
-''' the user received where t.ein reads it; it makes no key and checks none.
+''' the user received where t.ein reads it, only when t.ein's own rule accepts it; it makes no key.
 ''' </summary>
 Public Class tfr
     Private Sub tfr_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -16,6 +16,17 @@ Public Class tfr
     Private Sub btnRegister_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRegister.Click
         If txtKey.Text.Trim = "" Then
             MsgBox("Please enter the key you received.")
+            txtKey.Focus()
+            Exit Sub
+        End If
+        ' The key must decrypt to t.hs, as t.ein checks it. SymmCrypto.d throws on foreign text.
+        Dim bValid As Boolean = False
+        Try
+            bValid = t.hs <> "" AndAlso t.SymmCrypto.d(txtKey.Text.Trim, t.chd) = t.hs
+        Catch ex As Exception
+        End Try
+        If Not bValid Then
+            MsgBox("The key is not valid.")
             txtKey.Focus()
             Exit Sub
         End If

@@ -83,4 +83,19 @@ Public Class FormTests
         Assert.Contains("|The program could not check", HelpAfterCheck(""))
     End Sub
 
+    ' Register with a made-up key: it is refused and nothing is stored, so t.ein still reads no key.
+    <Fact>
+    Public Sub Registration_RefusesAMadeUpKey_AndStoresNothing()
+        Dim oT As Type = GetType(tfr).Assembly.GetType("BatchPlotDWG.t")
+        Using oDialog As New tfr, oCloser As New Timer With {.Interval = 200}
+            AddHandler oCloser.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+            oDialog.Show()
+            C(Of TextBox)(oDialog, "txtKey").Text = "FAKE-KEY-12345-ABCDE"
+            oCloser.Start()
+            C(Of Button)(oDialog, "btnRegister").PerformClick()
+            Assert.True(oDialog.Visible)
+        End Using
+        Assert.False(CBool(oT.GetMethod("ein").Invoke(Nothing, Nothing)))
+    End Sub
+
 End Class

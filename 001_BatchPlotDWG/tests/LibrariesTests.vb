@@ -55,6 +55,21 @@ Public Class LibrariesTests
         Directory.Delete(sDir, True)
     End Sub
 
+    <Fact>
+    Public Sub Zip_AfterAFailedCall_HoldsOnlyTheNextCallsFiles()
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), "LibrariesTests_zip_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(sDir)
+        Dim sA As String = Path.Combine(sDir, "A101.dwg")
+        File.WriteAllText(sA, "a")
+        Dim oZip As New clsIonicZip
+
+        Assert.Equal("File Not Found", oZip.DoZip(New String() {sA, Path.Combine(sDir, "missing.dwg")}, Path.Combine(sDir, "set.zip")))
+        Assert.Equal("", oZip.DoZip(New String() {sA}, Path.Combine(sDir, "set.zip")))
+
+        Assert.Equal({"A101.dwg"}, EntryNames(Path.Combine(sDir, "set.zip")))
+        Directory.Delete(sDir, True)
+    End Sub
+
     Private Shared Function EntryNames(ByVal sZipFile As String) As String()
         If Not File.Exists(sZipFile) Then Return {}
         Using oArchive = Ionic.Zip.ZipFile.Read(sZipFile)

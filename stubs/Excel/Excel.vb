@@ -380,11 +380,12 @@ Public Class Hyperlinks
     End Sub
 
     ''' <summary>
-    ''' Links the anchor's first cell to Address, showing TextToDisplay in it when given.
+    ''' Links the anchor's first cell to Address, showing TextToDisplay in it when given. An empty
+    ''' Address leaves the text with no target, as Excel keeps it.
     ''' </summary>
     Public Sub Add(Anchor As Object, Address As String, Optional SubAddress As Object = Nothing, Optional ScreenTip As Object = Nothing, Optional TextToDisplay As Object = Nothing)
         Dim oCell As IXLCell = CType(Anchor, Range).Cells.FirstCell()
-        oCell.SetHyperlink(New XLHyperlink(New Uri(Address, UriKind.RelativeOrAbsolute)))
+        If Address <> "" Then oCell.SetHyperlink(New XLHyperlink(New Uri(Address, UriKind.RelativeOrAbsolute)))
         If TextToDisplay IsNot Nothing Then oCell.Value = CStr(TextToDisplay)
         m_oBook.Changed = True
     End Sub
