@@ -91,13 +91,13 @@ Public Class PlotExportTests
         m_oSession.Start(m_oBatch)
         Settings("Option21", "rad90Degrees", "2")
 
-        Dim dt As DataTable = Run("Drag and Drop", "Office Laser Printer", "Legal_(8.50_x_14.00_Inches)", {sA, Path.Combine(m_oSession.Folder, "missing.dwg"), sNotDrawing, sB})
+        Dim dt As DataTable = Run("Drag and Drop", "Office_Laser_Printer", "Legal_(8.50_x_14.00_Inches)", {sA, Path.Combine(m_oSession.Folder, "missing.dwg"), sNotDrawing, sB})
 
         Assert.Equal({"Printed OK.", "File not found.", "Cannot open file.", "Printed OK."}, Statuses(dt))
         Assert.All(dt.Rows.Cast(Of DataRow), Sub(r) Assert.IsType(Of Date)(r("Date")))
-        Dim sPlot As String = Spool("Office Laser Printer")
+        Dim sPlot As String = Spool("Office_Laser_Printer")
         Assert.Equal({"PLOT " & sA, "PLOT " & sA, "PLOT " & sB, "PLOT " & sB}, sPlot.Split(CChar(vbLf)).Where(Function(s) s.StartsWith("PLOT ")))
-        Assert.Contains("Layout: Model" & vbLf & "Device: Office Laser Printer" & vbLf & "Media: Legal_(8.50_x_14.00_Inches) (Legal (8.50 x 14.00 Inches))", sPlot)
+        Assert.Contains("Layout: Model" & vbLf & "Device: Office_Laser_Printer" & vbLf & "Media: Legal_(8.50_x_14.00_Inches) (Legal (8.50 x 14.00 Inches))", sPlot)
         Assert.Contains("Rotation: 90 degrees" & vbLf & "Plot area: Extents", sPlot)
         Assert.Contains("Scale: scaled to fit" & vbLf & "Centered: no" & vbLf & "Offset: 5,7 mm" & vbLf & "Copies: 2", sPlot)
         Assert.Contains("AcDbText [0] MODEL b.dwg", sPlot)
@@ -106,24 +106,32 @@ Public Class PlotExportTests
     End Sub
 
     <Fact>
-    Public Sub PrintThroughTheSpooler_PlotsEachCopyToFile_AndSplicesThem_ThenFindsNoWindowsSpooler()
-        Dim sA As String = Drawing("a.dwg")
+    Public Sub PrintThroughTheSpooler_SplicesEachCopysPlot_AndSendsThemToThePrinterOnce()
+        Dim sA As String = Drawing("a.dwg"), sB As String = Drawing("b.dwg")
         m_oSession.Start(m_oBatch)
         Settings("Option21", "rad0Degrees", "2", bSpooler:=True)
         Directory.CreateDirectory(clsPrint.m_sSpoolPath)
         Array.ForEach(Directory.GetFiles(clsPrint.m_sSpoolPath, "*.plt"), Sub(s) File.Delete(s))
 
-        Dim ex As Exception = Record.Exception(Sub() Run("Drag and Drop", "Office Laser Printer", "Letter_(8.50_x_11.00_Inches)", {sA}))
+        Dim dt As DataTable = Run("Drag and Drop", "Office_Laser_Printer", "Letter_(8.50_x_11.00_Inches)", {sA, sB})
 
-        ' Sending the spliced file calls winspool.Drv, which this machine does not have.
-        Assert.IsType(Of DllNotFoundException)(ex)
-        Dim asFiles() As String = Directory.GetFiles(clsPrint.m_sSpoolPath, "*.plt")
-        Assert.Single(asFiles)
-        Assert.StartsWith("$__TEMP__oo", Path.GetFileName(asFiles(0)))
-        Dim sPlot As String = File.ReadAllText(asFiles(0))
-        Assert.Equal({"Model", "Model"}, Values(sPlot, "Layout"))
-        Assert.Equal({"Office Laser Printer", "Office Laser Printer"}, Values(sPlot, "Device"))
-        File.Delete(asFiles(0))
+        Assert.Equal({"Printed OK.", "Printed OK."}, Statuses(dt))
+        Dim sPlot As String = Spool("Office_Laser_Printer")
+        Assert.Equal({"PLOT " & sA, "PLOT " & sA, "PLOT " & sB, "PLOT " & sB}, sPlot.Split(CChar(vbLf)).Where(Function(s) s.StartsWith("PLOT ")).OrderBy(Function(s) s))
+        Assert.Empty(Directory.GetFiles(clsPrint.m_sSpoolPath, "*.plt"))
+    End Sub
+
+    <Fact>
+    Public Sub PrintAPltFile_SendsItsBytesToThePrinter_OncePerCopy()
+        Dim sPlt As String = Path.Combine(m_oSession.Folder, "x.plt")
+        File.WriteAllBytes(sPlt, {27, 69, 1, 2, 255, 10})
+        m_oSession.Start(m_oBatch)
+        Settings("Option21", "rad0Degrees", "3")
+
+        Dim dt As DataTable = Run("Drag and Drop", "Office_Laser_Printer", "Letter_(8.50_x_11.00_Inches)", {sPlt})
+
+        Assert.Equal({"Printed OK."}, Statuses(dt))
+        Assert.Equal(Enumerable.Repeat(File.ReadAllBytes(sPlt), 3).SelectMany(Function(a) a), File.ReadAllBytes(Path.Combine(m_sSpool, "Office_Laser_Printer.spool")))
     End Sub
 
     <Fact>
@@ -174,9 +182,9 @@ Public Class PlotExportTests
         m_oSession.Start(m_oBatch)
         Settings("Option21", sOrientation)
 
-        Run("Drag and Drop", "Office Laser Printer", "Letter_(8.50_x_11.00_Inches)", {sTallDrawing, sWideDrawing})
+        Run("Drag and Drop", "Office_Laser_Printer", "Letter_(8.50_x_11.00_Inches)", {sTallDrawing, sWideDrawing})
 
-        Assert.Equal({sTall, sWide}, Values(Spool("Office Laser Printer"), "Rotation"))
+        Assert.Equal({sTall, sWide}, Values(Spool("Office_Laser_Printer"), "Rotation"))
     End Sub
 
     ' Limits and layout are each only in one space; a window never set plots the display.
@@ -221,10 +229,10 @@ Public Class PlotExportTests
         m_oBatch.SetActiveLayoutByName(sActive)
         Settings(sOption, "rad0Degrees")
 
-        Dim dt As DataTable = Run("Active Drawing", "Office Laser Printer", "Letter_(8.50_x_11.00_Inches)", {m_oBatch.GetActiveDocFullName})
+        Dim dt As DataTable = Run("Active Drawing", "Office_Laser_Printer", "Letter_(8.50_x_11.00_Inches)", {m_oBatch.GetActiveDocFullName})
 
         Assert.Equal({"Printed OK."}, Statuses(dt))
-        Assert.Equal(sPlotted.Split(","c), Values(Spool("Office Laser Printer"), "Layout"))
+        Assert.Equal(sPlotted.Split(","c), Values(Spool("Office_Laser_Printer"), "Layout"))
     End Sub
 
 #End Region

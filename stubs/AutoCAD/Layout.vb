@@ -235,10 +235,11 @@ Public Class AcadPlot
 End Class
 
 Friend Module Plotters
-    ' Device | paper | width | height | units. A canonical media name is like
+    ' Device | paper | width | height | units. Office_Laser_Printer is a system printer, named as a
+    ' CUPS queue can be (stubs/printer adds it). A canonical media name is like
     ' "ISO_A4_(210.00_x_297.00_MM)", its locale name "ISO A4 (210.00 x 297.00 MM)".
     Private ReadOnly s_asMedia() As String = {
-        "Office Laser Printer|Letter|8.5|11|Inches", "Office Laser Printer|Legal|8.5|14|Inches", "Office Laser Printer|ISO A4|210|297|MM",
+        "Office_Laser_Printer|Letter|8.5|11|Inches", "Office_Laser_Printer|Legal|8.5|14|Inches", "Office_Laser_Printer|ISO A4|210|297|MM",
         "Large Format Plotter.pc3|ISO A1|594|841|MM", "Large Format Plotter.pc3|ISO A0|841|1189|MM", "Large Format Plotter.pc3|ANSI D|22|34|Inches",
         "DWG To PDF.pc3|ISO A4|210|297|MM", "DWG To PDF.pc3|ISO A3|297|420|MM", "DWG To PDF.pc3|ANSI A|8.5|11|Inches"}
 
