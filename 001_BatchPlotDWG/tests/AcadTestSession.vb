@@ -1,10 +1,15 @@
 Imports System.Globalization
+Imports System.Reflection
 Imports System.Text
+Imports System.Windows.Forms
+Imports BatchPlotDWG
 
 ''' <summary>
 ''' Shared by the job tests: writes small drawings (DXF text, as the AutoCAD stand-in reads them)
-''' into a temp folder, and gets a stand-in session the way the program does, through GetObject(,
-''' "AutoCAD.Application.25.0"): the session made here by CreateObject is the one registered.
+''' into a temp folder, starts an AutoCAD session as a user does (the acad stand-in process of
+''' stubs/acad, the drawings open in it), and holds the main window as Form1_Load leaves it for a
+''' job (its m_cBatch, the link column of the two file lists, attached to the session with the
+''' plotter lists filled). Jobs are started through Form1's own Start Batch handler.
 ''' </summary>
 Public Class AcadTestSession
     Implements IDisposable
@@ -14,9 +19,22 @@ Public Class AcadTestSession
 
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "acadtest-" & Guid.NewGuid().ToString("N"))
     Public App As Object
+    Public ReadOnly Form As Form1
+    Public ReadOnly Batch As clsBatch
+    Private m_oAcad As Process
 
-    Public Sub New()
+    ''' <summary>With oForm, the window as Form1_Load leaves it: m_cBatch and the file lists' link column.</summary>
+    Public Sub New(Optional oForm As Form1 = Nothing)
         Directory.CreateDirectory(Folder)
+        Form = oForm
+        If oForm Is Nothing Then Return
+        Batch = New clsBatch(oForm)
+        GetType(Form1).GetProperty("m_cBatch", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oForm, Batch)
+        For Each sList As String In {"UserDGV_DragDrop", "UserDGV1_SearchFolders"}
+            Dim dgv As DataGridView = C(Of UserDGV)(sList).DataGridView1
+            dgv.Columns.Add(New DataGridViewLinkColumn With {.Name = "Path and File Name", .HeaderText = "Path and File Name", .DataPropertyName = "Path and File Name"})
+            dgv.AllowUserToAddRows = False
+        Next
     End Sub
 
     ''' <summary>The code and value lines of the pairs (code, value, code, value ...).</summary>
@@ -78,25 +96,110 @@ Public Class AcadTestSession
         Return sEntities.Replace(vbLf & "100" & vbLf & "AcDbEntity" & vbLf, vbLf & "100" & vbLf & "AcDbEntity" & vbLf & "67" & vbLf & "1" & vbLf)
     End Function
 
-    ''' <summary>
-    ''' Starts a session with the drawings open (the first active), registered as the running one,
-    ''' and gives it to oAcad as GetAutoCAD does: through the program's GetObject.
-    ''' </summary>
-    Public Sub Start(oAcad As ClsAcadLateBind, ParamArray asDrawings() As String)
+    ''' <summary>Starts the acad stand-in process with the drawings open in it (the first active).</summary>
+    Public Sub Launch(ParamArray asDrawings() As String)
         AppDomain.CurrentDomain.SetData("ROT:" & sProgId.ToLowerInvariant(), Nothing)
-        Dim oNew As Object = CreateObject(sProgId)
-        For Each sDrawing As String In asDrawings
-            oNew.Documents.Open(sDrawing, False)
-        Next
-        If asDrawings.Length > 0 Then oNew.Documents.Item(0).Close(False) : oNew.Documents.Item(0).Activate()
-        App = RunningObjectTable.GetObject(, sProgId)
-        App.Visible = True
-        oAcad.oAcadApp = App
-        oAcad.SetOrAddActiveDoc()
+        Dim sStub As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/acad"))
+        m_oAcad = Process.Start(New ProcessStartInfo(sStub, String.Join(" ", asDrawings.Select(Function(s) """" & s & """"))) With {.UseShellExecute = False})
+        Do Until Process.GetProcessesByName("acad").Any(Function(p) p.Id = m_oAcad.Id)
+            Threading.Thread.Sleep(20)
+        Loop
     End Sub
 
+    ''' <summary>Launch, then what Form1_Load does once AutoCAD runs: attach to it, fill the plotter lists.</summary>
+    Public Sub Start(ParamArray asDrawings() As String)
+        Launch(asDrawings)
+        Assert.True(Batch.GetAutoCAD(2024, True))
+        App = Batch.oAcadApp
+        Invoke("AddPlotterDetails")
+    End Sub
+
+    Public Function C(Of T As Control)(sName As String) As T
+        Return C(Of T)(Form, sName)
+    End Function
+
+    Public Shared Function C(Of T As Control)(oForm As Control, sName As String) As T
+        Return DirectCast(oForm.Controls.Find(sName, True)(0), T)
+    End Function
+
+    ''' <summary>Runs a method of the window (a handler, as its control raises it); its exception comes as is.</summary>
+    Public Function Invoke(sName As String, ParamArray aoArgs() As Object) As Object
+        Try
+            Return GetType(Form1).GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(Form, aoArgs)
+        Catch ex As TargetInvocationException
+            Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+            Throw
+        End Try
+    End Function
+
+    Public Sub SelectTab(sTabs As String, sText As String)
+        C(Of TabControl)(sTabs).SelectedTab = C(Of TabControl)(sTabs).TabPages.Cast(Of TabPage).First(Function(p) p.Text = sText)
+    End Sub
+
+    ''' <summary>
+    ''' Picks the file source and the action, drops the files (if any) on the Drag and Drop list, then
+    ''' clicks Start Batch; gives the list the job ran on, with its Status and Date.
+    ''' </summary>
+    Public Function Run(sSource As String, sAction As String, ParamArray asFiles() As String) As DataTable
+        SelectTab("tabFileSelection", sSource)
+        SelectTab("tabAction", sAction)
+        If asFiles.Length > 0 Then Raise(C(Of UserDGV)("UserDGV_DragDrop").DataGridView1, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, asFiles), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+        Invoke("btnStartBatch_Click", Nothing, EventArgs.Empty)
+        Return Batch.dtFiles
+    End Function
+
+    ''' <summary>Raises a protected event method (OnDragDrop, OnCellDoubleClick ...) of a control.</summary>
+    Public Shared Sub Raise(oControl As Control, sMethod As String, e As EventArgs)
+        oControl.GetType().GetMethod(sMethod, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(oControl, {e})
+    End Sub
+
+    ''' <summary>The rows the Batch Results list shows.</summary>
+    Public Function Results() As DataTable
+        Return DirectCast(C(Of UserDGV)("UserDGV1_BatchResults").DataGridView1.DataSource, DataTable)
+    End Function
+
+    ''' <summary>Runs oAction once, when the job shows its list in Batch Results (it has started).</summary>
+    Public Sub WhenTheRunStarts(oAction As Action(Of DataTable))
+        Dim dgv As DataGridView = C(Of UserDGV)("UserDGV1_BatchResults").DataGridView1, bDone As Boolean
+        AddHandler dgv.DataSourceChanged, Sub()
+                                              If bDone OrElse dgv.DataSource Is Nothing Then Return
+                                              bDone = True
+                                              oAction(DirectCast(dgv.DataSource, DataTable))
+                                          End Sub
+    End Sub
+
+    ''' <summary>The workbook, open in the running Excel (started if none runs), as a user opens it.</summary>
+    Public Shared Sub OpenInExcel(sWorkbook As String)
+        Dim oExcel As Object = If(AppDomain.CurrentDomain.GetData("ROT:excel.application"), CreateObject("Excel.Application"))
+        oExcel.Workbooks.Open(sWorkbook)
+    End Sub
+
+    ''' <summary>Answers each dialog a job shows, as a user does: clicks its button of one of these texts.</summary>
+    Public Shared Function Closer(ParamArray asButtons() As String) As Timer
+        Dim oCloser As New Timer With {.Interval = 200}
+        AddHandler oCloser.Tick, Sub()
+                                     For Each oForm As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso Not f.InvokeRequired).ToList()
+                                         Dim oButton As Button = oForm.Controls.OfType(Of Button).FirstOrDefault(Function(b) asButtons.Contains(b.Text))
+                                         If oButton IsNot Nothing Then oButton.PerformClick()
+                                     Next
+                                 End Sub
+        oCloser.Start()
+        Return oCloser
+    End Function
+
+    ''' <summary>The window, the session started here (or the one registered, made by the job), the folder.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        If App IsNot Nothing Then App.Quit()
+        If Form IsNot Nothing Then Form.Dispose()
+        Dim oApp As Object = If(App, AppDomain.CurrentDomain.GetData("ROT:" & sProgId.ToLowerInvariant()))
+        If oApp IsNot Nothing Then oApp.Quit()
+        If m_oAcad IsNot Nothing Then
+            Try
+                m_oAcad.Kill()
+            Catch ex As Exception
+                ' Quit has stopped it.
+            End Try
+            m_oAcad.WaitForExit()
+        End If
         Directory.Delete(Folder, True)
     End Sub
 End Class

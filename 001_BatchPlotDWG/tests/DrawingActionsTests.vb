@@ -2,20 +2,15 @@ Imports BatchPlotDWG
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The drawing actions through clsBatch, set up as Form1's Start handler sets them up, on the
-''' AutoCAD stand-in: one test per action, then the rules they rest on. Changed drawings are read
-''' back from their files (saved by the action, or by the session as a user would save them).
+''' The drawing actions started through Form1's Start Batch on the AutoCAD stand-in: one test per
+''' action, then the rules they rest on. Changed drawings are read back from their files (saved by
+''' the action, or by the session as a user would save them).
 ''' </summary>
 Public Class DrawingActionsTests
-    Implements IDisposable
+    Inherits AcadTestSession
 
-    Private ReadOnly m_oSession As New AcadTestSession
-    Private ReadOnly m_oForm As New Form1
-    Private ReadOnly m_oBatch As New clsBatch(m_oForm)
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_oForm.Dispose()
-        m_oSession.Dispose()
+    Public Sub New()
+        MyBase.New(New Form1)
     End Sub
 
 #Region "Drawings"
@@ -57,7 +52,7 @@ Public Class DrawingActionsTests
                                Insert("DOOR", 200, 0, 90, 2, "DOORS", {"NUMBER", "D2"}) & Insert("FRAME", 0, 100) &
                                D(0, "LINE", 100, "AcDbEntity", 8, "WALLS", 100, "AcDbLine", 10, 0.0, 20, 0.0, 30, 0.0, 11, 500.0, 21, 0.0, 31, 0.0, 1001, "APP_ONE", 1000, "wall A", 1040, 3.5) &
                                D(0, "CIRCLE", 100, "AcDbEntity", 8, "0", 100, "AcDbCircle", 10, 50.0, 20, 50.0, 30, 0.0, 40, 10.0, 1001, "APP_ONE", 1000, "both", 1001, "APP_TWO", 1070, 7)
-        Dim sFile As String = m_oSession.Drawing(sName, sModel, Insert("WINDOW", 10, 10), "", sBlocks)
+        Dim sFile As String = Drawing(sName, sModel, Insert("WINDOW", 10, 10), "", sBlocks)
         ' The layer table entry of a layer no entity is on.
         File.WriteAllText(sFile, File.ReadAllText(sFile).Replace(D(0, "ENDTAB", 0, "TABLE", 2, "BLOCK_RECORD"),
                           D(0, "LAYER", 100, "AcDbSymbolTableRecord", 100, "AcDbLayerTableRecord", 2, "UNUSED", 70, 0, 62, 1, 6, "Continuous") & D(0, "ENDTAB", 0, "TABLE", 2, "BLOCK_RECORD")))
@@ -74,53 +69,20 @@ Public Class DrawingActionsTests
     ' The drawing as saved: closed with its changes when still open (as a user would save it),
     ' then read again from its file.
     Private Function Saved(sFile As String) As Object
-        For Each oDoc As Object In m_oSession.App.Documents
+        For Each oDoc As Object In App.Documents
             If oDoc.FullName = sFile Then oDoc.Close(True)
         Next
-        Return m_oSession.App.Documents.Open(sFile, False)
+        Return App.Documents.Open(sFile, False)
     End Function
 #End Region
 
 #Region "Running"
-    Private Function C(Of T As Control)(sName As String) As T
-        Return DirectCast(m_oForm.Controls.Find(sName, True)(0), T)
-    End Function
-
     Private Sub Check(sName As String, bChecked As Boolean)
         C(Of CheckBox)(sName).Checked = bChecked
     End Sub
 
-    ' The rows the Batch Results grid shows.
-    Private Function Results() As DataTable
-        Return DirectCast(C(Of UserDGV)("UserDGV1_BatchResults").DataGridView1.DataSource, DataTable)
-    End Function
-
     Private Shared Function Column(dt As DataTable, sColumn As String) As String()
         Return dt.Rows.Cast(Of DataRow).Where(Function(r) Not IsDBNull(r(sColumn))).Select(Function(r) CStr(r(sColumn))).ToArray()
-    End Function
-
-    ' Picks the file source and the list as Form1's Start handler does, then runs the action;
-    ' gives the list with its Status and Date.
-    Private Function Run(sSource As String, oAction As Action, ParamArray asFiles() As String) As DataTable
-        Dim oSources As TabControl = C(Of TabControl)("tabFileSelection")
-        oSources.SelectedTab = oSources.TabPages.Cast(Of TabPage).First(Function(p) p.Text = sSource)
-        Dim dt As DataTable
-        If sSource = "All Open Drawings" Then
-            dt = m_oBatch.GetAllOpenDocumentFullNames
-        Else
-            dt = New DataTable
-            dt.Columns.Add("Path and File Name", GetType(String))
-            For Each sFile As String In If(sSource = "Active Drawing", {m_oBatch.GetActiveDocFullName}, asFiles)
-                dt.Rows.Add(sFile)
-            Next
-        End If
-        dt.Columns.Add("Status", GetType(String))
-        dt.Columns.Add("Date", GetType(Date))
-        m_oBatch.dtFiles = dt
-        C(Of Button)("btnExit").Text = "Cancel"
-        C(Of TabControl)("tabFilesSelection_BatchResults").SelectTab(1)
-        oAction()
-        Return dt
     End Function
 
     ' The members of a collection of the stand-in (late bound, so For Each rather than Cast).
@@ -144,9 +106,9 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub SystemVariables_ListsTheVariablesOfTheXmlFile_AndTheCountsOfEachDrawing()
         Dim sA As String = Plan("a.dwg"), sB As String = Plan("b.dwg")
-        m_oSession.Start(m_oBatch, sA, sB)
+        Start(sA, sB)
 
-        Dim dtFiles As DataTable = Run("All Open Drawings", Sub() m_oBatch.StartBatch_System_Variables(clsUtil.GetApplicationDirectoryPath() & "System Variables"))
+        Dim dtFiles As DataTable = Run("All Open Drawings", "System Variables")
 
         Assert.Equal({"Read OK.", "Read OK."}, Column(dtFiles, "Status"))
         Dim oA = Results.Rows.Cast(Of DataRow).Where(Function(r) r("Path and File Name").ToString.EndsWith("a.dwg")).ToDictionary(Function(r) CStr(r("Variable Name")), Function(r) r)
@@ -159,13 +121,13 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub PurgeAndAudit_SavesEachOpenedDrawingPurged()
         Dim sA As String = Plan("a.dwg")
-        m_oSession.Start(m_oBatch)
+        Start()
         Check("chkPurgeAll", True) : Check("chkAuditAndFixErrors", True) : Check("chkPurgeAllAgain", True)
 
-        Dim dtFiles As DataTable = Run("Drag and Drop", Sub() m_oBatch.StartBatch_Purge_And_Audit(), sA, Path.Combine(m_oSession.Folder, "missing.dwg"))
+        Dim dtFiles As DataTable = Run("Drag and Drop", "Purge and Audit", sA, Path.Combine(Folder, "missing.dwg"))
 
         Assert.Equal({"Processed OK.", "File not found."}, Column(dtFiles, "Status"))
-        Dim oA = m_oSession.App.Documents.Open(sA, False)
+        Dim oA = App.Documents.Open(sA, False)
         Assert.Throws(Of ArgumentException)(Function() oA.Blocks.Item("SPARE"))
         Assert.Throws(Of ArgumentException)(Function() oA.Layers.Item("UNUSED"))
         Assert.Equal("WINDOW", oA.Blocks.Item("WINDOW").Name)
@@ -173,12 +135,12 @@ Public Class DrawingActionsTests
 
     <Fact>
     Public Sub ListBlockDefinitions_ListsEachDefinition_WithTheEntitiesOfNestedBlocks()
-        m_oSession.Start(m_oBatch, Plan("a.dwg"))
+        Start(Plan("a.dwg"))
         Check("chkListBlockDefinitions_IncludeXref", False)
         Check("chkListBlockDefinitions_ListEntitiesPropertiesInsideBlocks", True)
         Check("chkListBlockDefinitions_DetectEmptyBlockDefinition", False)
 
-        Dim dtFiles As DataTable = Run("Active Drawing", Sub() m_oBatch.StartBatch_List_Block_Definitions())
+        Dim dtFiles As DataTable = Run("Active Drawing", "List Block Definitions")
 
         Assert.Equal("Read OK.", dtFiles.Rows(0)("Status"))
         Assert.Equal({"*Model_Space", "*Paper_Space", "*Paper_Space0", "DOOR", "WINDOW", "FRAME", "SPARE"}, Column(Results, "Block definition name"))
@@ -191,11 +153,11 @@ Public Class DrawingActionsTests
 
     <Fact>
     Public Sub ListBlockReferences_ListsEachReference_FollowedByItsAttributes()
-        m_oSession.Start(m_oBatch, Plan("a.dwg"))
+        Start(Plan("a.dwg"))
         Check("chkListBlockReferences_ListAttributes", True)
         Check("chkListBlockReferences_DetectEmptyBlockReferences", False)
 
-        Run("Active Drawing", Sub() m_oBatch.StartBatch_List_Block_References())
+        Run("Active Drawing", "List Block References")
 
         Assert.Equal({"DOOR|*Model_Space", "DOOR|*Model_Space", "FRAME|*Model_Space", "WINDOW|*Paper_Space"},
                      Results.Rows.Cast(Of DataRow).Where(Function(r) Not IsDBNull(r("Block reference name"))).Select(Function(r) r("Block reference name") & "|" & r("Model or Paper Space")))
@@ -207,14 +169,14 @@ Public Class DrawingActionsTests
 
     <Fact>
     Public Sub ListXData_ListsTheExtendedDataOfEveryApplication_OrOfTheOneNamed()
-        m_oSession.Start(m_oBatch, Plan("a.dwg"))
+        Start(Plan("a.dwg"))
 
-        Run("Active Drawing", Sub() m_oBatch.StartBatch_List_XData())
+        Run("Active Drawing", "List XData")
         Assert.Equal({"1001|APP_ONE", "1000|wall A", "1040|3.5", "1001|APP_ONE", "1000|both", "1001|APP_TWO", "1070|7"},
                      Results.Rows.Cast(Of DataRow).Skip(1).Select(Function(r) r("Data Type") & "|" & r("Data Value")))
 
         C(Of TextBox)("txtListXData_ApplicationName").Text = "APP_TWO"
-        Run("Active Drawing", Sub() m_oBatch.StartBatch_List_XData())
+        Run("Active Drawing", "List XData")
         Assert.Equal({"AcDbCircle|1001|APP_TWO", "AcDbCircle|1070|7"},
                      Results.Rows.Cast(Of DataRow).Skip(1).Select(Function(r) r("Object Name") & "|" & r("Data Type") & "|" & r("Data Value")))
     End Sub
@@ -222,7 +184,7 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub RenameBlockDefinitions_RenamesThePairsOfTheSheetNumberGiven()
         Dim sA As String = Plan("a.dwg")
-        Dim sList As String = Path.Combine(m_oSession.Folder, "names.xlsx")
+        Dim sList As String = Path.Combine(Folder, "names.xlsx")
         Using oBook As New ClosedXML.Excel.XLWorkbook
             oBook.AddWorksheet("Other").Cell(1, 1).Value = "SPARE"
             oBook.Worksheet("Other").Cell(1, 2).Value = "WRONG"
@@ -234,16 +196,15 @@ Public Class DrawingActionsTests
             oBook.SaveAs(sList)
         End Using
         ' The running Excel, with the list open in it (as the form's workbook picker needs).
-        Dim oExcel As Object = If(AppDomain.CurrentDomain.GetData("ROT:excel.application"), CreateObject("Excel.Application"))
-        oExcel.Workbooks.Open(sList)
+        OpenInExcel(sList)
         Assert.Equal(1, Process.GetProcessesByName("EXCEL").Length)
-        m_oSession.Start(m_oBatch, sA)
+        Start(sA)
         C(Of TextBox)("txtRenameBlockDefinitions_ExcelFile").Text = sList
         C(Of TextBox)("txtRenameBlockDefinitions_Sheet").Text = "2"
         C(Of TextBox)("txtRenameBlockDefinitions_OldNameColumn").Text = "A"
         C(Of TextBox)("txtRenameBlockDefinitions_NewNameColumn").Text = "B"
 
-        Run("Active Drawing", Sub() m_oBatch.StartBatch_Rename_Block_Definitions())
+        Run("Active Drawing", "Rename Block Definitions")
 
         Assert.Equal({"DOOR>ENTRY: Renamed OK.", "WINDOW>FRAME: The new name already exists!", "GHOST>GONE: Block definition not found!"},
                      Results.Rows.Cast(Of DataRow).Select(Function(r) r("Old block definition name") & ">" & r("New block definition name") & ": " & r("Status")))
@@ -256,15 +217,15 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub ReplaceBlocks_PutsTheSourceDefinitionsInPlace_KeepingEachReferencesPlaceAndValues()
         Dim sA As String = Plan("a.dwg")
-        Dim sSource As String = m_oSession.Drawing("src.dwg", "", "", "", Block("DOOR", Rect(6, 6) & AttDef("NUMBER", "NEW")) & Block("WINDOW", Rect(60, 10)))
-        m_oSession.Start(m_oBatch, sA, sSource)
-        C(Of TextBox)("txtReplaceBlocks_SourceDrawing").Text = m_oSession.Folder & "\src.dwg"
+        Dim sSource As String = Drawing("src.dwg", "", "", "", Block("DOOR", Rect(6, 6) & AttDef("NUMBER", "NEW")) & Block("WINDOW", Rect(60, 10)))
+        Start(sA, sSource)
+        C(Of TextBox)("txtReplaceBlocks_SourceDrawing").Text = Folder & "\src.dwg"
         C(Of TextBox)("txtReplaceBlocks_Suffix").Text = "_OLD"
         Check("chkReplaceBlocks_ModelSpace", True) : Check("chkReplaceBlocks_AllPaperSpaces", True)
         C(Of RadioButton)("radReplaceBlocks_PreserveExistingAttValues").Checked = True
         Check("chkReplaceBlocks_DeleteMatchedReferences", True) : Check("chkReplaceBlocks_DeleteMatchedDefinitions", True)
 
-        Dim dtFiles As DataTable = Run("Active Drawing", Sub() m_oBatch.StartBatch_Replace_Blocks())
+        Dim dtFiles As DataTable = Run("Active Drawing", "Replace Blocks")
 
         Assert.Equal("Read OK.", dtFiles.Rows(0)("Status"))
         Assert.Equal({"DOOR: Read OK.", "DOOR_OLD: Read OK.", "FRAME: Source drawing does not have this block.", "WINDOW: Read OK."},
@@ -283,10 +244,10 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub ArrangeBlocks_StacksTheReferencesByName_EachInItsOutline()
         Dim sBlocks As String = Block("TALL", Rect(5, 20)) & Block("SHORT", Rect(15, 2)) & Block("MID", Rect(10, 8))
-        Dim sFile As String = m_oSession.Drawing("arr.dwg", Insert("TALL", 100, 100) & Insert("SHORT", -50, 40, 45) & Insert("MID", 300, -70), "", "", sBlocks)
-        m_oSession.Start(m_oBatch, sFile)
+        Dim sFile As String = Drawing("arr.dwg", Insert("TALL", 100, 100) & Insert("SHORT", -50, 40, 45) & Insert("MID", 300, -70), "", "", sBlocks)
+        Start(sFile)
 
-        Dim dtFiles As DataTable = Run("Active Drawing", Sub() m_oBatch.StartBatch_Arrange_Blocks())
+        Dim dtFiles As DataTable = Run("Active Drawing", "Arrange Blocks")
 
         Assert.Equal("3 blocks found.", dtFiles.Rows(0)("Status"))
         Dim oDoc = Saved(sFile)
@@ -300,7 +261,7 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub InsertAllBlocks_InsertsEachNamedDefinitionWithItsName_AndCountsThem()
         Dim sA As String = Plan("a.dwg")
-        m_oSession.Start(m_oBatch, sA)
+        Start(sA)
         C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
         C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
         C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
@@ -309,7 +270,7 @@ Public Class DrawingActionsTests
         Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", True)
         Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
 
-        Dim dtFiles As DataTable = Run("Active Drawing", Sub() m_oBatch.StartBatch_Insert_All_Blocks())
+        Dim dtFiles As DataTable = Run("Active Drawing", "Insert All Blocks")
 
         Assert.Equal("Total blocks inserted: 4, xRefs skipped: 0, Blocks in xRefs skipped: 0, Anonymous blocks skipped: 0, Empty blocks skipped: 0", dtFiles.Rows(0)("Status"))
         Dim aoAdded() As Object = Items(Saved(sA).ModelSpace).Skip(5).ToArray()
@@ -323,16 +284,17 @@ Public Class DrawingActionsTests
     Public Sub ImportPageSetup_CopiesTheChosenPageSetupsOfTheActiveDrawing_IntoTheOthers()
         Dim sSource As String = WithPageSetups(Plan("setups.dwg"), "A3 PDF", "A4 Laser")
         Dim sA As String = Plan("a.dwg")
-        m_oSession.Start(m_oBatch, sSource)
+        Start(sSource)
+        ' List Page Setups, then the second one chosen.
+        Invoke("btnImport_Page_Setup__List_Page_Setups_Click", Nothing, EventArgs.Empty)
         Dim oSetups As DataGridView = C(Of UserDGV)("UserDGV1_ImportPageSetup").DataGridView1
-        oSetups.DataSource = m_oBatch.Get_PlotConfigurations()
         oSetups.ClearSelection()
         oSetups.Rows(1).Selected = True
 
-        Dim dtFiles As DataTable = Run("Drag and Drop", Sub() m_oBatch.StartBatch_Import_Page_Setup(oSetups), sA, sSource)
+        Dim dtFiles As DataTable = Run("Drag and Drop", "Import Page Setup", sA, sSource)
 
         Assert.Equal({"Processed OK.", "Source file."}, Column(dtFiles, "Status"))
-        Assert.Equal(sSource, m_oSession.App.ActiveDocument.FullName)
+        Assert.Equal(sSource, App.ActiveDocument.FullName)
         Assert.Equal({"A4 Laser"}, Items(Saved(sA).PlotConfigurations).Select(Function(o) CStr(o.Name)))
     End Sub
 #End Region
@@ -340,14 +302,12 @@ Public Class DrawingActionsTests
 #Region "Rules the actions rest on"
     <Fact>
     Public Sub PurgeAndAudit_ReportsEachDrawingsOwnResult_AfterOneFails()
-        m_oSession.Start(m_oBatch, Plan("a.dwg"), Plan("b.dwg"))
+        Start(Plan("a.dwg"), Plan("b.dwg"))
         Check("chkPurgeAll", False) : Check("chkAuditAndFixErrors", True) : Check("chkPurgeAllAgain", False)
 
-        ' a.dwg is closed in AutoCAD after the list is made, so nothing is active on its turn.
-        Dim dtFiles As DataTable = Run("All Open Drawings", Sub()
-                                                                m_oBatch.CloseActiveDocument(False, "")
-                                                                m_oBatch.StartBatch_Purge_And_Audit()
-                                                            End Sub)
+        ' a.dwg is closed in AutoCAD once the run has started, so nothing is active on its turn.
+        WhenTheRunStarts(Sub(dt) Batch.CloseActiveDocument(False, ""))
+        Dim dtFiles As DataTable = Run("All Open Drawings", "Purge and Audit")
 
         Assert.Equal({"Error!", "Processed OK."}, Column(dtFiles, "Status"))
     End Sub
@@ -355,15 +315,15 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub ReplaceBlocks_KeepsTheTargetsOwnDefinitionUnderTheSuffix_WithItsReferences()
         Dim sA As String = Plan("a.dwg")
-        Dim sSource As String = m_oSession.Drawing("src.dwg", "", "", "", Block("DOOR", Rect(6, 6) & AttDef("NUMBER", "NEW")))
-        m_oSession.Start(m_oBatch, sA, sSource)
-        C(Of TextBox)("txtReplaceBlocks_SourceDrawing").Text = m_oSession.Folder & "\src.dwg"
+        Dim sSource As String = Drawing("src.dwg", "", "", "", Block("DOOR", Rect(6, 6) & AttDef("NUMBER", "NEW")))
+        Start(sA, sSource)
+        C(Of TextBox)("txtReplaceBlocks_SourceDrawing").Text = Folder & "\src.dwg"
         C(Of TextBox)("txtReplaceBlocks_Suffix").Text = "-was"
         Check("chkReplaceBlocks_ModelSpace", True) : Check("chkReplaceBlocks_AllPaperSpaces", False)
         C(Of RadioButton)("radReplaceBlocks_PreserveExistingAttValues").Checked = False
         Check("chkReplaceBlocks_DeleteMatchedReferences", False) : Check("chkReplaceBlocks_DeleteMatchedDefinitions", False)
 
-        Run("Active Drawing", Sub() m_oBatch.StartBatch_Replace_Blocks())
+        Run("Active Drawing", "Replace Blocks")
 
         Dim oA = Saved(sA)
         Assert.Equal(3, oA.Blocks.Item("DOOR-was").Count)

@@ -11,12 +11,10 @@ Public Class ExcelTests
         dgv.Columns.Add("Status", "Status")
         dgv.Rows.Add("/tmp/d/A101.dwg", "Printed OK.")
         dgv.Rows.Add("/tmp/d/B202.dwg", "File not found.")
-        ' Closes the "Finished exporting" message box.
-        Dim oCloser As New Timer With {.Interval = 200}
-        AddHandler oCloser.Tick, Sub() Application.OpenForms.Cast(Of Form).ToList().ForEach(Sub(f) f.Close())
-        oCloser.Start()
-        Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, Nothing, "")
-        oCloser.Stop()
+        ' OK to the "Finished exporting" message.
+        Using oCloser As Timer = AcadTestSession.Closer("OK")
+            Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, Nothing, "")
+        End Using
 
         Dim oExcel As New clsExcel
         Assert.Equal(1, oExcel.ConnectToExcel(True, True, False, False))

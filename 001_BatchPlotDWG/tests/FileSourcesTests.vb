@@ -5,42 +5,15 @@ Imports ClosedXML.Excel
 
 ''' <summary>
 ''' The file sources (Drag and Drop with Paste and the numeric sort, Search Folders, Load List from
-''' Excel and its Auto mode, All Open Drawings, Active Drawing), the Excel export with links and
-''' BarCodes, through Form1's own handlers on the AutoCAD and Excel stand-ins; then the rules they
-''' rest on. The form is not shown, so Form1_Load has not run: m_cBatch and the link column of the
-''' Drag and Drop grid are set here as it sets them.
+''' Excel and its Auto mode, All Open Drawings, Active Drawing), Zip, the Excel export with links
+''' and BarCodes, through Form1's own handlers on the AutoCAD and Excel stand-ins; then the rules
+''' they rest on.
 ''' </summary>
 Public Class FileSourcesTests
-    Implements IDisposable
-
-    Private ReadOnly m_oSession As New AcadTestSession
-    Private ReadOnly m_oForm As New Form1
-    Private ReadOnly m_oBatch As New clsBatch(m_oForm)
+    Inherits AcadTestSession
 
     Public Sub New()
-        GetType(Form1).GetProperty("m_cBatch", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(m_oForm, m_oBatch)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_oForm.Dispose()
-        m_oSession.Dispose()
-    End Sub
-
-    Private Function C(Of T As Control)(sName As String) As T
-        Return DirectCast(m_oForm.Controls.Find(sName, True)(0), T)
-    End Function
-
-    Private Function Invoke(sName As String, ParamArray aoArgs() As Object) As Object
-        Return GetType(Form1).GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(m_oForm, aoArgs)
-    End Function
-
-    Private Sub SelectTab(sTabs As String, sText As String)
-        C(Of TabControl)(sTabs).SelectedTab = C(Of TabControl)(sTabs).TabPages.Cast(Of TabPage).First(Function(p) p.Text = sText)
-    End Sub
-
-    ' Raises a protected event method (OnDragDrop, OnCellDoubleClick ...) of a control.
-    Private Shared Sub Raise(oControl As Control, sMethod As String, e As EventArgs)
-        oControl.GetType().GetMethod(sMethod, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(oControl, {e})
+        MyBase.New(New Form1)
     End Sub
 
     Private Shared Function Rows(dgv As DataGridView) As String()
@@ -66,30 +39,24 @@ Public Class FileSourcesTests
         Return DirectCast(oBook.GetType().GetField("Book", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oBook), XLWorkbook)
     End Function
 
-    Private Shared ReadOnly Lime As Integer = Drawing.Color.Lime.ToArgb()
+    Private Shared ReadOnly Lime As Integer = System.Drawing.Color.Lime.ToArgb()
 
     Private Shared Function Fill(oSheet As IXLWorksheet, sCell As String) As Integer
         Return oSheet.Cell(sCell).Style.Fill.BackgroundColor.Color.ToArgb()
     End Function
 
-    ' Closes the message box a job ends with.
-    Private Shared Function MessageCloser() As Timer
-        Dim oCloser As New Timer With {.Interval = 200}
-        AddHandler oCloser.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
-        oCloser.Start()
-        Return oCloser
-    End Function
-
-    ' Start Batch with the Zip action (one archive), which needs no running acad process.
+    ' Start Batch with the Zip action, one archive named set.zip; gives its entries.
     Private Function StartZip(sSource As String) As String
-        m_oSession.Start(m_oBatch)
-        SelectTab("tabFileSelection", sSource)
-        SelectTab("tabAction", "Zip")
+        Start()
         C(Of RadioButton)("radUseThisName").Checked = True
         C(Of TextBox)("txtZipFileName").Text = "set"
-        C(Of TextBox)("txtZipFileLocation").Text = m_oSession.Folder & "/"
-        Invoke("btnStartBatch_Click", Nothing, EventArgs.Empty)
-        Using oZip As New Ionic.Zip.ZipFile(Path.Combine(m_oSession.Folder, "set.zip"))
+        C(Of TextBox)("txtZipFileLocation").Text = Folder & "/"
+        Run(sSource, "Zip")
+        Return Entries("set.zip")
+    End Function
+
+    Private Function Entries(sZip As String) As String
+        Using oZip As New Ionic.Zip.ZipFile(Path.Combine(Folder, sZip))
             Return String.Join(" ", oZip.EntryFileNames.OrderBy(Function(s) s))
         End Using
     End Function
@@ -99,8 +66,6 @@ Public Class FileSourcesTests
     <Fact>
     Public Sub DragAndDrop_ListsDroppedAndPastedFiles_AndDoubleClickRemovesOne()
         Dim dgv As DataGridView = C(Of UserDGV)("UserDGV_DragDrop").DataGridView1
-        dgv.Columns.Add("Path and File Name", "Path and File Name")
-        dgv.AllowUserToAddRows = False
         Raise(dgv, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {"/d/10.dwg", "/d/9.dxf"}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
         Clipboard.SetText("/d/a.dwt" & vbCrLf & vbCrLf & " /d/b.dwg " & vbCrLf)
         Invoke("btnPaste_Click", Nothing, EventArgs.Empty)
@@ -112,28 +77,24 @@ Public Class FileSourcesTests
     <Fact>
     Public Sub SearchFolders_ListsTheDrawingsOfTheFolderAndItsSubFolders()
         For Each sFile As String In {"b.dwg", "a.dxf", "t.dwt", "notes.txt", "sub/c.dwg"}
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(m_oSession.Folder, sFile)))
-            File.WriteAllText(Path.Combine(m_oSession.Folder, sFile), "")
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(Folder, sFile)))
+            File.WriteAllText(Path.Combine(Folder, sFile), "")
         Next
-        C(Of UserDGV)("UserDGV1_SearchFolders").DataGridView1.Columns.Add("Path and File Name", "Path and File Name")
-        C(Of UserDGV)("UserDGV1_SearchFolders").DataGridView1.AllowUserToAddRows = False
-        C(Of TextBox)("txtSelectFolderSearchFoldersTab").Text = m_oSession.Folder
+        C(Of TextBox)("txtSelectFolderSearchFoldersTab").Text = Folder
         C(Of CheckBox)("chkUseSubFolders").Checked = True
         ' OK in the folder picker, which keeps the folder typed in the box.
-        Dim oOk As New Timer With {.Interval = 200}
-        AddHandler oOk.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.DialogResult = DialogResult.OK)
-        oOk.Start()
-        Invoke("btnSearchFolders_SelectFolder_Click", Nothing, EventArgs.Empty)
-        oOk.Stop()
+        Using oOk As Timer = Closer("OK")
+            Invoke("btnSearchFolders_SelectFolder_Click", Nothing, EventArgs.Empty)
+        End Using
 
-        Dim s As String = m_oSession.Folder
+        Dim s As String = Folder
         Assert.Equal({s & "/sub\c.dwg", s & "\a.dxf", s & "\b.dwg", s & "\t.dwt"}, Rows(C(Of UserDGV)("UserDGV1_SearchFolders").DataGridView1).OrderBy(Function(x) x, StringComparer.Ordinal))
     End Sub
 
     <Fact>
     Public Sub LoadListFromExcel_ProcessesTheListedDrawings_AndColoursTheirCells()
-        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dwg", "")
-        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(m_oSession.Folder, "sources-list.xlsx"), "C", 3, sA, sB, sA)
+        Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dwg", "")
+        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(Folder, "sources-list.xlsx"), "C", 3, sA, sB, sA)
         C(Of TextBox)("txtReadSheetNumber").Text = "1"
         C(Of TextBox)("txtReadLookUpColumn").Text = "C"
         C(Of TextBox)("txtReadStartAtRow").Text = "3"
@@ -148,10 +109,10 @@ Public Class FileSourcesTests
 
     <Fact>
     Public Sub LoadListFromExcelAuto_ProcessesTheDrawingsOfEachWorkbook_AndMovesTheWorkbooks()
-        Dim sIn As String = Path.Combine(m_oSession.Folder, "in"), sDone As String = Path.Combine(m_oSession.Folder, "done")
+        Dim sIn As String = Path.Combine(Folder, "in"), sDone As String = Path.Combine(Folder, "done")
         Directory.CreateDirectory(sIn)
         Directory.CreateDirectory(sDone)
-        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dxf", ""), sC As String = m_oSession.Drawing("c.dwg", "")
+        Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dxf", ""), sC As String = Drawing("c.dwg", "")
         Workbook(Path.Combine(sIn, "one.xlsx"), "B", 2, sA, sB)
         Workbook(Path.Combine(sIn, "two.xlsx"), "B", 2, sC, sA)
         C(Of TextBox)("txtLoad_List_from_Excel_Auto__Select_Folder").Text = sIn & "/"
@@ -162,29 +123,29 @@ Public Class FileSourcesTests
         C(Of RadioButton)("radLoad_List_from_Excel_Auto__Duplicates").Checked = False
 
         Assert.Equal("a.dwg b.dxf c.dwg", StartZip("Load List from Excel Auto"))
-        Assert.Equal(3, m_oBatch.dtFiles.Rows.Count)
+        Assert.Equal(3, Batch.dtFiles.Rows.Count)
         Assert.Empty(Directory.GetFiles(sIn))
         Assert.Equal({"one.xlsx", "two.xlsx"}, Directory.GetFiles(sDone).Select(Function(s) Path.GetFileName(s)).OrderBy(Function(s) s))
     End Sub
 
     <Fact>
     Public Sub AllOpenDrawings_ListsEachOpenDrawing_AndClosesThemAfter()
-        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dwg", "")
-        m_oSession.Start(m_oBatch, sA, sB)
+        Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dwg", "")
+        Start(sA, sB)
 
-        Dim s As String = m_oSession.Folder
-        Assert.Equal({s & "\a.dwg", s & "\b.dwg"}, m_oBatch.GetAllOpenDocumentFullNames.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
-        m_oBatch.CloseAllDocuments(False)
-        Assert.Equal(0, m_oSession.App.Documents.Count)
+        Dim s As String = Folder
+        Assert.Equal({s & "\a.dwg", s & "\b.dwg"}, Batch.GetAllOpenDocumentFullNames.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        Batch.CloseAllDocuments(False)
+        Assert.Equal(0, App.Documents.Count)
     End Sub
 
     <Fact>
     Public Sub ActiveDrawing_IsTheActiveDocumentOfTheSession()
-        Dim sA As String = m_oSession.Drawing("a.dwg", ""), sB As String = m_oSession.Drawing("b.dwg", "")
-        m_oSession.Start(m_oBatch, sA, sB)
+        Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dwg", "")
+        Start(sA, sB)
 
-        Assert.True(m_oBatch.SetOrAddActiveDoc())
-        Assert.Equal(sA, m_oBatch.GetActiveDocFullName)
+        Assert.True(Batch.SetOrAddActiveDoc())
+        Assert.Equal(sA, Batch.GetActiveDocFullName)
     End Sub
 
     <Fact>
@@ -195,9 +156,9 @@ Public Class FileSourcesTests
         dgv.Columns.Add("Date", "Date")
         dgv.Rows.Add("/d/A101.dwg", "Printed OK.", "2024-05-06")
         dgv.Rows.Add("/d/B202.dwg", "File not found.", "2024-05-07")
-        Dim oCloser As Timer = MessageCloser()
-        Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, 0, 0)
-        oCloser.Stop()
+        Using oCloser As Timer = Closer("OK")
+            Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, 0, 0)
+        End Using
 
         Dim oSheet As IXLWorksheet = Book(RunningObjectTable.GetObject(, "Excel.Application").ActiveWorkbook.Name).Worksheet("1")
         Assert.Equal({"/d/B202.dwg", "File not found.", "2024-05-07"}, {oSheet.Cell("A3").GetText(), oSheet.Cell("B3").GetText(), oSheet.Cell("C3").GetText()})
@@ -258,14 +219,14 @@ Public Class FileSourcesTests
     <Fact>
     Public Sub SearchFolders_WithoutSubFolders_OnlyTheFolder()
         For Each sFile As String In {"b.dwg", "notes.txt", "sub/c.dwg"}
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(m_oSession.Folder, sFile)))
-            File.WriteAllText(Path.Combine(m_oSession.Folder, sFile), "")
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(Folder, sFile)))
+            File.WriteAllText(Path.Combine(Folder, sFile), "")
         Next
         C(Of CheckBox)("chkUseSubFolders").Checked = False
         C(Of Button)("btnExit").Text = "Cancel"
-        Dim aoArgs() As Object = {m_oSession.Folder, New String() {"*.dwg", "*.dxf", "*.dwt"}, New String() {Nothing}}
+        Dim aoArgs() As Object = {Folder, New String() {"*.dwg", "*.dxf", "*.dwt"}, New String() {Nothing}}
         Invoke("RecursiveSearch", aoArgs)
-        Assert.Equal({Nothing, m_oSession.Folder & "\b.dwg"}, DirectCast(aoArgs(2), String()))
+        Assert.Equal({Nothing, Folder & "\b.dwg"}, DirectCast(aoArgs(2), String()))
     End Sub
 
     ''' <summary>
@@ -274,7 +235,7 @@ Public Class FileSourcesTests
     ''' </summary>
     <Fact>
     Public Sub LoadListFromExcel_FolderInFront_DuplicatesKeptOrSkipped()
-        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(m_oSession.Folder, "sources-names.xlsx"), "A", 2, "a.dwg", "b.dwg", "a.dwg")
+        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(Folder, "sources-names.xlsx"), "A", 2, "a.dwg", "b.dwg", "a.dwg")
         C(Of TextBox)("txtReadSheetNumber").Text = "1"
         C(Of TextBox)("txtReadLookUpColumn").Text = "1"
         C(Of TextBox)("txtReadStartAtRow").Text = "2"
@@ -290,7 +251,7 @@ Public Class FileSourcesTests
     ''' not be opened, red when not found; other results leave it as it was.</summary>
     <Fact>
     Public Sub LoadListFromExcel_CellColourFollowsTheResult()
-        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(m_oSession.Folder, "sources-marks.xlsx"), "B", 2, "a", "b", "c", "d")
+        C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(Folder, "sources-marks.xlsx"), "B", 2, "a", "b", "c", "d")
         C(Of TextBox)("txtReadSheetNumber").Text = "1"
         C(Of TextBox)("txtReadLookUpColumn").Text = "B"
         C(Of TextBox)("txtReadStartAtRow").Text = "2"
@@ -303,7 +264,7 @@ Public Class FileSourcesTests
         Assert.True(Invoke("MarkCellsInExcelFile", dt))
 
         Dim oSheet As IXLWorksheet = Book("sources-marks.xlsx").Worksheet(1)
-        Assert.Equal({Lime, Drawing.Color.Magenta.ToArgb(), Drawing.Color.Red.ToArgb()}, {"B2", "B3", "B4"}.Select(Function(c) Fill(oSheet, c)))
+        Assert.Equal({Lime, System.Drawing.Color.Magenta.ToArgb(), System.Drawing.Color.Red.ToArgb()}, {"B2", "B3", "B4"}.Select(Function(c) Fill(oSheet, c)))
         Assert.Equal(XLFillPatternValues.None, oSheet.Cell("B5").Style.Fill.PatternType)
     End Sub
 

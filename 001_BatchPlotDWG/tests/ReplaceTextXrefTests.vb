@@ -3,39 +3,21 @@ Imports System.Windows.Forms
 Imports BatchPlotDWG
 
 ''' <summary>
-''' Replace Text (preview, apply of the ticked rows, pairs from Excel) and Xref RePath on the
-''' AutoCAD stand-in, joined as Form1's Start handler joins them, then the rules they rest on.
+''' Replace Text (preview, apply of the ticked rows, pairs from Excel) and Xref RePath started
+''' through Form1's Start Batch on the AutoCAD stand-in, then the rules they rest on.
 ''' clsObjectDBXLateBind reads the Exit button of Form1's default instance, as in the program, so
-''' the jobs run on that instance; its private fields are set as Form1_Load and Start set them.
+''' the jobs run on that instance.
 ''' </summary>
 Public Class ReplaceTextXrefTests
-    Implements IDisposable
-
-    Private ReadOnly m_oSession As New AcadTestSession
-    Private ReadOnly m_oForm As Form1
-    Private ReadOnly m_oBatch As clsBatch
-    Private ReadOnly m_oDBX As Object
+    Inherits AcadTestSession
 
     Public Sub New()
+        MyBase.New(DefaultForm1())
+    End Sub
+
+    Private Shared Function DefaultForm1() As Form1
         Dim oForms As Object = GetType(Form1).Assembly.GetType("BatchPlotDWG.My.MyProject", True).GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        m_oForm = DirectCast(oForms.GetType().GetProperty("Form1").GetValue(oForms), Form1)
-        m_oBatch = New clsBatch(m_oForm)
-        GetType(Form1).GetProperty("m_cBatch", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(m_oForm, m_oBatch)
-        ' As btnStartBatch_Click: a new hidden AutoCAD and its ObjectDBX document.
-        m_oDBX = Activator.CreateInstance(GetType(Form1).Assembly.GetType("BatchPlotDWG.clsObjectDBXLateBind", True), New Object() {""})
-        Assert.True(m_oDBX.CreateAutoCADRetry(2024, False, 5, 300))
-        Assert.True(m_oDBX.GetObjectDBX(2024))
-        GetType(Form1).GetField("m_oDBX", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(m_oForm, m_oDBX)
-        C(Of Button)("btnExit").Text = "Cancel"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_oDBX.CloseAutoCAD(True)
-        m_oSession.Dispose()
-    End Sub
-
-    Private Function C(Of T As Control)(sName As String) As T
-        Return DirectCast(m_oForm.Controls.Find(sName, True)(0), T)
+        Return DirectCast(oForms.GetType().GetProperty("Form1").GetValue(oForms), Form1)
     End Function
 
     Private Shared Function E(sType As String, sHandle As String, ParamArray aoMore() As Object) As String
@@ -55,13 +37,13 @@ Public Class ReplaceTextXrefTests
     ' Model space: text, mtext, an attribute definition, an insert of TAG with its attribute and
     ' an insert of the xref. Layout1: text and an insert with its attribute. TAG holds a text and
     ' an attribute definition; the xref block sXref points at sXrefPath.
-    Private Function Drawing(sName As String, Optional sModelText As String = "door door", Optional sXref As String = "SITE", Optional sXrefPath As String = "/old/site.dwg") As String
+    Private Function TextDrawing(sName As String, Optional sModelText As String = "door door", Optional sXref As String = "SITE", Optional sXrefPath As String = "/old/site.dwg") As String
         Dim sModel As String = T("TEXT", "A1", sModelText) & T("MTEXT", "A2", "Front Door") & T("ATTDEF", "A3", "door room", 3, "Room", 2, "ROOM", 70, 0) &
             E("INSERT", "A4", 66, 1, 2, "TAG", 10, 50.0, 20, 0.0, 30, 0.0) & T("ATTRIB", "A5", "door 7", 2, "NUM", 70, 0) & E("SEQEND", "A6") &
             E("INSERT", "A7", 2, sXref, 10, 0.0, 20, 0.0, 30, 0.0)
         Dim sPaper As String = T("TEXT", "B1", "paper door") & E("INSERT", "B2", 66, 1, 2, "TAG", 10, 50.0, 20, 0.0, 30, 0.0) & T("ATTRIB", "B3", "door 9", 2, "NUM", 70, 0) & E("SEQEND", "B4")
         Dim sBlocks As String = Block("TAG", "C1", 2, "", T("TEXT", "C2", "door in block") & T("ATTDEF", "C3", "door 0", 3, "Number", 2, "NUM", 70, 0)) & Block(sXref, "C5", 4, sXrefPath, "")
-        Return m_oSession.Drawing(sName, sModel, sPaper, "", sBlocks)
+        Return Drawing(sName, sModel, sPaper, "", sBlocks)
     End Function
 
     ' The text (group 1) of the entity with that handle, as written in the file.
@@ -78,32 +60,21 @@ Public Class ReplaceTextXrefTests
         Return Nothing
     End Function
 
-    ' Sets the Replace Text tab and the list as the Start handler does, then runs the job's
-    ' StartBatch_ReplaceText; gives the results grid's table.
-    Private Function Run(asFiles() As String, asFind() As String, asReplace() As String, Optional bCase As Boolean = False, Optional bPairsFromExcel As Boolean = False, Optional bReplace As Boolean = False) As DataTable
-        C(Of TabControl)("tabFileSelection").SelectedTab = C(Of TabControl)("tabFileSelection").TabPages.Cast(Of TabPage).First(Function(p) p.Text = "Search Folders")
+    ' Every area and whole words ticked, the options picked, then Start Batch on the files; gives
+    ' the Batch Results rows.
+    Private Function ReplaceText(asFiles() As String, sFind As String, sReplace As String, Optional bCase As Boolean = False, Optional bPairsFromExcel As Boolean = False, Optional bReplace As Boolean = False) As DataTable
+        If App Is Nothing Then Start()
         For Each sBox As String In {"chkWholeWord", "chkTextModelSpace", "chkTextPaperSpace", "chkTextBlockDefinitions", "chkAttributesModelSpace", "chkAttributesPaperSpace"}
             C(Of CheckBox)(sBox).Checked = True
         Next
         C(Of CheckBox)("chkCaseSensitive").Checked = bCase
+        C(Of TextBox)("txtFindText").Text = sFind
+        C(Of TextBox)("txtReplaceText").Text = sReplace
         C(Of RadioButton)("radReplace_Text__1Pair").Checked = Not bPairsFromExcel
         C(Of RadioButton)("radReplace_Text__Multiple_Pairs").Checked = bPairsFromExcel
         C(Of RadioButton)(If(bReplace, "radReplace_Text__Replace", "radReplace_Text__Preview")).Checked = True
-        m_oBatch.dtFiles = Files(asFiles)
-        Assert.True(m_oForm.StartBatch_ReplaceText(asFind, asReplace))
-        Return DirectCast(C(Of UserDGV)("UserDGV1_BatchResults").DataGridView1.DataSource, DataTable)
-    End Function
-
-    ' The file list as the Start handler gives it to the job.
-    Private Shared Function Files(asFiles() As String) As DataTable
-        Dim dt As New DataTable
-        dt.Columns.Add("Path and File Name", GetType(String))
-        dt.Columns.Add("Status", GetType(String))
-        dt.Columns.Add("Date", GetType(Date))
-        For Each sFile As String In asFiles
-            dt.Rows.Add(sFile, "Pending.")
-        Next
-        Return dt
+        Run("Drag and Drop", "Replace Text", asFiles)
+        Return Results()
     End Function
 
     ' Results as "handle:old>new", in order.
@@ -113,11 +84,11 @@ Public Class ReplaceTextXrefTests
 
     <Fact>
     Public Sub Preview_ListsEachMatchInEveryArea_AndLeavesTheDrawings()
-        Dim asFiles() As String = {Drawing("a.dwg"), Drawing("b.dwg")}
+        Dim asFiles() As String = {TextDrawing("a.dwg"), TextDrawing("b.dwg")}
         Dim sBefore As String = File.ReadAllText(asFiles(1))
 
         ' Case sensitive ticked, as a user leaves it for both drawings.
-        Dim dt As DataTable = Run(asFiles, {Nothing, "door"}, {Nothing, "DOOR"}, bCase:=True)
+        Dim dt As DataTable = ReplaceText(asFiles, "door", "DOOR", bCase:=True)
 
         Dim asExpected() As String = {"A1:door door>DOOR door", "A1:door door>DOOR DOOR", "A3:door room>DOOR room", "B1:paper door>paper DOOR",
                                       "C2:door in block>DOOR in block", "A5:door 7>DOOR 7", "B3:door 9>DOOR 9"}
@@ -130,17 +101,16 @@ Public Class ReplaceTextXrefTests
 
     <Fact>
     Public Sub Apply_WritesOnlyTheTickedRows_AttributesToo()
-        Dim sFile As String = Drawing("a.dwg")
-        Dim dt As DataTable = Run({sFile}, {Nothing, "door"}, {Nothing, "DOOR"})
-        ' Select None, then tick the second step of the text and the model space attribute.
-        GetType(Form1).GetMethod("btnReplace_Text__NoneSelect_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(m_oForm, {Nothing, EventArgs.Empty})
+        Dim sFile As String = TextDrawing("a.dwg")
+        Dim dt As DataTable = ReplaceText({sFile}, "door", "DOOR")
+        ' Select None, tick the second step of the text and the model space attribute, Replace.
+        Invoke("btnReplace_Text__NoneSelect_Click", Nothing, EventArgs.Empty)
         Dim aoTicked() As DataRow = {dt.Rows(1), dt.Select("Handle = 'A5'")(0)}
         For Each oRow As DataRow In aoTicked
             oRow("Sel.") = True
         Next
-        C(Of RadioButton)("radReplace_Text__Replace").Checked = True
 
-        Assert.True(GetType(Form1).GetMethod("StartBatch_ReplaceText_ProcessFilesFromGrid", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(m_oForm, Nothing))
+        ReplaceText({}, "door", "DOOR", bReplace:=True)
 
         Assert.All(dt.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(If(aoTicked.Contains(r), "Replaced", "No change"), r("Status")))
         Assert.Equal("DOOR DOOR", TextOf(sFile, "A1"))
@@ -151,7 +121,7 @@ Public Class ReplaceTextXrefTests
 
     <Fact>
     Public Sub PairsFromExcel_StartingBelowTheTitles_ReplaceEachPairInTurn()
-        Dim sBook As String = Path.Combine(m_oSession.Folder, "pairs.xlsx")
+        Dim sBook As String = Path.Combine(Folder, "pairs.xlsx")
         Using oBook As New ClosedXML.Excel.XLWorkbook
             Dim oSheet = oBook.AddWorksheet("Pairs")
             oSheet.Cell(1, 1).Value = "Find" : oSheet.Cell(1, 2).Value = "Replace"
@@ -159,19 +129,19 @@ Public Class ReplaceTextXrefTests
             oSheet.Cell(4, 1).Value = "Front" : oSheet.Cell(4, 2).Value = "Back"
             oBook.SaveAs(sBook)
         End Using
-        Dim sFile As String = Drawing("a.dwg")
-        ' As the Start handler reads them: both columns from 'Start at Row' 2 of sheet 1.
-        Dim oExcel As New clsExcel
-        Assert.Equal(1, oExcel.ConnectToExcel(True, True, True, True))
-        Assert.True(oExcel.OpenWorkbook(sBook))
-        Assert.True(oExcel.GetWorkbookAndActiveSheet("pairs.xlsx"))
-        Assert.True(oExcel.GetSheet(1, ""))
-        Dim asFind() As String = Nothing, asReplace() As String = Nothing
-        oExcel.ReadColumn("A", asFind, 2, 0)
-        oExcel.ReadColumn("B", asReplace, 2, 0)
+        Dim sFile As String = TextDrawing("a.dwg")
+        ' The workbook open in Excel, found there by its name; both columns from 'Start at Row' 2 of sheet 1.
+        OpenInExcel(sBook)
+        C(Of TextBox)("txtReplace_Text__Select_Source_ExcelFile").Text = Folder & "\pairs.xlsx"
+        C(Of TextBox)("txtReplace_Text__SheetNumber").Text = "1"
+        C(Of TextBox)("txtReplace_Text__FindTextColumn").Text = "A"
+        C(Of TextBox)("txtReplace_Text__ReplaceTextColumn").Text = "B"
+        C(Of TextBox)("txtReplace_Text__StartAtRow").Text = "2"
 
-        Run({sFile}, asFind, asReplace, bPairsFromExcel:=True, bReplace:=True)
-        m_oDBX.Save()
+        Dim dt As DataTable = ReplaceText({sFile}, "", "", bPairsFromExcel:=True, bReplace:=True)
+
+        ' Each pair in turn on what the one before made; the empty row is no pair.
+        Assert.Equal({"A1:door door>DOOR door", "A1:door door>DOOR DOOR", "A2:Front Door>Front DOOR", "A2:Front DOOR>Back DOOR"}, Rows(dt).Where(Function(r) r.StartsWith("A1:") OrElse r.StartsWith("A2:")))
 
         Assert.Equal("DOOR DOOR", TextOf(sFile, "A1"))
         Assert.Equal("Back DOOR", TextOf(sFile, "A2"))
@@ -181,34 +151,43 @@ Public Class ReplaceTextXrefTests
     <Fact>
     Public Sub XrefRePath_PointsEachXrefAtTheNewFolder_AndSavesIt()
         ' b.dwg's xref block is named apart from its file.
-        Dim asFiles() As String = {Drawing("a.dwg", sXref:="BASE", sXrefPath:="/old/base.dwg"), Drawing("b.dwg", sXref:="SITEPLAN", sXrefPath:="/old/site-plan.dwg")}
-        m_oSession.Start(m_oBatch)
-        m_oBatch.dtFiles = Files(asFiles)
+        Dim asFiles() As String = {TextDrawing("a.dwg", sXref:="BASE", sXrefPath:="/old/base.dwg"), TextDrawing("b.dwg", sXref:="SITEPLAN", sXrefPath:="/old/site-plan.dwg")}
+        Start()
         C(Of TextBox)("txtXref_RePath__New_Path").Text = "/new"
 
-        Assert.True(m_oBatch.StartBatch_Xref_RePath(2024))
+        Run("Drag and Drop", "Xref RePath", asFiles)
 
-        Dim dtResults As DataTable = DirectCast(C(Of UserDGV)("UserDGV1_BatchResults").DataGridView1.DataSource, DataTable)
         Assert.Equal({"Xref changed.:/old/base.dwg>/new/base.dwg", "Xref changed.:/old/site-plan.dwg>/new/site-plan.dwg"},
-                     dtResults.Rows.Cast(Of DataRow).Select(Function(r) r("Status").ToString & ":" & r("Old Xref Path").ToString & ">" & r("New Xref Path").ToString))
+                     Results.Rows.Cast(Of DataRow).Select(Function(r) r("Status").ToString & ":" & r("Old Xref Path").ToString & ">" & r("New Xref Path").ToString))
         Assert.Equal("/new/base.dwg", TextOf(asFiles(0), "C5"))
         Assert.Equal("/new/site-plan.dwg", TextOf(asFiles(1), "C5"))
     End Sub
 
-    ' The rules under the jobs, on the document the job opens.
-    Private Function Search(sFile As String, sFind As String, sReplace As String, bCase As Boolean, bWholeWord As Boolean, Optional asFind() As String = Nothing, Optional asReplace() As String = Nothing, Optional bPairsFromExcel As Boolean = False) As String()
-        Dim dt As DataTable = Files({})
-        For Each sColumn As String In {"Sel.", "Old Text", "New Text", "Layer Name", "Handle"}
+    ' The rules under the jobs, on an ObjectDBX document of a hidden AutoCAD, as the job works on it.
+    Private m_oDBX As Object
+
+    Private Function DBX() As Object
+        If m_oDBX IsNot Nothing Then Return m_oDBX
+        C(Of Button)("btnExit").Text = "Cancel"
+        m_oDBX = Activator.CreateInstance(GetType(Form1).Assembly.GetType("BatchPlotDWG.clsObjectDBXLateBind", True), New Object() {""})
+        Assert.True(m_oDBX.CreateAutoCADRetry(2024, False, 5, 300))
+        Assert.True(m_oDBX.GetObjectDBX(2024))
+        Return m_oDBX
+    End Function
+
+    Private Function Search(sFile As String, sFind As String, sReplace As String, bCase As Boolean, bWholeWord As Boolean) As String()
+        Dim dt As New DataTable
+        For Each sColumn As String In {"Path and File Name", "Status", "Date", "Sel.", "Old Text", "New Text", "Layer Name", "Handle"}
             dt.Columns.Add(sColumn)
         Next
-        Assert.True(m_oDBX.OpenDoc(sFile))
-        m_oDBX.SearchReplaceText(dt, 0, 0, If(asFind, {Nothing, sFind}), If(asReplace, {Nothing, sReplace}), bCase, bWholeWord, True, False, False, False, False, bPairsFromExcel, False)
+        Assert.True(DBX.OpenDoc(sFile))
+        DBX.SearchReplaceText(dt, 0, 0, {Nothing, sFind}, {Nothing, sReplace}, bCase, bWholeWord, True, False, False, False, False, False, False)
         Return Rows(dt)
     End Function
 
     <Fact>
     Public Sub Match_CaseAndWholeWord()
-        Dim sFile As String = m_oSession.Drawing("a.dwg", T("TEXT", "A1", "Door doors door"))
+        Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "Door doors door"))
 
         Assert.Equal({"A1:Door doors door>Door doors X"}, Search(sFile, "door", "X", True, True))
         Assert.Equal("X doors X", Search(sFile, "door", "X", False, True).Last.Split(">"c)(1))
@@ -216,30 +195,28 @@ Public Class ReplaceTextXrefTests
     End Sub
     <Fact>
     Public Sub Replace_GoesOnAfterEachReplacement()
-        Dim sFile As String = m_oSession.Drawing("a.dwg", T("TEXT", "A1", "door door"))
+        Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "door door"))
 
         Assert.Equal({"A1:door door>DOOR door", "A1:door door>DOOR DOOR"}, Search(sFile, "door", "DOOR", False, True))
         Assert.Equal("big door big door", Search(sFile, "door", "big door", False, True).Last.Split(">"c)(1))
     End Sub
 
     <Fact>
-    Public Sub PairLoop_ChainsThePairs_SkipsEmptyExcelCells_AndAnEmptySinglePairListsAllText()
-        Dim sFile As String = m_oSession.Drawing("a.dwg", T("TEXT", "A1", "A 1") & T("MTEXT", "A2", "other"))
+    Public Sub EmptyFindText_ListsAllText()
+        Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "A 1") & T("MTEXT", "A2", "other"))
 
-        ' Excel rows 2 to 4 read from 'Start at Row' 2: A>B, an empty row, B>C; row 1 stays Nothing.
-        Assert.Equal({"A1:A 1>B 1", "A1:B 1>C 1"}, Search(sFile, Nothing, Nothing, False, True, {Nothing, Nothing, "A", "", "B"}, {Nothing, Nothing, "B", "", "C"}, True))
         Assert.Equal({"A1:A 1>A 1", "A2:other>other"}, Search(sFile, "", "", False, True))
     End Sub
 
     <Fact>
     Public Sub HandleLookup_ReachesDefinitionsAndPaperSpaceAttributes_NotUnknownHandles()
-        Dim sFile As String = Drawing("a.dwg")
-        Assert.True(m_oDBX.OpenDoc(sFile))
+        Dim sFile As String = TextDrawing("a.dwg")
+        Assert.True(DBX.OpenDoc(sFile))
 
-        Assert.True(m_oDBX.SearchReplaceByHandle("C2", "BLOCK TEXT"))
-        Assert.True(m_oDBX.SearchReplaceByHandle("B3", "PAPER 9"))
-        Assert.False(m_oDBX.SearchReplaceByHandle("FFFF", "none"))
-        m_oDBX.Save()
+        Assert.True(DBX.SearchReplaceByHandle("C2", "BLOCK TEXT"))
+        Assert.True(DBX.SearchReplaceByHandle("B3", "PAPER 9"))
+        Assert.False(DBX.SearchReplaceByHandle("FFFF", "none"))
+        DBX.Save()
 
         Assert.Equal("BLOCK TEXT", TextOf(sFile, "C2"))
         Assert.Equal("PAPER 9", TextOf(sFile, "B3"))
