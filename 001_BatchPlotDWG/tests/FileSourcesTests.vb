@@ -129,6 +129,19 @@ Public Class FileSourcesTests
     End Sub
 
     <Fact>
+    Public Sub ZipIndividually_WritesOneArchivePerDrawing_NamedAfterIt()
+        Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dxf", "")
+        Start()
+        C(Of RadioButton)("radZipFilesIndividually").Checked = True
+        C(Of TextBox)("txtZipFileLocation").Text = Folder & "/"
+
+        Dim dt As DataTable = Run("Drag and Drop", "Zip", sA, sB)
+
+        Assert.Equal({"Zipped OK.", "Zipped OK."}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Status"))))
+        Assert.Equal({"a.dwg", "b.dxf"}, {Entries("a.zip"), Entries("b.zip")})
+    End Sub
+
+    <Fact>
     Public Sub AllOpenDrawings_ListsEachOpenDrawing_AndClosesThemAfter()
         Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dwg", "")
         Start(sA, sB)
@@ -213,6 +226,24 @@ Public Class FileSourcesTests
             "\trowd\trgaph30\cellx2000\cellx4000\pard\intbl\f0 C:\\d\\c.dxf\cell \cell \row}"
         Dim dt As DataTable = Invoke("GetTableFromRtfString", sRtf)
         Assert.Equal({"C:\d\a.dwg", "C:\d\b.dwg", "C:\d\c.dxf", ""}, dt.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray).Select(Function(o) CStr(o)))
+    End Sub
+
+    ''' <summary>Load List from Excel's picker lists the open workbooks: the one clicked fills the box, Cancel leaves it.</summary>
+    <Fact>
+    Public Sub LoadListFromExcel_Picker_TheClickedWorkbookFillsTheBox_CancelLeavesIt()
+        Dim sBook As String = Workbook(Path.Combine(Folder, "picked.xlsx"), "A", 1, "a.dwg")
+        OpenInExcel(sBook)
+        Using oPick As New Timer With {.Interval = 200}
+            AddHandler oPick.Tick, Sub() Application.OpenForms.OfType(Of frmExcelFileSelection).ToList().ForEach(Sub(f) C(Of ListBox)(f, "ListBox1").SelectedItem = sBook)
+            oPick.Start()
+            Invoke("btnLoadListfromExcel_SelectExcelFile_Click", Nothing, EventArgs.Empty)
+        End Using
+        Assert.Equal(sBook, C(Of TextBox)("txtReadDataFromExcelFile").Text)
+
+        Using oCancel As Timer = Closer("Cancel")
+            Invoke("btnLoadListfromExcel_SelectExcelFile_Click", Nothing, EventArgs.Empty)
+        End Using
+        Assert.Equal(sBook, C(Of TextBox)("txtReadDataFromExcelFile").Text)
     End Sub
 
     ''' <summary>Without sub folders only the chosen folder is searched, for .dwg, .dxf and .dwt.</summary>

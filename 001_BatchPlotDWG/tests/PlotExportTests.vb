@@ -77,6 +77,22 @@ Public Class PlotExportTests
     End Sub
 
     <Fact>
+    Public Sub Cancel_ClickedDuringARun_StopsAtTheNextDrawing_TheLaterOnesStayPending()
+        Dim sA As String = Drawing("a.dwg"), sB As String = Drawing("b.dwg"), sC As String = Drawing("c.dwg")
+        Start()
+        Settings("Option21", "rad0Degrees")
+        ' The button reads Cancel while the job runs; it is clicked once the first drawing is printed.
+        WhenTheRunStarts(Sub(dtRun) AddHandler dtRun.ColumnChanged, Sub(o, e)
+                                                                  If CStr(e.ProposedValue) = "Printed OK." AndAlso C(Of Button)("btnExit").Text = "Cancel" Then Invoke("btnExit_Click", Nothing, EventArgs.Empty)
+                                                              End Sub)
+
+        Dim dt As DataTable = Plot("Drag and Drop", "Office Laser Printer", "Letter (8.50 x 11.00 Inches)", sA, sB, sC)
+
+        Assert.Equal({"Printed OK.", "Pending.", "Pending."}, Statuses(dt))
+        Assert.Equal({"PLOT " & sA}, Spool("Office Laser Printer").Split(CChar(vbLf)).Where(Function(s) s.StartsWith("PLOT ")))
+    End Sub
+
+    <Fact>
     Public Sub PrintThroughTheSpooler_PlotsEachCopyToFile_AndSplicesThem_ThenFindsNoWindowsSpooler()
         Dim sA As String = Drawing("a.dwg")
         Start()
