@@ -2,63 +2,83 @@ Imports BatchPlotDWG
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The main window as InitializeComponent builds it, looked up the way the program looks it up
-''' (tab pages by Text or key, option buttons by Name, direct children for DisableInterface), and
-''' the Excel file dialog's answer.
+''' The main window's own jobs: Start (Form1_Load behind the trial dialog, attached to AutoCAD), the
+''' trial count, settings kept between runs, and the Help button's version check.
 ''' </summary>
 Public Class FormTests
+    Inherits AcadTestSession
 
-    ' Stands for a workbook of clsExcel.GetAllWorkbooks: the dialog reads FullName late bound.
-    Public Class Workbook
-        Public Property Name As String
-        Public Property FullName As String
-    End Class
-
-    Private Shared Function C(Of T As Control)(oForm As Form, sName As String) As T
-        Return DirectCast(oForm.Controls.Find(sName, True)(0), T)
-    End Function
-
-    Private Shared Function Texts(oTab As TabControl) As String()
-        Return oTab.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray()
-    End Function
+    ' Shows the window (Form1_Load runs), then waits as a user does until the splash has gone.
+    Private Shared Sub ShowAndWait(oForm As Form1)
+        oForm.Show()
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do While Application.OpenForms.OfType(Of frmSplashScreen).Any() AndAlso Now < dEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
 
     <Fact>
-    Public Sub MainForm_HasThePagesAndLayoutOptionsTheCodeLooksUp()
-        Using oForm As New Form1
-            Assert.Equal({"Drag and Drop", "Load List from Excel", "Load List from Excel Auto", "Search Folders", "All Open Drawings", "Active Drawing"},
-                         Texts(C(Of TabControl)(oForm, "tabFileSelection")))
-            Assert.Equal({"Plot / Export", "Zip", "Replace Text", "System Variables", "Purge and Audit", "List Block Definitions",
-                          "Rename Block Definitions", "List Block References", "Replace Blocks", "Arrange Blocks", "Insert All Blocks",
-                          "List XData", "Import Page Setup", "Xref RePath", "BarCodes"}, Texts(C(Of TabControl)(oForm, "tabAction")))
-
-            Dim oResults As TabControl = C(Of TabControl)(oForm, "tabFilesSelection_BatchResults")
-            Assert.Equal(1, oResults.TabPages.IndexOfKey("TabPage8"))
-            Assert.Equal("Batch Results", oResults.TabPages("TabPage8").Text)
-            Assert.Same(C(Of TabControl)(oForm, "tabFileSelection").Parent, oResults.TabPages(0))
-
-            Dim oPaper As GroupBox = C(Of GroupBox)(oForm, "grpModalPaperOptions")
-            Assert.Equal({"Option21", "Option22", "Option23", "Option24", "Option25"},
-                         oPaper.Controls.OfType(Of RadioButton).Select(Function(r) r.Name).OrderBy(Function(s) s).ToArray())
-
-            For Each sName As String In {"tabAction", "tabFilesSelection_BatchResults", "btnStartBatch", "btnExit", "grpModalPaperOptions", "GroupBox2"}
-                Assert.Same(oForm, oForm.Controls.Find(sName, True)(0).Parent)
-            Next
+    Public Sub Start_AttachesToTheRunningAutoCAD_AndFillsTheLists_WithoutOne_StartBatchStaysDisabled()
+        Using oSession As New AcadTestSession
+            oSession.Launch(oSession.Drawing("a.dwg", ""))
+            ' The trial dialog closed as a trial user closes it, with Continue.
+            Using oForm As New Form1, oCloser As Timer = Closer("Continue")
+                ShowAndWait(oForm)
+                Assert.True(C(Of Button)(oForm, "btnStartBatch").Enabled)
+                Dim lstDevices As ListBox = C(Of ListBox)(oForm, "lstPlotDevices")
+                Assert.Equal({"DWG To BMP", "DWG To DXF", "DWG To EPS", "DWG To PDF.pc3", "DWG To SAT", "DWG To WMF", "Large Format Plotter.pc3", "Office Laser Printer"}, lstDevices.Items.Cast(Of String))
+                lstDevices.SelectedItem = "DWG To PDF.pc3"
+                Assert.Equal({"ANSI A (8.50 x 11.00 Inches)", "ISO A3 (297.00 x 420.00 MM)", "ISO A4 (210.00 x 297.00 MM)"}, C(Of ListBox)(oForm, "lstMediaSizes").Items.Cast(Of String))
+                Assert.Equal({"grayscale.ctb", "monochrome.ctb"}, C(Of ListBox)(oForm, "lstCTB_PlotStyleTable").Items.Cast(Of String))
+                Assert.Equal({"grayscale.stb", "monochrome.stb"}, C(Of ListBox)(oForm, "lstSTB_PlotStyleTable").Items.Cast(Of String))
+            End Using
+        End Using
+        ' No AutoCAD running: its prompt cancelled.
+        Using oForm As New Form1, oCloser As Timer = Closer("Continue", "Cancel")
+            ShowAndWait(oForm)
+            Assert.True(oForm.Enabled)
+            Assert.False(C(Of Button)(oForm, "btnStartBatch").Enabled)
         End Using
     End Sub
 
     <Fact>
-    Public Sub ExcelFileSelection_HandsBackTheChosenWorkbooksFullPath_OrNothingOnCancel()
-        Dim aBooks() As Object = {New Workbook With {.Name = "a.xlsx", .FullName = "/tmp/lists/a.xlsx"},
-                                  New Workbook With {.Name = "b.xlsx", .FullName = "/tmp/lists/b.xlsx"}}
-        Using oDialog As New frmExcelFileSelection(aBooks)
-            oDialog.Show()
-            C(Of ListBox)(oDialog, "ListBox1").SelectedIndex = 1
-            Assert.Equal("/tmp/lists/b.xlsx", oDialog.Tag)
-            Assert.False(oDialog.Visible)
+    Public Sub Trial_WithNothingStored_IsUnregistered_AndCountsTheDaysLeftFromTheInstallDate()
+        Dim oTrial As Type = GetType(Form1).Assembly.GetType("BatchPlotDWG.t", True)
+        Dim oName As Reflection.AssemblyName = GetType(Form1).Assembly.GetName()
+        ' The settings t keeps, under the name it gives them; what this user had stored is put back after.
+        Dim sApp As String = oTrial.GetField("SymmCrypto").GetValue(Nothing).e(oName.Name & oName.Version.Major, oTrial.GetField("chi").GetValue(Nothing))
+        Dim asStored() As String = {GetSetting(sApp, "position", "01"), GetSetting(sApp, "position", "02")}
+        Try
+            If asStored.Any(Function(s) s <> "") Then DeleteSetting(sApp, "position")
+            Assert.False(oTrial.GetMethod("ein").Invoke(Nothing, Nothing))
+            Dim DaysLeft = Function() CLng(oTrial.GetMethod("preatirziu").Invoke(Nothing, {Nothing}))
+            Assert.Equal(30, DaysLeft())
+            SaveSetting(sApp, "position", "02", Today.AddDays(-12).ToString("yyyy-MM-dd"))
+            Assert.Equal(18, DaysLeft())
+            SaveSetting(sApp, "position", "02", Today.AddDays(-45).ToString("yyyy-MM-dd"))
+            Assert.Equal(0, DaysLeft())
+        Finally
+            DeleteSetting(sApp, "position")
+            If asStored(0) <> "" Then SaveSetting(sApp, "position", "01", asStored(0))
+            If asStored(1) <> "" Then SaveSetting(sApp, "position", "02", asStored(1))
+        End Try
+    End Sub
 
-            oDialog.Show()
-            C(Of Button)(oDialog, "btnCancel").PerformClick()
-            Assert.Null(oDialog.Tag)
+    <Fact>
+    Public Sub Settings_SavedOnClose_AreTheOnesTheNextMainWindowOpensWith()
+        Using oForm As New Form1
+            Dim oActions As TabControl = C(Of TabControl)(oForm, "tabAction")
+            oActions.SelectedTab = oActions.TabPages.Cast(Of TabPage).First(Function(p) p.Text = "Zip")
+            C(Of TextBox)(oForm, "txtZipFileName").Text = "sheets 2024"
+            C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked = False
+            GetType(Form1).GetMethod("Form1_FormClosing", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
+                Invoke(oForm, {oForm, New FormClosingEventArgs(CloseReason.UserClosing, False)})
+        End Using
+        Using oForm As New Form1
+            Assert.Equal("Zip", C(Of TabControl)(oForm, "tabAction").SelectedTab.Text)
+            Assert.Equal("sheets 2024", C(Of TextBox)(oForm, "txtZipFileName").Text)
+            Assert.False(C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked)
         End Using
     End Sub
 
