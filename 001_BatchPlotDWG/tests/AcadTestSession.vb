@@ -174,13 +174,18 @@ Public Class AcadTestSession
         oExcel.Workbooks.Open(sWorkbook)
     End Sub
 
-    ''' <summary>Answers each dialog a job shows, as a user does: clicks its button of one of these texts.</summary>
+    ''' <summary>
+    ''' Answers each dialog a job shows, as a user does: clicks its button of one of these texts.
+    ''' The texts clicked, in turn, are in its Tag.
+    ''' </summary>
     Public Shared Function Closer(ParamArray asButtons() As String) As Timer
-        Dim oCloser As New Timer With {.Interval = 200}
+        Dim oCloser As New Timer With {.Interval = 200, .Tag = New List(Of String)}
         AddHandler oCloser.Tick, Sub()
                                      For Each oForm As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso Not f.InvokeRequired).ToList()
                                          Dim oButton As Button = oForm.Controls.OfType(Of Button).FirstOrDefault(Function(b) asButtons.Contains(b.Text))
-                                         If oButton IsNot Nothing Then oButton.PerformClick()
+                                         If oButton Is Nothing Then Continue For
+                                         oCloser.Tag.Add(oButton.Text)
+                                         oButton.PerformClick()
                                      Next
                                  End Sub
         oCloser.Start()

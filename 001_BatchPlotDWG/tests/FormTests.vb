@@ -25,6 +25,7 @@ Public Class FormTests
             ' The trial dialog closed as a trial user closes it, with Continue.
             Using oForm As New Form1, oCloser As Timer = Closer("Continue")
                 ShowAndWait(oForm)
+                Assert.Equal({"Continue"}, oCloser.Tag)
                 Assert.True(C(Of Button)(oForm, "btnStartBatch").Enabled)
                 Dim lstDevices As ListBox = C(Of ListBox)(oForm, "lstPlotDevices")
                 Assert.Equal({"DWG To BMP", "DWG To DXF", "DWG To EPS", "DWG To PDF.pc3", "DWG To SAT", "DWG To WMF", "Large Format Plotter.pc3", "Office Laser Printer"}, lstDevices.Items.Cast(Of String))
@@ -37,6 +38,7 @@ Public Class FormTests
         ' No AutoCAD running: its prompt cancelled.
         Using oForm As New Form1, oCloser As Timer = Closer("Continue", "Cancel")
             ShowAndWait(oForm)
+            Assert.Equal({"Continue", "Cancel"}, oCloser.Tag)
             Assert.True(oForm.Enabled)
             Assert.False(C(Of Button)(oForm, "btnStartBatch").Enabled)
         End Using
@@ -67,18 +69,22 @@ Public Class FormTests
 
     <Fact>
     Public Sub Settings_SavedOnClose_AreTheOnesTheNextMainWindowOpensWith()
+        ' Each changed from what the window opens with (what an earlier run kept).
+        Dim iTab As Integer, sText As String = "sheets " & Guid.NewGuid().ToString("N"), bChecked As Boolean
         Using oForm As New Form1
             Dim oActions As TabControl = C(Of TabControl)(oForm, "tabAction")
-            oActions.SelectedTab = oActions.TabPages.Cast(Of TabPage).First(Function(p) p.Text = "Zip")
-            C(Of TextBox)(oForm, "txtZipFileName").Text = "sheets 2024"
-            C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked = False
+            iTab = (oActions.SelectedIndex + 1) Mod oActions.TabCount
+            oActions.SelectedIndex = iTab
+            C(Of TextBox)(oForm, "txtZipFileName").Text = sText
+            bChecked = Not C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked
+            C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked = bChecked
             GetType(Form1).GetMethod("Form1_FormClosing", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
                 Invoke(oForm, {oForm, New FormClosingEventArgs(CloseReason.UserClosing, False)})
         End Using
         Using oForm As New Form1
-            Assert.Equal("Zip", C(Of TabControl)(oForm, "tabAction").SelectedTab.Text)
-            Assert.Equal("sheets 2024", C(Of TextBox)(oForm, "txtZipFileName").Text)
-            Assert.False(C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked)
+            Assert.Equal(iTab, C(Of TabControl)(oForm, "tabAction").SelectedIndex)
+            Assert.Equal(sText, C(Of TextBox)(oForm, "txtZipFileName").Text)
+            Assert.Equal(bChecked, C(Of CheckBox)(oForm, "chkCloseAllFiles").Checked)
         End Using
     End Sub
 
