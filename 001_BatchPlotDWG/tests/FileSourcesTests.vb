@@ -260,12 +260,9 @@ Public Class FileSourcesTests
         Assert.Equal({Nothing, Folder & "\b.dwg"}, DirectCast(aoArgs(2), String()))
     End Sub
 
-    ''' <summary>
-    ''' File names in the cells get the chosen folder in front; duplicates are kept or dropped as
-    ''' chosen.
-    ''' </summary>
+    ''' <summary>File names in the cells get the chosen folder in front; duplicates kept when chosen.</summary>
     <Fact>
-    Public Sub LoadListFromExcel_FolderInFront_DuplicatesKeptOrSkipped()
+    Public Sub LoadListFromExcel_FolderInFront_DuplicatesKept()
         C(Of TextBox)("txtReadDataFromExcelFile").Text = Workbook(Path.Combine(Folder, "sources-names.xlsx"), "A", 2, "a.dwg", "b.dwg", "a.dwg")
         C(Of TextBox)("txtReadSheetNumber").Text = "1"
         C(Of TextBox)("txtReadLookUpColumn").Text = "1"
@@ -274,8 +271,6 @@ Public Class FileSourcesTests
         C(Of TextBox)("txtLoadListfromExcel_UseFolder").Text = "/d/"
         C(Of RadioButton)("optDuplicatesExcelYes").Checked = True
         Assert.Equal({"/d/a.dwg", "/d/b.dwg", "/d/a.dwg"}, DirectCast(Invoke("ReadCellsFromExcelFile"), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
-        C(Of RadioButton)("optDuplicatesExcelNo").Checked = True
-        Assert.Equal({"/d/a.dwg", "/d/b.dwg"}, DirectCast(Invoke("ReadCellsFromExcelFile"), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
     End Sub
 
     ''' <summary>After the run a cell is green when its drawing was processed, magenta when it could

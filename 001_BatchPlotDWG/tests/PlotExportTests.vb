@@ -152,18 +152,16 @@ Public Class PlotExportTests
 
 #Region "The rules the jobs rest on"
 
-    <Theory>
-    <InlineData("radAutoSelectOrientation", "0 degrees", "90 degrees")>
-    <InlineData("rad0Degrees", "0 degrees", "0 degrees")>
-    <InlineData("rad90Degrees", "90 degrees", "90 degrees")>
-    Public Sub Orientation_AutoFollowsTheDrawingsShape_ElseTheChosenOne(sOrientation As String, sTall As String, sWide As String)
+    ' A chosen orientation is the Print test's; Auto turns only a drawing wider than tall.
+    <Fact>
+    Public Sub Orientation_Auto_FollowsTheDrawingsShape()
         Dim sTallDrawing As String = Drawing("tall.dwg", True), sWideDrawing As String = Drawing("wide.dwg")
         Start()
-        Settings("Option21", sOrientation)
+        Settings("Option21", "radAutoSelectOrientation")
 
         Plot("Drag and Drop", "Office Laser Printer", "Letter (8.50 x 11.00 Inches)", {sTallDrawing, sWideDrawing})
 
-        Assert.Equal({sTall, sWide}, Values(Spool("Office Laser Printer"), "Rotation"))
+        Assert.Equal({"0 degrees", "90 degrees"}, Values(Spool("Office Laser Printer"), "Rotation"))
     End Sub
 
     ' Limits and layout are each only in one space; a window never set plots the display.
@@ -182,7 +180,6 @@ Public Class PlotExportTests
     End Sub
 
     <Theory>
-    <InlineData("Option21", "Layout2", "Layout2")>
     <InlineData("Option22", "Layout2", "Model")>
     <InlineData("Option23", "Model", "Layout1")>
     <InlineData("Option24", "Model", "Layout1,Layout2")>

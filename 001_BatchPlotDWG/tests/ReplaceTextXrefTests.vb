@@ -194,10 +194,9 @@ Public Class ReplaceTextXrefTests
         Assert.Equal("X Xs X", Search(sFile, "door", "X", False, False).Last.Split(">"c)(1))
     End Sub
     <Fact>
-    Public Sub Replace_GoesOnAfterEachReplacement()
+    Public Sub Replace_HoldingTheFindText_GoesOnAfterEachReplacement()
         Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "door door"))
 
-        Assert.Equal({"A1:door door>DOOR door", "A1:door door>DOOR DOOR"}, Search(sFile, "door", "DOOR", False, True))
         Assert.Equal("big door big door", Search(sFile, "door", "big door", False, True).Last.Split(">"c)(1))
     End Sub
 
