@@ -23,6 +23,15 @@ Public Class AcadTestSession
     Public ReadOnly Batch As clsBatch
     Private m_oAcad As Process
 
+    ''' <summary>
+    ''' Before Windows Forms starts in this process (every test class that uses it derives from
+    ''' this one): no X input method. Form1_Load shows the splash on a second thread; under Mono's
+    ''' X11 driver that thread's XCreateIC races the main thread's XFilterEvent, a native crash.
+    ''' </summary>
+    Shared Sub New()
+        Environment.SetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE", "disabled")
+    End Sub
+
     ''' <summary>With oForm, the window as Form1_Load leaves it: m_cBatch and the file lists' link column.</summary>
     Public Sub New(Optional oForm As Form1 = Nothing)
         Directory.CreateDirectory(Folder)
@@ -102,6 +111,7 @@ Public Class AcadTestSession
         Dim sStub As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/acad"))
         m_oAcad = Process.Start(New ProcessStartInfo(sStub, String.Join(" ", asDrawings.Select(Function(s) """" & s & """"))) With {.UseShellExecute = False})
         Do Until Process.GetProcessesByName("acad").Any(Function(p) p.Id = m_oAcad.Id)
+            Assert.False(m_oAcad.HasExited, sStub & " ended.")
             Threading.Thread.Sleep(20)
         Loop
     End Sub

@@ -2,6 +2,7 @@ Imports BatchPlotDWG
 Imports System.Windows.Forms
 
 Public Class ExcelTests
+    Inherits AcadTestSession
 
     <Fact>
     Public Sub ExportToExcel_WritesTheGridUnderBoldTitles_AndEndsWithoutException()
@@ -12,7 +13,7 @@ Public Class ExcelTests
         dgv.Rows.Add("/tmp/d/A101.dwg", "Printed OK.")
         dgv.Rows.Add("/tmp/d/B202.dwg", "File not found.")
         ' OK to the "Finished exporting" message.
-        Using oCloser As Timer = AcadTestSession.Closer("OK")
+        Using oCloser As Timer = Closer("OK")
             Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, Nothing, "")
         End Using
 

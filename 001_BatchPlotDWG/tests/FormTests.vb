@@ -61,7 +61,7 @@ Public Class FormTests
             SaveSetting(sApp, "position", "02", Today.AddDays(-45).ToString("yyyy-MM-dd"))
             Assert.Equal(0, DaysLeft())
         Finally
-            DeleteSetting(sApp, "position")
+            If GetSetting(sApp, "position", "02") <> "" Then DeleteSetting(sApp, "position")
             If asStored(0) <> "" Then SaveSetting(sApp, "position", "01", asStored(0))
             If asStored(1) <> "" Then SaveSetting(sApp, "position", "02", asStored(1))
         End Try

@@ -7,6 +7,7 @@ Imports System.Windows.Forms
 ''' (QuariRo.Publish.dll.config, 127.0.0.1:8765) receives it.
 ''' </summary>
 Public Class UsageRecordTests
+    Inherits AcadTestSession
 
     <Fact>
     Public Sub ClosingTheMainWindow_PostsOneRecordOfTheProgram()
