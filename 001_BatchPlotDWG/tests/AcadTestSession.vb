@@ -32,13 +32,13 @@ Public Class AcadTestSession
         Environment.SetEnvironmentVariable("MONO_WINFORMS_XIM_STYLE", "disabled")
     End Sub
 
-    ''' <summary>With oForm, the window as Form1_Load leaves it: m_cBatch and the file lists' link column.</summary>
-    Public Sub New(Optional oForm As Form1 = Nothing)
+    ''' <summary>With a window (made here, after the above), as Form1_Load leaves it: m_cBatch and the file lists' link column.</summary>
+    Public Sub New(Optional oNewForm As Func(Of Form1) = Nothing)
         Directory.CreateDirectory(Folder)
-        Form = oForm
-        If oForm Is Nothing Then Return
-        Batch = New clsBatch(oForm)
-        GetType(Form1).GetProperty("m_cBatch", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oForm, Batch)
+        If oNewForm Is Nothing Then Return
+        Form = oNewForm()
+        Batch = New clsBatch(Form)
+        GetType(Form1).GetProperty("m_cBatch", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Form, Batch)
         For Each sList As String In {"UserDGV_DragDrop", "UserDGV1_SearchFolders"}
             Dim dgv As DataGridView = C(Of UserDGV)(sList).DataGridView1
             dgv.Columns.Add(New DataGridViewLinkColumn With {.Name = "Path and File Name", .HeaderText = "Path and File Name", .DataPropertyName = "Path and File Name"})

@@ -10,7 +10,7 @@ Public Class DrawingActionsTests
     Inherits AcadTestSession
 
     Public Sub New()
-        MyBase.New(New Form1)
+        MyBase.New(Function() New Form1)
     End Sub
 
 #Region "Drawings"

@@ -13,7 +13,7 @@ Public Class FileSourcesTests
     Inherits AcadTestSession
 
     Public Sub New()
-        MyBase.New(New Form1)
+        MyBase.New(Function() New Form1)
     End Sub
 
     Private Shared Function Rows(dgv As DataGridView) As String()

@@ -13,7 +13,7 @@ Public Class PlotExportTests
     Private ReadOnly m_sSpool As String = Path.Combine(Folder, "spool")
 
     Public Sub New()
-        MyBase.New(New Form1)
+        MyBase.New(Function() New Form1)
         Environment.SetEnvironmentVariable("BATCHPLOT_SPOOL", m_sSpool)
     End Sub
 

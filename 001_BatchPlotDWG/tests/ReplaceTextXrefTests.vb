@@ -12,7 +12,7 @@ Public Class ReplaceTextXrefTests
     Inherits AcadTestSession
 
     Public Sub New()
-        MyBase.New(DefaultForm1())
+        MyBase.New(AddressOf DefaultForm1)
     End Sub
 
     Private Shared Function DefaultForm1() As Form1
