@@ -79,8 +79,6 @@ Public Class clsIonicZip
     Public Function SaveZip(ByVal sDestinationZipFile As String) As String
         Try
             m_oZip.Save(sDestinationZipFile)
-            ' The next archive starts empty.
-            m_oZip = New Ionic.Zip.ZipFile
             Return ""
         Catch ex As Exception
             Return ex.Message
