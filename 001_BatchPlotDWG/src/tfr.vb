@@ -37,9 +37,13 @@ Public Class tfr
     End Sub
 
     Private Sub tfr_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
-        ' Callers never dispose this dialog. Under Mono its finalizer would wait for the list of open
-        ' forms, which Application.Exit holds while Form1_FormClosing waits for the finalizers.
+        ' Callers never dispose this dialog, nor Mono the message boxes it owns. Under Mono their
+        ' finalizers would wait for the list of open forms, which Application.Exit holds while
+        ' Form1_FormClosing waits for the finalizers.
         GC.SuppressFinalize(Me)
+        For Each oBox As Form In Me.OwnedForms
+            GC.SuppressFinalize(oBox)
+        Next
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClose.Click

@@ -76,6 +76,43 @@ Public Class FormTests
         End Try
     End Sub
 
+    ' The main window's Register button with an empty key: Register, OK in the box, Continue.
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Shared Sub RegisterWithAnEmptyKey()
+        Using oForm As New Form1, oUser As New Timer With {.Interval = 200}
+            AddHandler oUser.Tick, Sub()
+                                       Dim oDialog As tfr = Application.OpenForms.OfType(Of tfr).FirstOrDefault()
+                                       If oDialog Is Nothing Then Exit Sub
+                                       oUser.Stop()
+                                       C(Of Button)(oDialog, "btnRegister").PerformClick()
+                                       C(Of Button)(oDialog, "btnClose").PerformClick()
+                                   End Sub
+            oUser.Start()
+            GetType(Form1).GetMethod("btnr_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oForm, {Nothing, EventArgs.Empty})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Register_LeavesNoBoxOfTheTrialDialogForTheFinalizer_ThatExitWouldWaitOn()
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Using oCloser As Timer = Closer("OK")
+            RegisterWithAnEmptyKey()
+            Assert.Equal({"OK"}, oCloser.Tag)
+        End Using
+        ' Application.Exit holds Mono's list of open forms while Form1_FormClosing waits for the
+        ' finalizers; a form's finalizer waits for that list.
+        Dim oForms As Object = GetType(Application).GetField("forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim oFinalizers As New Threading.Thread(Sub()
+                                                    GC.Collect()
+                                                    GC.WaitForPendingFinalizers()
+                                                End Sub)
+        SyncLock oForms
+            oFinalizers.Start()
+            Assert.True(oFinalizers.Join(5000))
+        End SyncLock
+    End Sub
+
     <Fact>
     Public Sub Settings_SavedOnClose_AreTheOnesTheNextMainWindowOpensWith()
         ' Each changed from what the window opens with (what an earlier run kept).
