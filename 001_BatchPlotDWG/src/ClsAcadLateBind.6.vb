@@ -164,6 +164,8 @@ Partial Public Class ClsAcadLateBind
             ' Group code 67 with 0 limits the set to model space, and group code 0 with INSERT
             ' limits it to block inserts.
             oSSet = CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 0, 0, "INSERT")
+            ' No set could be built: no model-space match, paper space is still searched.
+            If oSSet Is Nothing Then GoTo SearchAttributes
             For Each oEnt In oSSet
                 ' This is checked before each block, so a stop request returns the matches found
                 ' so far.
@@ -200,7 +202,8 @@ Partial Public Class ClsAcadLateBind
                             If attDr.Length = 1 Then
                                 iTextMatches += 1
                                 bSearchMatch = True
-                                dtReplaceDataResults.Rows.Add(sFileName, oAttConsThisEnt(j).TagString, oAttConsThisEnt(j).TextString)
+                                dtReplaceDataResults.Rows.Add(sFileName, oAttConsThisEnt(j).TagString, oAttConsThisEnt(j).TextString,
+                                                              CBool(IIf(oAttConsThisEnt(j).TextString = attDr(0).Item("SearchValue"), True, False)))
                                 attDr(0).Delete()
                                 dtAttributeValueAndTag.EndInit()
                             End If
@@ -218,6 +221,7 @@ SearchAttributes:
             ' This reuses the name "oSset", so the model-space set built above is deleted and
             ' replaced here.
             oSSet = CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 1, 0, "INSERT")
+            If oSSet Is Nothing Then Return bSearchMatch
             For Each oEnt In oSSet
                 If s_btnExit_Text = "Exit" Then Return bSearchMatch
 
@@ -230,7 +234,8 @@ SearchAttributes:
                             If attDr.Length = 1 Then
                                 iTextMatches += 1
                                 bSearchMatch = True
-                                dtReplaceDataResults.Rows.Add(sFileName, oAttThisEnt(j).TagString, oAttThisEnt(j).TextString)
+                                dtReplaceDataResults.Rows.Add(sFileName, oAttThisEnt(j).TagString, oAttThisEnt(j).TextString,
+                                                              CBool(IIf(oAttThisEnt(j).TextString = attDr(0).Item("SearchValue"), True, False)))
                                 attDr(0).Delete()
                                 dtAttributeValueAndTag.EndInit()
                             End If
@@ -242,7 +247,8 @@ SearchAttributes:
                             If attDr.Length = 1 Then
                                 iTextMatches += 1
                                 bSearchMatch = True
-                                dtReplaceDataResults.Rows.Add(sFileName, oAttConsThisEnt(j).TagString, oAttConsThisEnt(j).TextString)
+                                dtReplaceDataResults.Rows.Add(sFileName, oAttConsThisEnt(j).TagString, oAttConsThisEnt(j).TextString,
+                                                              CBool(IIf(oAttConsThisEnt(j).TextString = attDr(0).Item("SearchValue"), True, False)))
                                 attDr(0).Delete()
                                 dtAttributeValueAndTag.EndInit()
                             End If

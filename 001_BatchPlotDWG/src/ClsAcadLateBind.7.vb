@@ -15,8 +15,11 @@ Partial Public Class ClsAcadLateBind
                                             ByRef s_btnExit_Text As String, ByRef sResultMessage As String,
                                             Optional retryCount As Integer = 5, Optional msWaitBeforeEachRetry As Integer = 300) As Boolean
         ListAttributesByBlockName = False
+        Dim bFailed As Boolean = False
         If bModelSpaceAttributes Then
             For i As Integer = 0 To retryCount - 1
+                ' Rows added by a failed attempt are removed before the next one.
+                Dim iRowsBefore As Integer = dtBlockAttributeValuesAndTags.Rows.Count
                 Try
                     ' Define a selection filter for Block Reference (INSERT) entities, in ModelSpace
                     For Each oBlockReference In CreateSSet(False, "oSset", 5, Nothing, {67, 0, 2, sBlockReferenceNames})
@@ -48,7 +51,8 @@ Partial Public Class ClsAcadLateBind
                     sResultMessage = ex.ToString
                     ' On the last attempt the loop ends without waiting, so a persistent failure
                     ' costs retryCount - 1 waits. With the defaults that is 4 × 300 ms.
-                    If i = retryCount - 1 Then Exit For
+                    If i = retryCount - 1 Then bFailed = True : Exit For
+                    While dtBlockAttributeValuesAndTags.Rows.Count > iRowsBefore : dtBlockAttributeValuesAndTags.Rows.RemoveAt(iRowsBefore) : End While
                     Threading.Thread.Sleep(msWaitBeforeEachRetry)
                     Continue For
                 End Try
@@ -59,6 +63,7 @@ Partial Public Class ClsAcadLateBind
         End If
         If bPaperSpaceAttributes Then
             For i As Integer = 0 To retryCount - 1
+                Dim iRowsBefore As Integer = dtBlockAttributeValuesAndTags.Rows.Count
                 Try
                     ' Define a selection filter for Block Reference (INSERT) entities, in PaperSpace
                     For Each oBlockReference In CreateSSet(False, "oSset", 5, Nothing, {67, 1, 2, sBlockReferenceNames})
@@ -81,13 +86,16 @@ Partial Public Class ClsAcadLateBind
                     Next
                 Catch ex As Exception
                     sResultMessage = ex.ToString
-                    If i = retryCount - 1 Then Exit For
+                    If i = retryCount - 1 Then bFailed = True : Exit For
+                    While dtBlockAttributeValuesAndTags.Rows.Count > iRowsBefore : dtBlockAttributeValuesAndTags.Rows.RemoveAt(iRowsBefore) : End While
                     Threading.Thread.Sleep(msWaitBeforeEachRetry)
                     Continue For
                 End Try
                 Exit For
             Next
         End If
+        ' True when each requested space was read without a failure left.
+        ListAttributesByBlockName = Not bFailed
     End Function
     ''' <summary>
     ''' Writes table values back into matching attributes. Model space and paper space share one
@@ -227,6 +235,7 @@ Partial Public Class ClsAcadLateBind
                 Continue For
             End Try
             ' A pass through both spaces without an exception ends the retries.
+            bDone = True
             Exit For
         Next
         Return bDone

@@ -167,6 +167,79 @@ Public Class DrawingActionsTests
         Assert.Equal("MAKER=ACME", Results.Rows(iDoor2 + 2)("Constant attribute tag") & "=" & Results.Rows(iDoor2 + 2)("Constant attribute text"))
     End Sub
 
+    ' The attribute table the list fills and the update reads back.
+    Private Shared Function AttributeTable() As DataTable
+        Dim dt As New DataTable
+        For Each sColumn As String In {"Path and File Name", "Status", "Date", "Space", "Block Name", "Attribute Tag", "Attribute Text", "New Attribute Text"}
+            dt.Columns.Add(sColumn)
+        Next
+        Return dt
+    End Function
+
+    <Fact>
+    Public Sub AttributesByBlockName_ListedThenUpdated_EachReportsItsSuccess()
+        Dim sA As String = Plan("a.dwg"), sExit As String = "Cancel", sMessage As String = "", iMatches, iFound, iNotFound As Integer
+        Start(sA)
+        Assert.True(Batch.SetOrAddActiveDoc())
+        Dim dt As DataTable = AttributeTable()
+
+        Assert.True(Batch.ListAttributesByBlockName(sA, "DOOR", iMatches, dt, True, True, sExit, sMessage))
+        Assert.Equal({"M DOOR NUMBER=D1", "M DOOR MAKER=ACME", "M DOOR NUMBER=D2", "M DOOR MAKER=ACME"},
+                     dt.Rows.Cast(Of DataRow).Select(Function(r) r("Space") & " " & r("Block Name") & " " & r("Attribute Tag") & "=" & r("Attribute Text")))
+
+        dt.Rows(0)("New Attribute Text") = "D9"
+        Assert.True(Batch.UpdateAttributesByBlockNameAndTag(sA, "DOOR", iFound, iNotFound, dt, True, True, sExit, sMessage))
+        Assert.Equal({2, 2}, {iFound, iNotFound})
+        Assert.Equal({"D9", "D9"}, Items(App.ActiveDocument.ModelSpace).Where(Function(o) o.ObjectName = "AcDbBlockReference" AndAlso o.HasAttributes).Select(Function(o) CStr(o.GetAttributes()(0).TextString)))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateAttributesByBlockNameAndTagOLD_WritesTheConstantAttributes_InEachSpace()
+        Dim sBlocks As String = Block("DOOR", Rect(10, 20) & AttDef("NUMBER", "D?") & AttDef("MAKER", "ACME", True))
+        Dim sA As String = Drawing("a.dwg", Insert("DOOR", 100, 0, asAttributes:={"NUMBER", "D1"}), Insert("DOOR", 10, 10, asAttributes:={"NUMBER", "D3"}), "", sBlocks)
+        Dim sExit As String = "Cancel", iFound, iNotFound As Integer
+        Start(sA)
+        Assert.True(Batch.SetOrAddActiveDoc())
+        Dim dt As DataTable = AttributeTable()
+        dt.Rows.Add(sA, "Pending.", Now, "M", "DOOR", "MAKER", "ACME", "BOLT")
+
+        ' Model space: the door's attribute has no row, its constant one is written.
+        Batch.UpdateAttributesByBlockNameAndTagOLD(sA, "DOOR", iFound, iNotFound, dt, True, False, sExit)
+        Assert.Equal({1, 1}, {iFound, iNotFound})
+        Assert.Equal("Value changed.", dt.Rows(0)("Status"))
+        Dim oDoor As Object = Items(App.ActiveDocument.ModelSpace).First(Function(o) o.ObjectName = "AcDbBlockReference")
+        Assert.Equal("MAKER=BOLT", oDoor.GetConstantAttributes()(0).TagString & "=" & oDoor.GetConstantAttributes()(0).TextString)
+
+        ' Paper space alike.
+        iFound = 0 : iNotFound = 0
+        Batch.UpdateAttributesByBlockNameAndTagOLD(sA, "DOOR", iFound, iNotFound, dt, False, True, sExit)
+        Assert.Equal({1, 1}, {iFound, iNotFound})
+    End Sub
+
+    <Fact>
+    Public Sub SearchAttributeByTag_MarksEachMatchInPaperSpace_AndFindsNoneWithoutADrawing()
+        Dim sBlocks As String = Block("DOOR", Rect(10, 20) & AttDef("NUMBER", "D?") & AttDef("MAKER", "ACME", True))
+        Dim sA As String = Drawing("a.dwg", "", Insert("DOOR", 10, 10, asAttributes:={"NUMBER", "D3"}), "", sBlocks)
+        Dim sExit As String = "Cancel", iMatches As Integer
+        Dim dtTags As New DataTable, dtResults As New DataTable
+        dtTags.Columns.Add("Tag") : dtTags.Columns.Add("SearchValue")
+        For Each sColumn As String In {"Path and File Name", "Tag", "Text"}
+            dtResults.Columns.Add(sColumn)
+        Next
+        dtResults.Columns.Add("Equal", GetType(Boolean))
+
+        ' No drawing is active yet: no selection set can be built, so nothing matches.
+        dtTags.Rows.Add("NUMBER", "D3")
+        Assert.False(Batch.SearchAttributeByTag(sA, iMatches, dtTags, True, True, dtResults, sExit))
+        Assert.Equal(0, dtResults.Rows.Count)
+
+        Start(sA)
+        Assert.True(Batch.SetOrAddActiveDoc())
+        dtTags.Rows.Add("MAKER", "ACME")
+        Assert.True(Batch.SearchAttributeByTag(sA, iMatches, dtTags, True, True, dtResults, sExit))
+        Assert.Equal({"NUMBER=D3 True", "MAKER=ACME True"}, dtResults.Rows.Cast(Of DataRow).Select(Function(r) r("Tag") & "=" & r("Text") & " " & r("Equal").ToString))
+    End Sub
+
     <Fact>
     Public Sub ListXData_ListsTheExtendedDataOfEveryApplication_OrOfTheOneNamed()
         Start(Plan("a.dwg"))

@@ -369,6 +369,10 @@ Public Class AcadEntity
         End Set
     End Property
 
+    ' Redraws the entity in AutoCAD; here its changes are in the drawing already.
+    Public Sub Update()
+    End Sub
+
     Public ReadOnly Property TagString As String
         Get
             Return Item.GetS(2).Trim()
