@@ -386,8 +386,10 @@ Partial Public Class ClsAcadLateBind
 
             For Each k In oDocs
                 Try
-                    ' One close of the active document per collected name. CloseActiveDocument
-                    ' reports failures through its return value, which is ignored here.
+                    ' The document of the collected name is made active, then closed (and saved
+                    ' under its own name). CloseActiveDocument reports failures through its return
+                    ' value, which is ignored here.
+                    SetMyDocumentAndActiveLayout = k
                     CloseActiveDocument(bSaveDocument, k, acInsertUnitsYards, 300)
                 Catch ex As Exception
                     Try

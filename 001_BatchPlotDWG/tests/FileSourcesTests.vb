@@ -153,6 +153,19 @@ Public Class FileSourcesTests
     End Sub
 
     <Fact>
+    Public Sub AllOpenDrawings_ClosedWithSaving_EachIsSavedUnderItsOwnName()
+        Dim sA As String = Drawing("a.dwg", Text("TEXT OF A", 0, 0)), sB As String = Drawing("b.dwg", Text("TEXT OF B", 0, 0))
+        Start(sA, sB)
+        App.Documents.Item(1).Activate()
+
+        Batch.CloseAllDocuments(True)
+
+        Assert.Equal(0, App.Documents.Count)
+        Assert.Equal({True, False}, {File.ReadAllText(sA).Contains("TEXT OF A"), File.ReadAllText(sA).Contains("TEXT OF B")})
+        Assert.Equal({True, False}, {File.ReadAllText(sB).Contains("TEXT OF B"), File.ReadAllText(sB).Contains("TEXT OF A")})
+    End Sub
+
+    <Fact>
     Public Sub ActiveDrawing_IsTheActiveDocumentOfTheSession()
         Dim sA As String = Drawing("a.dwg", ""), sB As String = Drawing("b.dwg", "")
         Start(sA, sB)
