@@ -245,7 +245,7 @@ Partial Public Class ClsAcadLateBind
                 Threading.Thread.Sleep(msWaitBeforeEachRetry)
             End Try
         Next
-        GetActiveLayoutName = False
+        GetActiveLayoutName = ""
     End Function
 
     Public Function GetObjectLayoutName() As String

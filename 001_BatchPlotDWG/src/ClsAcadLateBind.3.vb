@@ -187,22 +187,26 @@ Partial Public Class ClsAcadLateBind
                     clsUtil.ResponsiveSleep(1000)
                 End Try
             Next iRetries
-            ' Returns 0 after 10 failed reads, about 10 seconds in all.
-            Return 0
+            ' Returns -1 after 10 failed reads, about 10 seconds in all, so a failure is not taken
+            ' for paper space (0).
+            Return -1
         End Get
     End Property
 
     Public Function SetActiveSpace(Value As Integer) As String
+        Dim sOut As String = ""
         For iRetries As Integer = 1 To acInsertUnitsYards
             Try
                 oActiveDoc.ActiveSpace = Value
                 Return ""
             Catch ex As Exception
+                ' Only the last failure's text is returned. Success returns "".
+                sOut = ex.ToString
                 ' Sleeps only between attempts, so the last failure returns without waiting.
                 If iRetries < acInsertUnitsYards Then clsUtil.ResponsiveSleep(1000)
             End Try
         Next iRetries
-        Return ""
+        Return sOut
     End Function
 
     Public Sub AddNewDwg()

@@ -122,7 +122,7 @@ Partial Public Class ClsAcadLateBind
 HandleError:
 
         If Err.Number <> -2145386308 Then
-            oBlockRef.FormatErrorText("clsAcad", "GetBlocksBoundingBox")
+            clsError.FormatErrorText(Err.GetException(), "clsAcad, GetBlocksBoundingBox")
         End If
 
     End Function
