@@ -90,6 +90,7 @@ Partial Public Class ClsAcadLateBind
                     If m_oActiveDoc Is Nothing Then
                         Return ""
                     End If
+                    Return clsUtil.Path_FixTrailingSeparator(m_oActiveDoc.Path, "") & m_oActiveDoc.Name
                 Catch ex As Exception
                     If ii = retryCount - 1 Then
                         Exit For
