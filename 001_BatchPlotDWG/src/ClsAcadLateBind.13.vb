@@ -63,10 +63,6 @@ Partial Public Class ClsAcadLateBind
         oNewBlockReference.YScaleFactor = oOldBlockReference.YScaleFactor
         oNewBlockReference.ZScaleFactor = oOldBlockReference.ZScaleFactor
 
-        If LayerLocked Then
-            ThisDrawing.Layers(oOldBlockReference.Layer).Lock = True
-        End If
-
         If chkReplaceBlocks_PreserveDynamicPropValues.Checked Then
             Try
                 sgBlockDefinition_DynPropertiesCol = oOldBlockReference.GetDynamicBlockProperties()
@@ -83,6 +79,10 @@ Partial Public Class ClsAcadLateBind
                 Next
             Catch ex As Exception
             End Try
+        End If
+
+        If LayerLocked Then
+            ThisDrawing.Layers(oOldBlockReference.Layer).Lock = True
         End If
 
     End Sub
