@@ -55,6 +55,7 @@ Partial Public Class ClsAcadLateBind
 
                 blnSkip = False
                 blnBlockHasBeenDeleted = False
+                ret = 0
                 ' The counters sum to the blocks already handled, so the first block shows as 0.
                 RaiseEvent clsAcadLateBind_ClassMessage("Processing block " &
                                                         CStr(i + j + k + l + m) &
@@ -102,6 +103,8 @@ Partial Public Class ClsAcadLateBind
                                     blnSkip = True
                                 Else 'vbCancel: do nothing
                                 End If
+                                ' A block still without a name cannot be inserted, so it is skipped.
+                                If acadBlock.Name = "" Then blnSkip = True
                             End If
                             'verify block is not empty
                             If acadBlock.Count = 0 AndAlso ret <> vbCancel Then
@@ -114,6 +117,7 @@ Partial Public Class ClsAcadLateBind
                                         ' Delete throws while the definition is still referenced;
                                         ' the block is then skipped.
                                         acadBlock.Delete()
+                                        blnSkip = True
                                     Catch ex As Exception
                                         MsgBox("This block is referenced. Unable to delete it.")
                                         blnSkip = True
@@ -310,7 +314,7 @@ Partial Public Class ClsAcadLateBind
                                 Catch ex As Exception
                                 End Try
                             Else
-                                ' m counts every block skipped by a No answer or a failed delete,
+                                ' m counts every block skipped by a No answer or a delete (done or failed),
                                 ' nameless ones included.
                                 m += 1
                             End If

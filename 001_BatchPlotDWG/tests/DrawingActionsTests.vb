@@ -281,6 +281,45 @@ Public Class DrawingActionsTests
     End Sub
 
     <Fact>
+    Public Sub InsertAllBlocks_DeletesAnEmptyDefinitionOnYes_AndInsertsTheRest()
+        Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK", "") & Block("WINDOW", Rect(30, 5)))
+        Start(sFile)
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
+        Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", False)
+        Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
+
+        Dim dtFiles As DataTable
+        Using oYes As Timer = Closer("Yes")
+            dtFiles = Run("Active Drawing", "Insert All Blocks")
+            Assert.Equal({"Yes"}, oYes.Tag)
+        End Using
+
+        Assert.Equal("Total blocks inserted: 1, xRefs skipped: 0, Blocks in xRefs skipped: 0, Anonymous blocks skipped: 0, Empty blocks skipped: 1", dtFiles.Rows(0)("Status"))
+        Dim oDoc = Saved(sFile)
+        Assert.Throws(Of ArgumentException)(Function() oDoc.Blocks.Item("BLANK"))
+        Assert.Equal({"WINDOW"}, Items(oDoc.ModelSpace).Select(Function(o) CStr(o.Name)))
+    End Sub
+
+    <Fact>
+    Public Sub InsertAllBlocks_AsksAboutEachEmptyDefinition_AfterACancel()
+        Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK1", "") & Block("BLANK2", ""))
+        Start(sFile)
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
+        Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", False)
+        Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
+
+        Using oCancel As Timer = Closer("Cancel")
+            Run("Active Drawing", "Insert All Blocks")
+            ' The second empty definition is asked about too, not passed over for the first's answer.
+            Assert.Equal({"Cancel", "Cancel"}, oCancel.Tag)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ImportPageSetup_CopiesTheChosenPageSetupsOfTheActiveDrawing_IntoTheOthers()
         Dim sSource As String = WithPageSetups(Plan("setups.dwg"), "A3 PDF", "A4 Laser")
         Dim sA As String = Plan("a.dwg")
