@@ -210,7 +210,8 @@ Partial Public Class ClsAcadLateBind
         Vertices(5) = CType(Point2(1), Double)
         Vertices(6) = CType(Point1(0), Double)
         Vertices(7) = CType(Point2(1), Double)
-        Dim oRetangle As Object = ThisDrawing.ModelSpace.AddLightWeightPolyline(Vertices)
+        ' The outline goes to the space Arrange_Blocks_Alphabetical_Order takes the blocks from.
+        Dim oRetangle As Object = If(ThisDrawing.ActiveSpace = 1 Or ThisDrawing.MSpace = True, ThisDrawing.ModelSpace, ThisDrawing.PaperSpace).AddLightWeightPolyline(Vertices)
         oRetangle.Closed = True
         Return oRetangle
     End Function

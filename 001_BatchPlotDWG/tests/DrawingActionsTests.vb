@@ -259,6 +259,22 @@ Public Class DrawingActionsTests
     End Sub
 
     <Fact>
+    Public Sub ArrangeBlocks_OnALayout_DrawsTheOutlinesOnThatLayout()
+        Dim sBlocks As String = Block("TALL", Rect(5, 20)) & Block("SHORT", Rect(15, 2))
+        Dim sFile As String = Drawing("arr.dwg", "", Insert("TALL", 100, 100) & Insert("SHORT", -50, 40), "", sBlocks)
+        Start(sFile)
+        ' The user has the layout's tab open.
+        App.ActiveDocument.ActiveSpace = 0
+
+        Dim dtFiles As DataTable = Run("Active Drawing", "Arrange Blocks")
+
+        Assert.Equal("2 blocks found.", dtFiles.Rows(0)("Status"))
+        Dim oDoc = Saved(sFile)
+        Assert.Empty(Items(oDoc.ModelSpace))
+        Assert.Equal({"0,0 15,2", "0,4 5,24"}, Items(oDoc.Layouts.Item("Layout1").Block).Skip(2).Select(Function(o) Box(o)))
+    End Sub
+
+    <Fact>
     Public Sub InsertAllBlocks_InsertsEachNamedDefinitionWithItsName_AndCountsThem()
         Dim sA As String = Plan("a.dwg")
         Start(sA)
