@@ -332,6 +332,22 @@ Public Class DrawingActionsTests
     End Sub
 
     <Fact>
+    Public Sub ArrangeBlocks_OnALayout_DrawsTheOutlinesOnThatLayout()
+        Dim sBlocks As String = Block("TALL", Rect(5, 20)) & Block("SHORT", Rect(15, 2))
+        Dim sFile As String = Drawing("arr.dwg", "", Insert("TALL", 100, 100) & Insert("SHORT", -50, 40), "", sBlocks)
+        Start(sFile)
+        ' The user has the layout's tab open.
+        App.ActiveDocument.ActiveSpace = 0
+
+        Dim dtFiles As DataTable = Run("Active Drawing", "Arrange Blocks")
+
+        Assert.Equal("2 blocks found.", dtFiles.Rows(0)("Status"))
+        Dim oDoc = Saved(sFile)
+        Assert.Empty(Items(oDoc.ModelSpace))
+        Assert.Equal({"0,0 15,2", "0,4 5,24"}, Items(oDoc.Layouts.Item("Layout1").Block).Skip(2).Select(Function(o) Box(o)))
+    End Sub
+
+    <Fact>
     Public Sub InsertAllBlocks_InsertsEachNamedDefinitionWithItsName_AndCountsThem()
         Dim sA As String = Plan("a.dwg")
         Start(sA)
@@ -351,6 +367,45 @@ Public Class DrawingActionsTests
         ' A column down from the origin, each block 5 below the one before.
         Dim asBoxes() As String = aoAdded.Where(Function(o) o.ObjectName <> "AcDbText").Select(Function(o) Box(o)).ToArray()
         Assert.Equal({"0,-28 10,-5", "0,-38 30,-33", "0,-83 40,-43", "0,-89 1,-88"}, asBoxes)
+    End Sub
+
+    <Fact>
+    Public Sub InsertAllBlocks_DeletesAnEmptyDefinitionOnYes_AndInsertsTheRest()
+        Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK", "") & Block("WINDOW", Rect(30, 5)))
+        Start(sFile)
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
+        Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", False)
+        Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
+
+        Dim dtFiles As DataTable
+        Using oYes As Timer = Closer("Yes")
+            dtFiles = Run("Active Drawing", "Insert All Blocks")
+            Assert.Equal({"Yes"}, oYes.Tag)
+        End Using
+
+        Assert.Equal("Total blocks inserted: 1, xRefs skipped: 0, Blocks in xRefs skipped: 0, Anonymous blocks skipped: 0, Empty blocks skipped: 1", dtFiles.Rows(0)("Status"))
+        Dim oDoc = Saved(sFile)
+        Assert.Throws(Of ArgumentException)(Function() oDoc.Blocks.Item("BLANK"))
+        Assert.Equal({"WINDOW"}, Items(oDoc.ModelSpace).Select(Function(o) CStr(o.Name)))
+    End Sub
+
+    <Fact>
+    Public Sub InsertAllBlocks_AsksAboutEachEmptyDefinition_AfterACancel()
+        Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK1", "") & Block("BLANK2", ""))
+        Start(sFile)
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
+        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
+        Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", False)
+        Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
+
+        Using oCancel As Timer = Closer("Cancel")
+            Run("Active Drawing", "Insert All Blocks")
+            ' The second empty definition is asked about too, not passed over for the first's answer.
+            Assert.Equal({"Cancel", "Cancel"}, oCancel.Tag)
+        End Using
     End Sub
 
     <Fact>
