@@ -114,68 +114,68 @@ Partial Public Class ClsAcadLateBind
 
         If bModelSpaceAttributes Then
             Dim oSset As Object = CreateSSet(False, "oSset", 5, iCount, 67, 0, 2, sBlockReferenceNames) '67 - space (0 model), 2 - block name, sBlockReferenceNames - the name of the block
-            If Not oSset Is Nothing Then
-                For Each oEnt In oSset
+            ' No set could be built: there is nothing to update in model space.
+            If oSset Is Nothing Then oSset = New Object() {}
+            For Each oEnt In oSset
 
-                    If s_btnExit_Text = "Exit" Then Return bExitStatus
+                If s_btnExit_Text = "Exit" Then Return bExitStatus
 
-                    If oEnt.ObjectName = "AcDbBlockReference" Then
+                If oEnt.ObjectName = "AcDbBlockReference" Then
 
-                        If oEnt.HasAttributes Then
+                    If oEnt.HasAttributes Then
 
-                            Dim oAttributes As Object = oEnt.GetAttributes() 'tag number, name, title, number
-                            For i = LBound(oAttributes) To UBound(oAttributes)
+                        Dim oAttributes As Object = oEnt.GetAttributes() 'tag number, name, title, number
+                        For i = LBound(oAttributes) To UBound(oAttributes)
 
-                                ' Single quotes are doubled because Select expressions use them to
-                                ' delimit strings. For example, a block named O'NEIL becomes
-                                ' 'O''NEIL'.
-                                foundRows = dtBlockAttributeValuesAndTags.Select(" [Block Name] = " & "'" + oEnt.EffectiveName.ToString.Replace("'", "''") + "'" & " AND [Attribute Tag] = " & "'" + CStr(oAttributes(i).TagString).Replace("'", "''") + "'" & " AND [New Attribute Text] <> '' ")
+                            ' Single quotes are doubled because Select expressions use them to
+                            ' delimit strings. For example, a block named O'NEIL becomes
+                            ' 'O''NEIL'.
+                            foundRows = dtBlockAttributeValuesAndTags.Select(" [Block Name] = " & "'" + oEnt.EffectiveName.ToString.Replace("'", "''") + "'" & " AND [Attribute Tag] = " & "'" + CStr(oAttributes(i).TagString).Replace("'", "''") + "'" & " AND [New Attribute Text] <> '' ")
 
-                                If foundRows.Length = 0 Then
-                                    ' The counters are ByRef and are only ever incremented, so the
-                                    ' caller can total them across drawings.
-                                    iAttributeTagNotFound = iAttributeTagNotFound + 1
-                                ElseIf foundRows.Length = 1 Then
-                                    iAttributeTagFound = iAttributeTagFound + 1
-                                    oAttributes(i).TextString = foundRows(0).Item("New Attribute Text") 'tag id, updates the attribute with the new value
-                                    ' Without Update the changed text is not redrawn in the drawing.
-                                    oAttributes(i).Update()
-                                    foundRows(0).Item("Path and File Name") = sPathAndFileName
-                                    foundRows(0).Item("Status") = "Value changed."
+                            If foundRows.Length = 0 Then
+                                ' The counters are ByRef and are only ever incremented, so the
+                                ' caller can total them across drawings.
+                                iAttributeTagNotFound = iAttributeTagNotFound + 1
+                            ElseIf foundRows.Length = 1 Then
+                                iAttributeTagFound = iAttributeTagFound + 1
+                                oAttributes(i).TextString = foundRows(0).Item("New Attribute Text") 'tag id, updates the attribute with the new value
+                                ' Without Update the changed text is not redrawn in the drawing.
+                                oAttributes(i).Update()
+                                foundRows(0).Item("Path and File Name") = sPathAndFileName
+                                foundRows(0).Item("Status") = "Value changed."
 
-                                Else
-                                    ' Two rows with the same block name and tag that both hold new
-                                    ' text stop the run here. This can happen when two drawings' rows
-                                    ' share one table. Attributes already changed in this drawing keep
-                                    ' their new text.
-                                    Throw New Exception("Error: there should be a maximum of one attribute for: " & sPathAndFileName & ", " & oEnt.EffectiveName.ToString & ", " + oAttributes(i).TagString)
-                                End If
+                            Else
+                                ' Two rows with the same block name and tag that both hold new
+                                ' text stop the run here. This can happen when two drawings' rows
+                                ' share one table. Attributes already changed in this drawing keep
+                                ' their new text.
+                                Throw New Exception("Error: there should be a maximum of one attribute for: " & sPathAndFileName & ", " & oEnt.EffectiveName.ToString & ", " + oAttributes(i).TagString)
+                            End If
 
-                            Next i
+                        Next i
 
-                            Dim oAttributesConstant As Object = oEnt.GetConstantAttributes() 'room name, room number
-                            For i = LBound(oAttributesConstant) To UBound(oAttributesConstant)
+                        Dim oAttributesConstant As Object = oEnt.GetConstantAttributes() 'room name, room number
+                        For i = LBound(oAttributesConstant) To UBound(oAttributesConstant)
 
-                                foundRows = dtBlockAttributeValuesAndTags.Select(" [Block Name] = " & "'" + oEnt.EffectiveName.ToString.Replace("'", "''") + "'" & " AND [Attribute Tag] = " & "'" + CStr(oAttributesConstant(i).TagString).Replace("'", "''") + "'" & " AND [New Attribute Text] <> '' ")
+                            foundRows = dtBlockAttributeValuesAndTags.Select(" [Block Name] = " & "'" + oEnt.EffectiveName.ToString.Replace("'", "''") + "'" & " AND [Attribute Tag] = " & "'" + CStr(oAttributesConstant(i).TagString).Replace("'", "''") + "'" & " AND [New Attribute Text] <> '' ")
 
-                                If foundRows.Length = 0 Then
-                                    iAttributeTagNotFound = iAttributeTagNotFound + 1
-                                ElseIf foundRows.Length = 1 Then
-                                    iAttributeTagFound = iAttributeTagFound + 1
-                                    oAttributesConstant(i).TextString = foundRows(0).Item("New Attribute Text") 'tag id, updates the attribute with the new value
-                                    oAttributesConstant(i).Update()
+                            If foundRows.Length = 0 Then
+                                iAttributeTagNotFound = iAttributeTagNotFound + 1
+                            ElseIf foundRows.Length = 1 Then
+                                iAttributeTagFound = iAttributeTagFound + 1
+                                oAttributesConstant(i).TextString = foundRows(0).Item("New Attribute Text") 'tag id, updates the attribute with the new value
+                                oAttributesConstant(i).Update()
 
-                                    foundRows(0).Item("Status") = "Value changed."
-                                Else
-                                    Throw New Exception("Error: there should be a maximum of one attribute for: " & sPathAndFileName & ", " & oEnt.EffectiveName.ToString & ", " + oAttributesConstant(i).TagString)
-                                End If
+                                foundRows(0).Item("Status") = "Value changed."
+                            Else
+                                Throw New Exception("Error: there should be a maximum of one attribute for: " & sPathAndFileName & ", " & oEnt.EffectiveName.ToString & ", " + oAttributesConstant(i).TagString)
+                            End If
 
-                            Next i
+                        Next i
 
-                        End If
                     End If
-                Next
-            End If
+                End If
+            Next
         End If
         If bPaperSpaceAttributes Then
 
