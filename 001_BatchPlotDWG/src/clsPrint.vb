@@ -115,17 +115,18 @@ Public Class clsPrint
         Dim fs = New FileStream(szFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         ' The length is later converted to Int32, so files must be under 2 GB.
         Dim constBytes = New BinaryReader(fs).ReadBytes(fs.Length)
+        fs.Close()
 
         ' Open the file.
         Dim pUnmanagedBytes As IntPtr
         Dim bSuccess As Boolean
 
-        pUnmanagedBytes = Marshal.AllocCoTaskMem(fs.Length)
-        Marshal.Copy(constBytes, 0, pUnmanagedBytes, fs.Length)
+        pUnmanagedBytes = Marshal.AllocCoTaskMem(constBytes.Length)
+        Marshal.Copy(constBytes, 0, pUnmanagedBytes, constBytes.Length)
 
         ' Send the file to the printer.
         For i As Int32 = 1 To iCopies
-            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, fs.Length, szFileName)
+            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, constBytes.Length, szFileName)
         Next
 
         Marshal.FreeCoTaskMem(pUnmanagedBytes)
@@ -140,8 +141,6 @@ Public Class clsPrint
         For i As Int32 = 1 To iCopies
             objFSO.Copyfile(szFileName, szPrinterName, True)
         Next
-
-        File.Copy(szFileName, szPrinterName, True)
 
         Return True
     End Function
@@ -269,12 +268,9 @@ Public Class clsPrint
 
     Public Shared Sub Spooling(ByVal sPrinterName As String)
         If File.Exists(m_sSpoolPath & m_sSplicedFileName) Then
-            SendFileToPrinter(sPrinterName, m_sSpoolPath & m_sSplicedFileName, 1)
-            ' Forces finalization of the unreferenced FileStream left open by SendFileToPrinter,
-            ' so its handle on the spliced file is released before File.Delete runs.
-            GC.Collect()
-            GC.WaitForPendingFinalizers()
-            File.Delete(m_sSpoolPath & m_sSplicedFileName)
+            ' The spliced file is deleted only once the printer took it, so a failed send keeps
+            ' the plot data.
+            If SendFileToPrinter(sPrinterName, m_sSpoolPath & m_sSplicedFileName, 1) Then File.Delete(m_sSpoolPath & m_sSplicedFileName)
             Return
         End If
 
@@ -289,6 +285,9 @@ Public Class clsPrint
 
             PrintDocument1.PrinterSettings.PrinterName = sPrinterName
             Dim objPrinterSetting = New PageSetupDialog()
+            ' The orientation is set before printing: a change inside PrintPage comes too late for
+            ' the page being printed.
+            PrintDocument1.DefaultPageSettings.Landscape = bLandscape
             For i As Int32 = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
                 ' Matches the PaperKind name, e.g. "A4". The last match wins, and with no match
                 ' the printer's default paper stays.
@@ -319,10 +318,10 @@ Public Class clsPrint
 
         Dim xc As Double = CType(imgWidth / e.MarginBounds.Width, Double)
         Dim yc As Double = CType(imgHeight / e.MarginBounds.Height, Double)
-        ' Both sides are divided by the same factor to keep the aspect ratio. Images within the
-        ' margins are drawn at natural size and never enlarged.
+        ' Both sides are divided by the larger factor, so both fit, keeping the aspect ratio. Images
+        ' within the margins are drawn at natural size and never enlarged.
         If xc > 1 Or yc > 1 Then
-            If xc < yc Then
+            If xc > yc Then
                 imgWidth = CType(imgWidth / xc, Double)
                 imgHeight = CType(imgHeight / xc, Double)
             Else
@@ -331,14 +330,7 @@ Public Class clsPrint
             End If
         End If
 
-
-        ' A square image prints portrait. PrintPage never sets HasMorePages, so each Print call
-        ' produces one page.
-        If CType((image.Width), Integer) > CType(image.Height, Integer) Then
-            e.PageSettings.Landscape = True
-        Else
-            e.PageSettings.Landscape = False
-        End If
+        ' PrintPage never sets HasMorePages, so each Print call produces one page.
         e.Graphics.DrawImage(image, 0, 0, CInt(imgWidth), CInt(imgHeight))
     End Sub
 End Class
