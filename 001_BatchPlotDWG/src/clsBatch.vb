@@ -331,8 +331,9 @@ Public Class clsBatch
     End Function
 
     ''' <summary>
-    ''' Sends a ready .PLT file to the named printer. Returns False when the file does not exist or
-    ''' when any step throws; the exception is only formatted, not rethrown.
+    ''' Sends a ready .PLT file to the named printer. Returns False when the file does not exist,
+    ''' when the printer does not take it, or when any step throws; the exception is only
+    ''' formatted, not rethrown.
     ''' </summary>
     Private Function SendToPloter(ByVal sPrinterName As String, ByRef sFileFullName As String) As Boolean
 
@@ -351,8 +352,7 @@ Public Class clsBatch
                 '
                 ' Send the PLT file to the printer
                 '
-                clsPrint.SendFileToPrinter(oPrintDialog1.PrinterSettings.PrinterName, sFileFullName, CInt(iNumberCopies))
-                Return True
+                Return clsPrint.SendFileToPrinter(oPrintDialog1.PrinterSettings.PrinterName, sFileFullName, CInt(iNumberCopies))
             Else
                 Return False
             End If
@@ -481,20 +481,23 @@ Public Class clsBatch
             SelectOrientation(oForm1)
 
             ' An empty answer means the plotter was set. Any other text is shown as the row status
-            ' and the paper size step is skipped, but the method still goes on to plot.
-            answ = Set_PlotterName(m_sPrinterName, 5, 300)
-            If answ = "" Then
-                ' Paper size failures are caught here, so they only replace the status text and do
-                ' not stop the rest of the settings.
-                Try
-                    PaperSize(5, 300) = m_sPaperName
-                Catch ex As Exception
-                    drFile.Item("Status") = ex.ToString
-                    clsLogToFile.WriteToErrorLog(clsLogToFile.Title.Exception, ex.ToString, "")
-                    LogDataNet.Logger.Info(Me.ToString, "", 0)
-                End Try
-            Else
-                drFile.Item("Status") = answ
+            ' and the paper size step is skipped, but the method still goes on to plot. With
+            ' bUseSizeSavedInDoc the printer and paper size saved in the drawing stay as they are.
+            If bUseSizeSavedInDoc = False Then ' To set page size, you must set printer, and paper size.
+                answ = Set_PlotterName(m_sPrinterName, 5, 300)
+                If answ = "" Then
+                    ' Paper size failures are caught here, so they only replace the status text and do
+                    ' not stop the rest of the settings.
+                    Try
+                        PaperSize(5, 300) = m_sPaperName
+                    Catch ex As Exception
+                        drFile.Item("Status") = ex.ToString
+                        clsLogToFile.WriteToErrorLog(clsLogToFile.Title.Exception, ex.ToString, "")
+                        LogDataNet.Logger.Info(Me.ToString, "", 0)
+                    End Try
+                Else
+                    drFile.Item("Status") = answ
+                End If
             End If
 
             ' A plot style problem is shown as a notification only and does not change the row's
@@ -520,22 +523,18 @@ Public Class clsBatch
             ' exception text into the status, and nothing is plotted for this layout.
             PlotOrigin(CDbl(m_oForm1.txtPlotOffset_X.Text), CDbl(m_oForm1.txtPlotOffset_Y.Text))
 
-            ' Plotting only happens when bUseSizeSavedInDoc is False. Otherwise bRet keeps its
-            ' False default and the row reads "Printing failed.".
-            If bUseSizeSavedInDoc = False Then ' To set page size, you must set printer, and paper size.  
-                If m_oForm1.chkUse_Spooler.Checked = True Then
-                    ' With the spooler, every copy is a separate plot to file followed by a
-                    ' splice. A copy count of 0 runs no pass and leaves bRet False.
-                    For i = 1 To iNumberCopies ' Send once for each copy you want.
-                        bRet = PlotToFileActiveDoc(clsPrint.m_sSpoolPath, m_oForm1.chkExport_Include_layout_name.Checked, m_sPrinterName)
-                        If m_oForm1.chkUse_Spooler.Checked = True Then clsPrint.SpliceFiles(m_sPrinterName)
-                    Next i
-                Else
-                    ' The result of setting the copy count is overwritten by the plot result, so
-                    ' only PlotActiveDoc decides the status.
-                    bRet = Set_NumberOfCopies(iNumberCopies)
-                    bRet = PlotActiveDoc()
-                End If
+            If m_oForm1.chkUse_Spooler.Checked = True Then
+                ' With the spooler, every copy is a separate plot to file followed by a
+                ' splice. A copy count of 0 runs no pass and leaves bRet False.
+                For i = 1 To iNumberCopies ' Send once for each copy you want.
+                    bRet = PlotToFileActiveDoc(clsPrint.m_sSpoolPath, m_oForm1.chkExport_Include_layout_name.Checked, m_sPrinterName)
+                    If m_oForm1.chkUse_Spooler.Checked = True Then clsPrint.SpliceFiles(m_sPrinterName)
+                Next i
+            Else
+                ' The result of setting the copy count is overwritten by the plot result, so
+                ' only PlotActiveDoc decides the status.
+                bRet = Set_NumberOfCopies(iNumberCopies)
+                bRet = PlotActiveDoc()
             End If
 
             If bRet Then
@@ -706,8 +705,11 @@ Public Class clsBatch
                         dtFiles.Rows(i).Item("Status") = "Error Exporting. " & sOverallErrorDescription
                     End If
                 Else
-                    PlotToFileActiveDoc(sDir, m_oForm1.chkExport_Include_layout_name.Checked, m_sPrinterName)
-                    dtFiles.Rows(i).Item("Status") = "Exported OK."
+                    If PlotToFileActiveDoc(sDir, m_oForm1.chkExport_Include_layout_name.Checked, m_sPrinterName) Then
+                        dtFiles.Rows(i).Item("Status") = "Exported OK."
+                    Else
+                        dtFiles.Rows(i).Item("Status") = "Error Exporting."
+                    End If
                 End If
 
                 System.Windows.Forms.Application.DoEvents()

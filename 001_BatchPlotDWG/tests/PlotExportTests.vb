@@ -77,6 +77,22 @@ Public Class PlotExportTests
     End Sub
 
     <Fact>
+    Public Sub PrintWithThePageSizeSavedInTheDrawing_PlotsOnItsOwnPrinterAndMedia()
+        Dim sA As String = Drawing("a.dwg")
+        ' The page size saved in the drawing: its printer and legal paper.
+        File.WriteAllText(sA, File.ReadAllText(sA).Replace(AcadTestSession.Dxf(2, "None", 4, ""), AcadTestSession.Dxf(2, "Office_Laser_Printer", 4, "Legal_(8.50_x_14.00_Inches)")))
+        Start()
+        Settings("Option21", "rad0Degrees")
+        Batch.bUseSizeSavedInDoc = True
+
+        Dim dt As DataTable = Plot("Drag and Drop", "Large Format Plotter.pc3", "ISO A1 (594.00 x 841.00 MM)", {sA})
+
+        Assert.Equal({"Printed OK."}, Statuses(dt))
+        Assert.Equal({"Office_Laser_Printer"}, Values(Spool("Office_Laser_Printer"), "Device"))
+        Assert.Equal({"Legal_(8.50_x_14.00_Inches) (Legal (8.50 x 14.00 Inches))"}, Values(Spool("Office_Laser_Printer"), "Media"))
+    End Sub
+
+    <Fact>
     Public Sub Cancel_ClickedDuringARun_StopsAtTheNextDrawing_TheLaterOnesStayPending()
         Dim sA As String = Drawing("a.dwg"), sB As String = Drawing("b.dwg"), sC As String = Drawing("c.dwg")
         Start()
@@ -108,6 +124,24 @@ Public Class PlotExportTests
         Assert.Empty(Directory.GetFiles(clsPrint.m_sSpoolPath, "*.plt"))
     End Sub
 
+    ' The printer takes nothing (its spool file cannot be written): a .PLT file is marked failed and
+    ' the spliced plots of the drawings stay in the spool folder.
+    <Fact>
+    Public Sub PrintToAPrinterThatTakesNothing_MarksThePltFileFailed_AndKeepsTheSplicedPlots()
+        Dim sA As String = Drawing("a.dwg"), sPlt As String = Path.Combine(Folder, "x.plt")
+        File.WriteAllBytes(sPlt, {27, 69, 10})
+        Directory.CreateDirectory(Path.Combine(m_sSpool, "Office_Laser_Printer.spool"))
+        Start()
+        Settings("Option21", "rad0Degrees", bSpooler:=True)
+
+        Dim dt As DataTable = Plot("Drag and Drop", "Office_Laser_Printer", "Letter (8.50 x 11.00 Inches)", {sPlt, sA})
+
+        Assert.Equal("Printing failed.", Statuses(dt).First())
+        Dim asSpliced() As String = Directory.GetFiles(clsPrint.m_sSpoolPath, "$__TEMP__oo*.plt")
+        Assert.Equal({"PLOT " & sA}, asSpliced.SelectMany(Function(s) File.ReadAllLines(s)).Where(Function(s) s.StartsWith("PLOT ")))
+        Array.ForEach(asSpliced, Sub(s) File.Delete(s))
+    End Sub
+
     <Fact>
     Public Sub PrintAPltFile_SendsItsBytesToThePrinter_OncePerCopy()
         Dim sPlt As String = Path.Combine(Folder, "x.plt")
@@ -136,6 +170,22 @@ Public Class PlotExportTests
         Assert.Contains("PLOT " & sA & vbLf & "Layout: Model" & vbLf & "Device: DWG To PDF.pc3" & vbLf & "Media: ISO_A3_(297.00_x_420.00_MM)", sPlot)
         Assert.Contains("Rotation: 90 degrees" & vbLf & "Plot area: Extents", sPlot)
         Assert.Contains("Offset: 5,7 mm" & vbLf & "Copies: 1", sPlot)
+    End Sub
+
+    ' The plot file cannot be written (a folder of its name is in the way).
+    <Fact>
+    Public Sub ExportByPlottingToFile_APlotThatFails_MarksTheRowAnError()
+        Dim sA As String = Drawing("a.dwg"), sB As String = Drawing("b.dwg")
+        Directory.CreateDirectory(Path.Combine(Folder, "a.pdf"))
+        Start()
+        Settings("Option21", "rad0Degrees")
+        C(Of RadioButton)("radUseInitialFileForExport").Checked = True
+        C(Of CheckBox)("chkExport_Include_layout_name").Checked = False
+
+        Dim dt As DataTable = Plot("Drag and Drop", "DWG To PDF.pc3", "ISO A3 (297.00 x 420.00 MM)", {sA, sB})
+
+        Assert.Equal({"Error Exporting.", "Exported OK."}, Statuses(dt))
+        Assert.True(File.Exists(Path.Combine(Folder, "b.pdf")))
     End Sub
 
     <Fact>
