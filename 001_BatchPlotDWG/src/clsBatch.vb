@@ -323,8 +323,13 @@ Public Class clsBatch
         Next i
 
         ' With the spooler, each plot was written to a spool file and spliced during the loop. The
-        ' spooled output is sent to the printer once, after all files.
-        If m_oForm1.chkUse_Spooler.Checked = True Then clsPrint.Spooling(m_sPrinterName)
+        ' spooled output is sent to the printer once, after all files. When the printer does not
+        ' take it, the drawings spooled (not the .PLT files sent on their own) read failed.
+        If m_oForm1.chkUse_Spooler.Checked = True AndAlso Not clsPrint.Spooling(m_sPrinterName) Then
+            For Each dr As DataRow In dtFiles.Rows
+                If CStr(dr.Item("Status")) = "Printed OK." AndAlso Path.GetExtension(dr.Item("Path and File Name").ToString).ToUpper <> ".PLT" Then dr.Item("Status") = "Printing failed."
+            Next
+        End If
 
         Return True
 
@@ -447,7 +452,11 @@ Public Class clsBatch
 
         Next i
 
-        If m_oForm1.chkUse_Spooler.Checked = True Then clsPrint.Spooling(m_sPrinterName)
+        If m_oForm1.chkUse_Spooler.Checked = True AndAlso Not clsPrint.Spooling(m_sPrinterName) Then
+            For Each dr As DataRow In dtFiles.Rows
+                If CStr(dr.Item("Status")) = "Printed OK." Then dr.Item("Status") = "Printing failed."
+            Next
+        End If
 
         Return True
 

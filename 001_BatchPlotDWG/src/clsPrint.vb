@@ -223,8 +223,8 @@ Public Class clsPrint
         Next
 
         ' The total counts every file in the spool folder, including the spliced file. Above
-        ' 375,000,000 bytes the spliced file is sent and deleted, and its name is kept so the next
-        ' append creates it again.
+        ' 375,000,000 bytes the spliced file is sent and, once the printer took it, deleted; its
+        ' name is kept so the next append creates it again.
         If iFileSize > 375000000 Then
             Spooling(sPrinterName)
             Return
@@ -266,16 +266,21 @@ Public Class clsPrint
         objR.Close()
     End Sub
 
-    Public Shared Sub Spooling(ByVal sPrinterName As String)
+    ''' <summary>
+    ''' False when the printer did not take the spliced file. The spliced file is deleted only once
+    ''' it was taken, so a failed send keeps the plot data. With no spliced file nothing is left to
+    ''' send (a plot sent by CheckFileSize was taken then).
+    ''' </summary>
+    Public Shared Function Spooling(ByVal sPrinterName As String) As Boolean
         If File.Exists(m_sSpoolPath & m_sSplicedFileName) Then
-            ' The spliced file is deleted only once the printer took it, so a failed send keeps
-            ' the plot data.
-            If SendFileToPrinter(sPrinterName, m_sSpoolPath & m_sSplicedFileName, 1) Then File.Delete(m_sSpoolPath & m_sSplicedFileName)
-            Return
+            If Not SendFileToPrinter(sPrinterName, m_sSpoolPath & m_sSplicedFileName, 1) Then Return False
+            File.Delete(m_sSpoolPath & m_sSplicedFileName)
+            Return True
         End If
 
         Logger.Info("Plot file not found. Verify that the selected plotter functions correctly. PrinterName: " & sPrinterName, "", 0)
-    End Sub
+        Return True
+    End Function
 
     Public Shared Function PrintGraphics(ByVal sPathFileNameExt As String, ByVal sPrinterName As String, ByVal sPaperName As String, ByVal bLandscape As Boolean) As Boolean
         ' GraphicPrint reads the path from this shared field, so calls must not overlap.

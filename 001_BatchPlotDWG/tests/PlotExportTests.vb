@@ -124,10 +124,10 @@ Public Class PlotExportTests
         Assert.Empty(Directory.GetFiles(clsPrint.m_sSpoolPath, "*.plt"))
     End Sub
 
-    ' The printer takes nothing (its spool file cannot be written): a .PLT file is marked failed and
-    ' the spliced plots of the drawings stay in the spool folder.
+    ' The printer takes nothing (its spool file cannot be written): the .PLT file and the drawing
+    ' are marked failed, and the spliced plot of the drawing stays in the spool folder.
     <Fact>
-    Public Sub PrintToAPrinterThatTakesNothing_MarksThePltFileFailed_AndKeepsTheSplicedPlots()
+    Public Sub PrintToAPrinterThatTakesNothing_MarksEachRowFailed_AndKeepsTheSplicedPlots()
         Dim sA As String = Drawing("a.dwg"), sPlt As String = Path.Combine(Folder, "x.plt")
         File.WriteAllBytes(sPlt, {27, 69, 10})
         Directory.CreateDirectory(Path.Combine(m_sSpool, "Office_Laser_Printer.spool"))
@@ -136,7 +136,7 @@ Public Class PlotExportTests
 
         Dim dt As DataTable = Plot("Drag and Drop", "Office_Laser_Printer", "Letter (8.50 x 11.00 Inches)", {sPlt, sA})
 
-        Assert.Equal("Printing failed.", Statuses(dt).First())
+        Assert.Equal({"Printing failed.", "Printing failed."}, Statuses(dt))
         Dim asSpliced() As String = Directory.GetFiles(clsPrint.m_sSpoolPath, "$__TEMP__oo*.plt")
         Assert.Equal({"PLOT " & sA}, asSpliced.SelectMany(Function(s) File.ReadAllLines(s)).Where(Function(s) s.StartsWith("PLOT ")))
         Array.ForEach(asSpliced, Sub(s) File.Delete(s))
