@@ -335,7 +335,14 @@ Public Class clsPrint
             End If
         End If
 
-        ' PrintPage never sets HasMorePages, so each Print call produces one page.
+        ' The page being printed keeps the orientation set before Print (bLandscape): a change here
+        ' comes too late for it. PrintPage never sets HasMorePages, so each Print call produces one
+        ' page.
+        If CType((image.Width), Integer) > CType(image.Height, Integer) Then
+            e.PageSettings.Landscape = True
+        Else
+            e.PageSettings.Landscape = False
+        End If
         e.Graphics.DrawImage(image, 0, 0, CInt(imgWidth), CInt(imgHeight))
     End Sub
 End Class
