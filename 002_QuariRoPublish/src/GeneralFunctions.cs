@@ -114,15 +114,17 @@ namespace QuariRo.Publish
         public static void StartPublish(DataTable dt)
         {
             m_dtQuariRo = dt;
+            // Each thread gets its own table, so a second call cannot overwrite it before it is read.
             Thread Read_QuariRo_Thread = new Thread(QuariRo_NewThread);
-            Read_QuariRo_Thread.Start();
+            Read_QuariRo_Thread.Start(dt);
         }
 
-        static void QuariRo_NewThread()
+        static void QuariRo_NewThread(object o)
         {
+            DataTable dt = (DataTable)o;
             for (int i = 0; i <= 0; i++)
             {
-                string PublishedURL = PublishData(ref m_dtQuariRo);
+                string PublishedURL = PublishData(ref dt);
             }
         }
 
@@ -171,7 +173,8 @@ namespace QuariRo.Publish
                 DataPub1.s8 = dt.Rows[0]["s8"].ToString();
                 DataPub1.s9 = dt.Rows[0]["s9"].ToString();
                 DataPub1.s10 = dt.Rows[0]["s10"].ToString();
-                DataPub1.d1 = Convert.ToDateTime(dt.Rows[0]["d1"]);
+                // An empty d1 (DBNull) is left at its default value.
+                if (!(dt.Rows[0]["d1"] is DBNull)) DataPub1.d1 = Convert.ToDateTime(dt.Rows[0]["d1"]);
 
 
                 var jsonSerialiser = new JavaScriptSerializer();
@@ -179,9 +182,10 @@ namespace QuariRo.Publish
                 HttpWebRequest httpWebRequest2 = (HttpWebRequest)WebRequest.Create(PublishURL);
                 httpWebRequest2.Method = "POST";
                 httpWebRequest2.ContentType = "application/json";
-                httpWebRequest2.ContentLength = json.Length;
+                // JSON with no charset declared is UTF-8; the length is that of the UTF-8 bytes.
+                httpWebRequest2.ContentLength = Encoding.UTF8.GetByteCount(json);
 
-                StreamWriter requestWriter2 = new StreamWriter(httpWebRequest2.GetRequestStream(), System.Text.Encoding.ASCII);
+                StreamWriter requestWriter2 = new StreamWriter(httpWebRequest2.GetRequestStream(), new UTF8Encoding(false));
                 requestWriter2.Write(json);
                 requestWriter2.Close();
 
