@@ -327,15 +327,17 @@ Friend Class clsObjectDBXLateBind
     End Function
 
     ''' <summary>
-    ''' Writes the document under its own Name. Errors are caught and dropped, so the caller cannot
-    ''' tell whether the file was written.
+    ''' Writes the document under its own Name. Returns True once the file is written, False when
+    ''' saving fails.
     ''' </summary>
-    Public Sub Save()
+    Public Function Save() As Boolean
         Try
             m_oAxDbDoc.SaveAs(m_oAxDbDoc.Name)
+            Return True
         Catch ex As Exception
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Case-insensitive substring match on every entry of Blocks, including layout and xref blocks.

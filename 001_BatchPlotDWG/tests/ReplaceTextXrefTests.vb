@@ -220,4 +220,18 @@ Public Class ReplaceTextXrefTests
         Assert.Equal("BLOCK TEXT", TextOf(sFile, "C2"))
         Assert.Equal("PAPER 9", TextOf(sFile, "B3"))
     End Sub
+
+    <Fact>
+    Public Sub Save_WhenTheDrawingsFolderIsGone_SaysSo()
+        Directory.CreateDirectory(Path.Combine(Folder, "share"))
+        Dim sFile As String = TextDrawing(Path.Combine("share", "a.dwg"))
+        Assert.True(DBX.OpenDoc(sFile))
+        Assert.True(DBX.SearchReplaceByHandle("A1", "window"))
+        Assert.Equal(True, DBX.Save())
+
+        ' The share drops before the next save.
+        Directory.Delete(Path.Combine(Folder, "share"), True)
+
+        Assert.Equal(False, DBX.Save())
+    End Sub
 End Class
