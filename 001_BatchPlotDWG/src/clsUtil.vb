@@ -158,9 +158,9 @@ Public Class clsUtil
                 File.Move(fullPathSourceFileName, fullPathDestFileName)
                 Return True
             Catch ex As Exception
-                ' Every exception type is retried. After the last attempt False is returned with
-                ' no sleep.
-                If retry = (retryCount - 1) Then
+                ' Only the exception types in retryOnExceptionTypes (or types derived from them)
+                ' are retried; any other error, or the last attempt, returns False with no sleep.
+                If retry = (retryCount - 1) OrElse Not retryOnExceptionTypes.Exists(Function(oType) oType.IsInstanceOfType(ex)) Then
                     Exit For
                 End If
             End Try
@@ -246,7 +246,7 @@ Public Class clsUtil
     Public Shared Function IIFStr(ByVal oExpression As Object, ByVal oTestValue As Object, ByVal oValueTrue As Object, ByVal sValueFalse As String) As Object
         If oExpression Is Nothing Then
             Return String.Empty
-        ElseIf oExpression Is oTestValue Then
+        ElseIf Object.Equals(oExpression, oTestValue) Then
             Return oValueTrue
         Else
             Return sValueFalse
@@ -254,7 +254,7 @@ Public Class clsUtil
     End Function
 
     Public Shared Function BetterCDbl(ByVal oExpression As Object) As Double
-        If IsDBNull(oExpression) Or oExpression.ToString = String.Empty Then
+        If oExpression Is Nothing OrElse IsDBNull(oExpression) OrElse oExpression.ToString = String.Empty Then
             Return 0.0
         Else
             Return oExpression
@@ -262,7 +262,7 @@ Public Class clsUtil
     End Function
 
     Public Shared Function BetterCBool(ByVal oExpression As Object) As Boolean
-        If IsDBNull(oExpression) Or oExpression.ToString = String.Empty Then
+        If oExpression Is Nothing OrElse IsDBNull(oExpression) OrElse oExpression.ToString = String.Empty Then
             Return False
         Else
             Return oExpression
@@ -284,7 +284,8 @@ Public Class clsUtil
         ' The round trip through the current culture's string form drops the sub-second part.
         myDT = Convert.ToDateTime(myDT.ToString)
         ' "m" leaves the minute unpadded, so minute 5 prints as 5, not 05.
-        Dim mySdt As String = myDT.ToString("MM-dd-yyyy HH:m:ss")
+        ' ":" in a format is the culture's time separator, so the invariant one (":") is used.
+        Dim mySdt As String = myDT.ToString("MM-dd-yyyy HH:m:ss", CultureInfo.InvariantCulture)
         iFormatProvider = New CultureInfo("en-US", True)
         Date.ParseExact(mySdt, "MM-dd-yyyy HH:m:ss", iFormatProvider)
         Return mySdt
@@ -300,7 +301,8 @@ Public Class clsUtil
         Dim iFormatProvider As System.IFormatProvider
         Dim myDT As Date = Date.Now
         myDT = Convert.ToDateTime(myDT.ToString)
-        Dim mySdt As String = myDT.ToString("MM-dd-yyyy HH:m:ss")
+        ' ":" in a format is the culture's time separator, so the invariant one (":") is used.
+        Dim mySdt As String = myDT.ToString("MM-dd-yyyy HH:m:ss", CultureInfo.InvariantCulture)
         iFormatProvider = New CultureInfo("en-US", True)
         ' The returned Date is whole seconds only.
         Return Date.ParseExact(mySdt, "MM-dd-yyyy HH:m:ss", iFormatProvider)
