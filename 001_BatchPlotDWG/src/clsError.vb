@@ -97,7 +97,7 @@ Public Class clsError
         ' Build the url string.
         str_url.Capacity = 10000
         str_url.Append("mailto:" & mail_to)
-        str_url.Append("?subject=" & mail_subject)
+        str_url.Append("?subject=" & ReplaceSpecialCharacters(mail_subject))
         ' Long bodies keep only their first and last 700 characters around a dashed separator, so
         ' a 2000-character body becomes 700 + newline + 12 dashes + newline + 700.
         If mail_body.Length > 1590 Then
@@ -121,9 +121,9 @@ Public Class clsError
 
             'Certain special characters prevent the mail function from executing and displaying
             'We will replace non-essential characters with hex keycodes which make them compatible
-            If strOneChar < " " Or strOneChar > "~" Or strOneChar = "&" Then
-                ' Control characters, characters above '~' and '&' become a percent sign plus two
-                ' hex digits, so a line feed becomes %0A and '&' becomes %26.
+            If strOneChar < " " Or strOneChar > "~" Or strOneChar = "&" Or strOneChar = "#" Or strOneChar = "%" Then
+                ' Control characters, characters above '~', '&', '#' and '%' become a percent sign
+                ' plus two hex digits, so a line feed becomes %0A and '&' becomes %26.
                 strOneChar = Right("00" & Hex(Asc(strOneChar)), 2)
                 Res = Res & "%" & strOneChar
             Else
