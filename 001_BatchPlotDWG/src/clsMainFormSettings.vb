@@ -210,8 +210,8 @@ Public Class clsMainFormSettings
             IO.Directory.CreateDirectory(sLogPathFilename)
         End If
 
-        If IO.File.Exists(sLogPathFilename & dt.TableName & ".resx") Then
-            Dim oResReader As System.Resources.IResourceReader = New System.Resources.ResXResourceReader(sLogPathFilename & dt.TableName & ".resx")
+        If IO.File.Exists(IO.Path.Combine(sLogPathFilename, dt.TableName & ".resx")) Then
+            Dim oResReader As System.Resources.IResourceReader = New System.Resources.ResXResourceReader(IO.Path.Combine(sLogPathFilename, dt.TableName & ".resx"))
             oResReader.GetEnumerator()
             For Each di As DictionaryEntry In oResReader
                 If di.Key.ToString = dt.TableName Then dt = CType(di.Value, DataTable)
