@@ -1764,10 +1764,10 @@ Friend Class clsObjectDBXLateBind
                     ' Count 1 from the match's start rewrites just the match found. Example:
                     ' "A-A-A" with lookup "A" and replacement "B" becomes "B-A-A", then "B-B-A",
                     ' then "B-B-B". That is three passes, three log rows and lTextMatches + 3, but
-                    ' lTextEntities + 1. sReplaceData is a .NET replacement pattern, so "$" starts
-                    ' a substitution and "$$" writes one "$".
+                    ' lTextEntities + 1. Each "$" of sReplaceData is doubled, so the replacement is
+                    ' written as typed and "$0" is no substitution.
                     Dim iLength As Integer = Len(sTextNew)
-                    sTextNew = myRegEx.Replace(sTextNew, sReplaceData, 1, oMatch.Index)
+                    sTextNew = myRegEx.Replace(sTextNew, sReplaceData.Replace("$", "$$"), 1, oMatch.Index)
                     ' continue with the next search after the replacement
                     index = oMatch.Index + oMatch.Length + Len(sTextNew) - iLength
 

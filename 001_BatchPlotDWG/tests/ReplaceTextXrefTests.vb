@@ -201,6 +201,13 @@ Public Class ReplaceTextXrefTests
     End Sub
 
     <Fact>
+    Public Sub Replace_WithDollarSigns_WritesThemAsTyped()
+        Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "price each"))
+
+        Assert.Equal("$0.50 each", Search(sFile, "price", "$0.50", False, True).Last.Split(">"c)(1))
+    End Sub
+
+    <Fact>
     Public Sub EmptyFindText_ListsAllText()
         Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "A 1") & T("MTEXT", "A2", "other"))
 
