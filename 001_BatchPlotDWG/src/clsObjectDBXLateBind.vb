@@ -327,15 +327,17 @@ Friend Class clsObjectDBXLateBind
     End Function
 
     ''' <summary>
-    ''' Writes the document under its own Name. Errors are caught and dropped, so the caller cannot
-    ''' tell whether the file was written.
+    ''' Writes the document under its own Name. Returns True once the file is written, False when
+    ''' saving fails.
     ''' </summary>
-    Public Sub Save()
+    Public Function Save() As Boolean
         Try
             m_oAxDbDoc.SaveAs(m_oAxDbDoc.Name)
+            Return True
         Catch ex As Exception
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Case-insensitive substring match on every entry of Blocks, including layout and xref blocks.
@@ -1762,10 +1764,10 @@ Friend Class clsObjectDBXLateBind
                     ' Count 1 from the match's start rewrites just the match found. Example:
                     ' "A-A-A" with lookup "A" and replacement "B" becomes "B-A-A", then "B-B-A",
                     ' then "B-B-B". That is three passes, three log rows and lTextMatches + 3, but
-                    ' lTextEntities + 1. sReplaceData is a .NET replacement pattern, so "$" starts
-                    ' a substitution and "$$" writes one "$".
+                    ' lTextEntities + 1. Each "$" of sReplaceData is doubled, so the replacement is
+                    ' written as typed and "$0" is no substitution.
                     Dim iLength As Integer = Len(sTextNew)
-                    sTextNew = myRegEx.Replace(sTextNew, sReplaceData, 1, oMatch.Index)
+                    sTextNew = myRegEx.Replace(sTextNew, sReplaceData.Replace("$", "$$"), 1, oMatch.Index)
                     ' continue with the next search after the replacement
                     index = oMatch.Index + oMatch.Length + Len(sTextNew) - iLength
 

@@ -201,6 +201,13 @@ Public Class ReplaceTextXrefTests
     End Sub
 
     <Fact>
+    Public Sub Replace_WithDollarSigns_WritesThemAsTyped()
+        Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "price each"))
+
+        Assert.Equal("$0.50 each", Search(sFile, "price", "$0.50", False, True).Last.Split(">"c)(1))
+    End Sub
+
+    <Fact>
     Public Sub EmptyFindText_ListsAllText()
         Dim sFile As String = Drawing("a.dwg", T("TEXT", "A1", "A 1") & T("MTEXT", "A2", "other"))
 
@@ -219,5 +226,19 @@ Public Class ReplaceTextXrefTests
 
         Assert.Equal("BLOCK TEXT", TextOf(sFile, "C2"))
         Assert.Equal("PAPER 9", TextOf(sFile, "B3"))
+    End Sub
+
+    <Fact>
+    Public Sub Save_WhenTheDrawingsFolderIsGone_SaysSo()
+        Directory.CreateDirectory(Path.Combine(Folder, "share"))
+        Dim sFile As String = TextDrawing(Path.Combine("share", "a.dwg"))
+        Assert.True(DBX.OpenDoc(sFile))
+        Assert.True(DBX.SearchReplaceByHandle("A1", "window"))
+        Assert.Equal(True, DBX.Save())
+
+        ' The share drops before the next save.
+        Directory.Delete(Path.Combine(Folder, "share"), True)
+
+        Assert.Equal(False, DBX.Save())
     End Sub
 End Class
