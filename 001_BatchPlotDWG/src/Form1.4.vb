@@ -246,6 +246,11 @@ Partial Public Class Form1
             If Len(txtPlotOffset_X.Text) < 1 Then txtPlotOffset_X.Text = "0"
             If Len(txtPlotOffset_Y.Text) < 1 Then txtPlotOffset_Y.Text = "0"
 
+            If Not IsNumeric(txtNumberCopies.Text) Then
+                MsgBox("Please enter a numeric value in the 'Copies' box!")
+                txtNumberCopies.Focus()
+                Exit Sub
+            End If
             If Not IsNumeric(txtPlotOffset_X.Text) Then
                 MsgBox("Please enter a numeric value in the 'Plot Offset' box!")
                 txtPlotOffset_X.Focus()

@@ -76,6 +76,22 @@ Public Class PlotExportTests
         Assert.Equal(1, App.Documents.Count)
     End Sub
 
+    ''' <summary>Words in the Copies box: a box asks for a number, and nothing is plotted.</summary>
+    <Fact>
+    Public Sub Print_WithWordsInTheCopiesBox_AsksForANumber_AndPlotsNothing()
+        Dim sA As String = Drawing("a.dwg")
+        Start()
+        Settings("Option21", "rad0Degrees", "two")
+
+        Using oCloser As Timer = Closer("OK")
+            Plot("Drag and Drop", "Office_Laser_Printer", "Letter (8.50 x 11.00 Inches)", sA)
+            Assert.Equal({"OK"}, oCloser.Tag)
+        End Using
+
+        Assert.False(File.Exists(Path.Combine(m_sSpool, "Office_Laser_Printer.spool")))
+        Assert.Equal("Exit", C(Of Button)("btnExit").Text)
+    End Sub
+
     <Fact>
     Public Sub Cancel_ClickedDuringARun_StopsAtTheNextDrawing_TheLaterOnesStayPending()
         Dim sA As String = Drawing("a.dwg"), sB As String = Drawing("b.dwg"), sC As String = Drawing("c.dwg")
