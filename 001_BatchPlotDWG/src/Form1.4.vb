@@ -640,6 +640,8 @@ Partial Public Class Form1
                 If m_oDBX.IsProcessRunning("acad") > 2 Then
                     MsgBox("You have multiple AutoCad sessions open!" & vbNewLine & "Please close them and try again!")
                     ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
                 ToolStripStatusLabel1.Text = "Please wait. Initializing!"
@@ -650,12 +652,16 @@ Partial Public Class Form1
                 If Not m_oDBX.CreateAutoCADRetry(m_iYearVersion, False, 5, 300) Then
                     MsgBox("Cannot connect to AutoCAD " & m_iYearVersion.ToString & "!" & vbNewLine & "Please verify that the Batch Plot DWG version matches the AutoCAD version you use. If not, download the correct version of Batch Plot DWG from our website: www.cadtools.example")
                     ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
                 If Not m_oDBX.GetObjectDBX(m_iYearVersion) Then
                     ToolStripStatusLabel1.Text = ""
                     MsgBox("Cannot connect to AutoCAD " & m_iYearVersion.ToString & "! Please re-start program!")
                     ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
             End If
@@ -666,6 +672,8 @@ Partial Public Class Form1
                     ToolStripStatusLabel1.Text = ""
                     MsgBox("Cannot connect to AutoCAD " & m_iYearVersion.ToString & "! Please re-start program!")
                     ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
             End If
@@ -690,6 +698,9 @@ Partial Public Class Form1
                 ' Any return value other than 1 is treated as Excel not being available.
                 If m_cExcel.ConnectToExcel(True, True, True, True) <> 1 Then
                     MsgBox("Excel is not running! Open an Excel file and try again.")
+                    ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
 
@@ -697,11 +708,17 @@ Partial Public Class Form1
                 ' already.
                 If Not m_cExcel.GetWorkbookAndActiveSheet(sExcelFileName) Then
                     MsgBox("Excel file not found! Open the Excel file and try again.")
+                    ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
 
                 If Not m_cExcel.GetSheet(CShort(txtReplace_Text__SheetNumber.Text), "") Then
                     MsgBox("Specified sheet number not found! Check the Excel file and try again.")
+                    ResetInterface()
+                    EnableInterface()
+                    ReSetAutoCADVars()
                     Exit Sub
                 End If
 
@@ -787,8 +804,8 @@ Partial Public Class Form1
         ResetInterface()
         EnableInterface()
 
-        ' Restores the AutoCAD variables changed before processing. This happens only when the
-        ' method reaches this point.
+        ' Restores the AutoCAD variables changed before processing, as the Replace Text exits above
+        ' do.
         ReSetAutoCADVars()
         ' Refreshes the controls for the selected action now that the interface is enabled again.
         tabAction_Changed(Nothing, Nothing)

@@ -152,6 +152,8 @@ Partial Public Class Form1
                                 End If
                             Else
                                 row.Cells("Status").Value = "Cannot open file"
+                                ' The next row of this file tries to open it again, not the drawing still open.
+                                sLast_Selected_File_Name = ""
                             End If
                         Else
                             If m_oDBX.SearchReplaceByHandle(CStr(row.Cells("Handle").Value), CStr(row.Cells("New Text").Value)) = True Then

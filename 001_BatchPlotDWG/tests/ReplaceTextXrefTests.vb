@@ -119,6 +119,29 @@ Public Class ReplaceTextXrefTests
         Assert.Equal("door 9", TextOf(sFile, "B3"))
     End Sub
 
+    ''' <summary>
+    ''' Two ticked rows of a drawing that no longer opens after the preview: each says so, and the
+    ''' drawing opened before it (a.dwg) gets only its own ticked row.
+    ''' </summary>
+    <Fact>
+    Public Sub Apply_ADrawingThatNoLongerOpens_EachOfItsRowsSaysSo_AndTheDrawingBeforeKeepsItsText()
+        Dim sA As String = TextDrawing("a.dwg"), sB As String = TextDrawing("b.dwg")
+        Dim dt As DataTable = ReplaceText({sA, sB}, "door", "DOOR")
+        Invoke("btnReplace_Text__NoneSelect_Click", Nothing, EventArgs.Empty)
+        Dim aoTicked() As DataRow = {dt.Rows(0), dt.Select("Handle = 'A3' AND [Path and File Name] = '" & sB & "'")(0), dt.Select("Handle = 'B3' AND [Path and File Name] = '" & sB & "'")(0)}
+        For Each oRow As DataRow In aoTicked
+            oRow("Sel.") = True
+        Next
+        File.WriteAllText(sB, "not a drawing")
+
+        ReplaceText({}, "door", "DOOR", bReplace:=True)
+
+        Assert.Equal({"Replaced", "Cannot open file", "Cannot open file"}, aoTicked.Select(Function(r) CStr(r("Status"))))
+        Assert.Equal("DOOR door", TextOf(sA, "A1"))
+        Assert.Equal("door room", TextOf(sA, "A3"))
+        Assert.Equal("door 9", TextOf(sA, "B3"))
+    End Sub
+
     <Fact>
     Public Sub PairsFromExcel_StartingBelowTheTitles_ReplaceEachPairInTurn()
         Dim sBook As String = Path.Combine(Folder, "pairs.xlsx")
@@ -147,6 +170,61 @@ Public Class ReplaceTextXrefTests
         Assert.Equal("Back DOOR", TextOf(sFile, "A2"))
         Assert.Equal("DOOR 9", TextOf(sFile, "B3"))
     End Sub
+
+    ''' <summary>
+    ''' Replace Text stopped by its box, with three AutoCAD sessions running, then with the pairs'
+    ''' sheet missing from the workbook: each time the window is usable again, with Exit, and
+    ''' AutoCAD's FILEDIA and BACKGROUNDPLOT are as they were (1 and 2).
+    ''' </summary>
+    <Fact>
+    Public Sub StoppedByABox_ThreeSessions_OrThePairsSheetMissing_GivesBackTheWindowAndAutoCADsVariables()
+        Dim sBook As String = Path.Combine(Folder, "pairs.xlsx")
+        Using oBook As New ClosedXML.Excel.XLWorkbook
+            oBook.AddWorksheet("Pairs").Cell(1, 1).Value = "door"
+            oBook.SaveAs(sBook)
+        End Using
+        Dim sFile As String = TextDrawing("a.dwg")
+        Start()
+        Dim sStub As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/acad"))
+        Dim aoMore() As Process = {Process.Start(New ProcessStartInfo(sStub) With {.UseShellExecute = False}), Process.Start(New ProcessStartInfo(sStub) With {.UseShellExecute = False})}
+        Do Until Process.GetProcessesByName("acad").Length >= 3
+            Threading.Thread.Sleep(20)
+        Loop
+        Dim asBoxes As New List(Of String)
+        Try
+            Using oCloser As Timer = Closer("OK")
+                ReplaceText({sFile}, "door", "DOOR")
+                asBoxes.AddRange(oCloser.Tag)
+            End Using
+        Finally
+            Array.ForEach(aoMore, Sub(p)
+                                      p.Kill()
+                                      p.WaitForExit()
+                                  End Sub)
+        End Try
+        Dim asState As New List(Of String) From {StateAfterStop()}
+
+        OpenInExcel(sBook)
+        C(Of TextBox)("txtReplace_Text__Select_Source_ExcelFile").Text = Folder & "\pairs.xlsx"
+        C(Of TextBox)("txtReplace_Text__SheetNumber").Text = "2"
+        C(Of TextBox)("txtReplace_Text__FindTextColumn").Text = "A"
+        C(Of TextBox)("txtReplace_Text__ReplaceTextColumn").Text = "B"
+        C(Of TextBox)("txtReplace_Text__StartAtRow").Text = "1"
+        Using oCloser As Timer = Closer("OK")
+            ReplaceText({sFile}, "", "", bPairsFromExcel:=True)
+            asBoxes.AddRange(oCloser.Tag)
+        End Using
+        asState.Add(StateAfterStop())
+
+        Assert.Equal({"OK", "OK"}, asBoxes)
+        Assert.Equal({"True|Exit|Default|1|2", "True|Exit|Default|1|2"}, asState)
+        Assert.Equal("door door", TextOf(sFile, "A1"))
+    End Sub
+
+    ' Start Batch enabled, the Exit button's text, the cursor, FILEDIA and BACKGROUNDPLOT.
+    Private Function StateAfterStop() As String
+        Return C(Of Button)("btnStartBatch").Enabled & "|" & C(Of Button)("btnExit").Text & "|" & If(Form.Cursor = Cursors.Default, "Default", "Wait") & "|" & Batch.AcadFileDiaVar & "|" & Batch.BackgroundPlotVar
+    End Function
 
     <Fact>
     Public Sub XrefRePath_PointsEachXrefAtTheNewFolder_AndSavesIt()
