@@ -196,12 +196,12 @@ Partial Public Class Form1
     ''' Within the same folder, file names with a leading number sort numerically, e.g. "9.dwg" (9)
     ''' before "10.dwg" (10), where a plain string compare would put "10" first. Val reads only the
     ''' leading numeric part. A file name without one gives 0, which sends the pair to the string
-    ''' compare. A leading number beyond Integer range makes the assignment throw.
+    ''' compare. A long leading number, such as a date-time stamp, is compared as a Double.
     ''' </summary>
     Private Sub dgvDragDrop_SortCompare(sender As Object, e As DataGridViewSortCompareEventArgs) Handles UserDGV_DragDrop.DataGridView_SortCompare
         If String.Compare(System.IO.Path.GetDirectoryName(e.CellValue1.ToString), System.IO.Path.GetDirectoryName(e.CellValue2.ToString)) = 0 Then
-            Dim m As Integer = Val(System.IO.Path.GetFileName(e.CellValue1.ToString))
-            Dim n As Integer = Val(System.IO.Path.GetFileName(e.CellValue2.ToString))
+            Dim m As Double = Val(System.IO.Path.GetFileName(e.CellValue1.ToString))
+            Dim n As Double = Val(System.IO.Path.GetFileName(e.CellValue2.ToString))
             If m > n AndAlso n <> 0 Then
                 e.SortResult = 1
             ElseIf n > m AndAlso m <> 0 Then
@@ -227,8 +227,8 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub UserDGV_SearchFolders_DataGridView1_SortCompare(sender As Object, e As DataGridViewSortCompareEventArgs) Handles UserDGV1_SearchFolders.DataGridView_SortCompare
         If String.Compare(System.IO.Path.GetDirectoryName(e.CellValue1.ToString), System.IO.Path.GetDirectoryName(e.CellValue2.ToString)) = 0 Then
-            Dim m As Integer = Val(System.IO.Path.GetFileName(e.CellValue1.ToString))
-            Dim n As Integer = Val(System.IO.Path.GetFileName(e.CellValue2.ToString))
+            Dim m As Double = Val(System.IO.Path.GetFileName(e.CellValue1.ToString))
+            Dim n As Double = Val(System.IO.Path.GetFileName(e.CellValue2.ToString))
             If m > n AndAlso n <> 0 Then
                 e.SortResult = 1
             ElseIf n > m AndAlso m <> 0 Then
@@ -543,6 +543,7 @@ Partial Public Class Form1
                 Dim bmpWritten As Bitmap = writer.Write(txtBarCodes_Text_to_encode.Text)
                 ' The result is a new Bitmap built from the one the writer produced.
                 Dim bmp As New Bitmap(bmpWritten)
+                bmpWritten.Dispose()
                 lblBarCodes_Error.Text = ""
                 Return bmp
             End If

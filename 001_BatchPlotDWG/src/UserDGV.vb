@@ -130,7 +130,7 @@ Public Class UserDGV
         Return (info.Type = DataGridViewHitTestType.Cell OrElse info.Type = DataGridViewHitTestType.RowHeader)
     End Function
 
-    Private Sub dataGridView1_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseMove
+    Private Sub dataGridView1_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles DataGridView1.MouseMove
         If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
             ' rowIndexSrc must be 0 or more, because Rows(-1) would throw.
             If Not IsCellOrRowHeader(e.X, e.Y) AndAlso rowIndexSrc >= 0 Then
@@ -146,7 +146,7 @@ Public Class UserDGV
         End If
     End Sub
 
-    Private Sub dataGridView1_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub dataGridView1_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles DataGridView1.MouseDown
         If DataGridView1 IsNot Nothing Then
             rowIndexSrc = DataGridView1.HitTest(e.X, e.Y).RowIndex
             If rowIndexSrc <> -1 Then
@@ -208,7 +208,7 @@ Public Class UserDGV
 
 
     End Sub
-    Private Sub dataGridView1_DragOver(ByVal sender As Object, ByVal e As DragEventArgs) Handles MyBase.DragOver
+    Private Sub dataGridView1_DragOver(ByVal sender As Object, ByVal e As DragEventArgs) Handles DataGridView1.DragOver
         If e.AllowedEffect = DragDropEffects.Move Then
             Dim clientPoint = DataGridView1.PointToClient(New Point(e.X, e.Y))
             Dim hit = DataGridView1.HitTest(clientPoint.X, clientPoint.Y).Type

@@ -74,6 +74,22 @@ Public Class FileSourcesTests
         Assert.Equal({"/d/10.dwg", "/d/a.dwt", "/d/b.dwg"}, Rows(dgv))
     End Sub
 
+    ''' <summary>A row pressed on and dragged onto the first row of the list moves there; the rows between move down.</summary>
+    <Fact>
+    Public Sub DragAndDrop_ARowDraggedOntoAnother_MovesThere()
+        Dim dgv As DataGridView = C(Of UserDGV)("UserDGV_DragDrop").DataGridView1
+        Raise(dgv, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {"/d/a.dwg", "/d/b.dwg", "/d/c.dwg"}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+        Dim oSrc As System.Drawing.Rectangle = dgv.GetCellDisplayRectangle(0, 2, False), oTar As System.Drawing.Rectangle = dgv.GetCellDisplayRectangle(0, 0, False)
+
+        Raise(dgv, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, oSrc.X + 5, oSrc.Y + 5, 0))
+        Dim pDrop As System.Drawing.Point = dgv.PointToScreen(New System.Drawing.Point(oTar.X + 5, oTar.Y + 5))
+        Dim e As New DragEventArgs(New DataObject(dgv.Rows(2)), 1, pDrop.X, pDrop.Y, DragDropEffects.Move, DragDropEffects.None)
+        Raise(dgv, "OnDragOver", e)
+        Raise(dgv, "OnDragDrop", e)
+
+        Assert.Equal({"/d/c.dwg", "/d/a.dwg", "/d/b.dwg"}, Rows(dgv))
+    End Sub
+
     <Fact>
     Public Sub SearchFolders_ListsTheDrawingsOfTheFolderAndItsSubFolders()
         For Each sFile As String In {"b.dwg", "a.dxf", "t.dwt", "notes.txt", "sub/c.dwg"}
@@ -219,19 +235,21 @@ Public Class FileSourcesTests
     End Sub
 
     ''' <summary>
-    ''' In one folder, file names with a leading number sort by that number; in other folders, or
-    ''' without a number, by text.
+    ''' In one folder, file names with a leading number sort by that number, a date-time stamp too;
+    ''' in other folders, or without a number, by text. The same in the Search Folders list.
     ''' </summary>
     <Fact>
     Public Sub NumericSort_ByTheLeadingNumberInOneFolder_ElseByText()
-        Dim asFiles() As String = {"/d/10.dwg", "/d/b.dwg", "/d/9.dwg", "/c/20.dwg", "/d/a.dwg", "/d/1.dwg"}
         Dim oColumn As New DataGridViewTextBoxColumn
-        Array.Sort(asFiles, New Comparison(Of String)(Function(x, y)
-                                                           Dim e As New DataGridViewSortCompareEventArgs(oColumn, x, y, 0, 0)
-                                                           Invoke("dgvDragDrop_SortCompare", Nothing, e)
-                                                           Return e.SortResult
-                                                       End Function))
-        Assert.Equal({"/c/20.dwg", "/d/1.dwg", "/d/9.dwg", "/d/10.dwg", "/d/a.dwg", "/d/b.dwg"}, asFiles)
+        For Each sHandler As String In {"dgvDragDrop_SortCompare", "UserDGV_SearchFolders_DataGridView1_SortCompare"}
+            Dim asFiles() As String = {"/d/10.dwg", "/d/b.dwg", "/d/20240101120000 plan.dwg", "/d/9.dwg", "/c/20.dwg", "/d/a.dwg", "/d/20231231235959 plan.dwg", "/d/1.dwg"}
+            Array.Sort(asFiles, New Comparison(Of String)(Function(x, y)
+                                                               Dim e As New DataGridViewSortCompareEventArgs(oColumn, x, y, 0, 0)
+                                                               Invoke(sHandler, Nothing, e)
+                                                               Return e.SortResult
+                                                           End Function))
+            Assert.Equal({"/c/20.dwg", "/d/1.dwg", "/d/9.dwg", "/d/10.dwg", "/d/20231231235959 plan.dwg", "/d/20240101120000 plan.dwg", "/d/a.dwg", "/d/b.dwg"}, asFiles)
+        Next
     End Sub
 
     ''' <summary>Cells copied from a spreadsheet come as RTF rows; every non-blank cell is one file.</summary>
