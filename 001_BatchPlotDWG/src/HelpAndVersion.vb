@@ -28,14 +28,16 @@ Public Class HelpAndVersion
         ParsingUsingXmlDocument(m_sPathAndFileName & ".xml", m_sWeb_Program_Version, m_sProgram_Change_Info)
 
         m_sThis_Program_Version = My.Application.Info.Version.Major.ToString & "." & My.Application.Info.Version.Minor.ToString
-        If m_sWeb_Program_Version <> "" AndAlso m_sWeb_Program_Version > m_sThis_Program_Version Then
+        ' Compared as versions, number by number, so 1.10 is newer than 1.9.
+        Dim oWebVersion As Version = Nothing
+        If Version.TryParse(m_sWeb_Program_Version, oWebVersion) AndAlso oWebVersion > New Version(m_sThis_Program_Version) Then
             ToolTip1.SetToolTip(btnHelp, "A new version is available: " & m_sWeb_Program_Version _
                                 & System.Environment.NewLine & "What's new? " _
                                 & System.Environment.NewLine & m_sProgram_Change_Info _
                                 & System.Environment.NewLine & "Click here to download it.")
 
             btnHelp.Text = "New version available"
-        ElseIf m_sWeb_Program_Version <> "" AndAlso m_sWeb_Program_Version = m_sThis_Program_Version Then
+        ElseIf oWebVersion IsNot Nothing AndAlso oWebVersion = New Version(m_sThis_Program_Version) Then
             ToolTip1.SetToolTip(btnHelp, "This is the latest version available: " & m_sWeb_Program_Version _
                                 & System.Environment.NewLine & "Click here to visit our web site for help on this software and to explore more software!")
         Else
@@ -50,7 +52,8 @@ Public Class HelpAndVersion
     Private Sub btnHelp_Click(sender As Object, e As EventArgs) Handles btnHelp.Click
 
         ' Same test as in Check, so a click acts as the button text and tooltip promise.
-        If m_sWeb_Program_Version <> "" AndAlso m_sWeb_Program_Version > m_sThis_Program_Version Then
+        Dim oWebVersion As Version = Nothing
+        If Version.TryParse(m_sWeb_Program_Version, oWebVersion) AndAlso oWebVersion > New Version(m_sThis_Program_Version) Then
             System.Diagnostics.Process.Start(m_sPathAndFileName & ".zip")
         Else
             System.Diagnostics.Process.Start("https://www.vendor-site.example/")
@@ -86,8 +89,9 @@ Public Class HelpAndVersion
     End Sub
 
     Public Sub ParsingUsingXmlTextReader(sPathAndFileName As String)
+        Dim reader As XmlTextReader = Nothing
         Try
-            Dim reader As XmlTextReader = New XmlTextReader(sPathAndFileName)
+            reader = New XmlTextReader(sPathAndFileName)
             reader.XmlResolver = Nothing
             ' With whitespace skipped, each Read lands on an element or its text.
             reader.WhitespaceHandling = WhitespaceHandling.None
@@ -114,6 +118,9 @@ Public Class HelpAndVersion
             reader.Close()
         Catch ex As Exception
             LogDataNet.Logger.Error(ex)
+        Finally
+            ' Closed on a failed read or parse too.
+            If reader IsNot Nothing Then reader.Close()
         End Try
 
     End Sub

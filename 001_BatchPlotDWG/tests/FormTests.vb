@@ -152,6 +152,8 @@ Public Class FormTests
         Dim oVersion As Version = GetType(HelpAndVersion).Assembly.GetName().Version
         Assert.StartsWith("New version available|A new version is available: 99.0", HelpAfterCheck("99.0"))
         Assert.Contains("|This is the latest version available: ", HelpAfterCheck(oVersion.Major & "." & oVersion.Minor))
+        ' The same version written with a two-digit minor number is no newer one.
+        Assert.Contains("|This is the latest version available: ", HelpAfterCheck(oVersion.Major & "." & oVersion.Minor.ToString("00")))
         Assert.Contains("|The program could not check", HelpAfterCheck(""))
     End Sub
 
