@@ -6,6 +6,8 @@ Public Class LogButton
 
     Private Sub btnLog_Click(sender As Object, e As EventArgs) Handles btnLog.Click
         Dim conMenu As New ContextMenuStrip
+        ' The menu of the previous click is replaced, so it is disposed.
+        If Me.ContextMenuStrip IsNot Nothing Then Me.ContextMenuStrip.Dispose()
         Me.ContextMenuStrip = conMenu
         conMenu.Items.Add("Open Log File")
         conMenu.Items.Add("Open Log File Location")

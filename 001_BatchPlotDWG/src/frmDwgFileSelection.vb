@@ -25,7 +25,7 @@ Public Class frmDwgFileSelection
         Me.Activate()
     End Sub
     Private Sub ListBox1_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedValueChanged
-        If Not Mid(ListBox1.Text, 1, 1) = "\" Then
+        If Not Mid(ListBox1.Text, 1, 1) = "\" OrElse Mid(ListBox1.Text, 1, 2) = "\\" Then
             Me.Tag = ListBox1.Text
         Else
             Me.Tag = Mid(ListBox1.Text, 2)
@@ -46,7 +46,8 @@ Public Class frmDwgFileSelection
         OpenFileDialog1.Filter = "*.dwg|*.dwg|*.dxf|*.dxf|All Files (*.*)|*.*"
 
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
-            If Not Mid(OpenFileDialog1.FileName, 1, 1) = "\" Then
+            ' A network path (\\server\share) is kept whole.
+            If Not Mid(OpenFileDialog1.FileName, 1, 1) = "\" OrElse Mid(OpenFileDialog1.FileName, 1, 2) = "\\" Then
                 Me.Tag = OpenFileDialog1.FileName
             Else
                 Me.Tag = Mid(OpenFileDialog1.FileName, 2)
