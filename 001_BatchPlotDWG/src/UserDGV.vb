@@ -131,7 +131,8 @@ Public Class UserDGV
     End Function
 
     Private Sub dataGridView1_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles DataGridView1.MouseMove
-        If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
+        ' Only a grid that takes drops can get the row back, so the others keep their drag to select.
+        If (e.Button And MouseButtons.Left) = MouseButtons.Left AndAlso DataGridView1.AllowDrop Then
             ' rowIndexSrc must be 0 or more, because Rows(-1) would throw.
             If Not IsCellOrRowHeader(e.X, e.Y) AndAlso rowIndexSrc >= 0 Then
                 DataGridView1.DoDragDrop(DataGridView1.Rows(rowIndexSrc), DragDropEffects.None)
