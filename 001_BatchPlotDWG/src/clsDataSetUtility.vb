@@ -328,7 +328,7 @@ Public Module clsDataSetUtility
         For Each dr As DataRow In dt.Rows
             Index = Index + 1
             ' The cell is trimmed but vlu is not. The result is the position in dt.Rows.
-            If Trim(dr(ColumnName)) = vlu Then
+            If Trim(Convert.ToString(dr(ColumnName))) = vlu Then
                 Return Index
             End If
         Next
@@ -422,7 +422,7 @@ Public Module clsDataSetUtility
 
             ' And evaluates all three comparisons. Empty cells trim to "", which equals a Nothing
             ' value, so the new-row placeholder can match.
-            If Trim(dr.Cells(ColumnName1).Value) = vlu1 And Trim(dr.Cells(ColumnName2).Value) = vlu2 And Trim(dr.Cells(ColumnName3).Value) = vlu3 Then
+            If Trim(Convert.ToString(dr.Cells(ColumnName1).Value)) = vlu1 And Trim(Convert.ToString(dr.Cells(ColumnName2).Value)) = vlu2 And Trim(Convert.ToString(dr.Cells(ColumnName3).Value)) = vlu3 Then
 
                 Return dr.Index
             End If
@@ -433,7 +433,7 @@ Public Module clsDataSetUtility
     Function FindGridRowByCellValue(Grid As DataGridView, ColumnName As String, Value As Object) As Integer
         Dim vlu As String = CType(Value, String)
         For Each dr As DataGridViewRow In Grid.Rows
-            If Trim(dr.Cells(ColumnName).Value) = vlu Then
+            If Trim(Convert.ToString(dr.Cells(ColumnName).Value)) = vlu Then
                 Return dr.Index
             End If
         Next
@@ -494,11 +494,6 @@ Public Module clsDataSetUtility
         RelationColumn = LeftColumn
         TableColumn = RightColumn
 
-        '    Insert copies of the 2 tables.
-        ds = New DataSet()
-        ds.Tables.Add(JoinParentTable.Copy())
-        ds.Tables.Add(JoinChildTable.Copy())
-
         Select Case JoinType
             Case "INNER", "LEFT"
             ' RIGHT runs as LEFT with the tables and key columns swapped.
@@ -526,6 +521,11 @@ Public Module clsDataSetUtility
                 Throw New ApplicationException("SQL syntax error: Unknown Join type '" & JoinType & "'")
         End Select
 
+        '    Insert copies of the 2 tables.
+        ds = New DataSet()
+        ds.Tables.Add(JoinParentTable.Copy())
+        ds.Tables.Add(JoinChildTable.Copy())
+
         '    Add the relationship between our 2 tables
         Try
             ' Constraints are not created, so the key columns may hold duplicate values. A failure
@@ -543,7 +543,7 @@ Public Module clsDataSetUtility
         Dim ChildColumnList As ArrayList = GetTableColumns(JoinParentTable.TableName)
         Dim ParentColumnList As ArrayList = GetTableColumns(JoinChildTable.TableName)
         Dim ColumnNumber As Integer
-        For Each dr In JoinParentTable.Rows
+        For Each dr In ds.Tables(0).Rows
             Rows = dr.GetParentRows("__RELATIONSHIP__")
 
             '        If the operation is an INNER JOIN and there are no rows, then don't add a row
@@ -554,7 +554,7 @@ Public Module clsDataSetUtility
                     currentRow.ItemArray = dr.ItemArray
                 Else
                     For Each ColumnName As String In ChildColumnList
-                        currentRow(ColumnName) = dr(ColumnName)
+                        currentRow(TabColName(JoinParentTable.TableName, ColumnName)) = dr(ColumnName)
                     Next
                 End If
 
@@ -566,10 +566,10 @@ Public Module clsDataSetUtility
                         SecondRow = Rows(0)
                         If JoinChildTable.TableName = "__RIGHTTABLE__" Then
                             For ColumnNumber = 0 To JoinChildTable.Columns.Count - 1
-                                ' Copies by ordinal and fills only cells that are still DBNull, so
-                                ' values already taken from the parent row win.
-                                If IsDBNull(currentRow(ColumnNumber)) Then
-                                    currentRow(ColumnNumber) = SecondRow(ColumnNumber)
+                                ' Copies by ordinal into the right table's columns, which follow the
+                                ' left table's, and fills only cells that are still DBNull.
+                                If IsDBNull(currentRow(LeftTable.Columns.Count + ColumnNumber)) Then
+                                    currentRow(LeftTable.Columns.Count + ColumnNumber) = SecondRow(ColumnNumber)
                                 End If
                             Next
                         Else
@@ -590,8 +590,8 @@ Public Module clsDataSetUtility
                             currentRow.ItemArray = SavedRow.ItemArray
                             If JoinChildTable.TableName = "__RIGHTTABLE__" Then
                                 For ColumnNumber = 0 To JoinChildTable.Columns.Count - 1
-                                    If IsDBNull(currentRow(ColumnNumber)) Then
-                                        currentRow(ColumnNumber) = SecondRow(ColumnNumber)
+                                    If IsDBNull(currentRow(LeftTable.Columns.Count + ColumnNumber)) Then
+                                        currentRow(LeftTable.Columns.Count + ColumnNumber) = SecondRow(ColumnNumber)
                                     End If
                                 Next
                             Else
@@ -609,10 +609,10 @@ Public Module clsDataSetUtility
 
         '    Conditionally remove our temp tables
         If LeftTable.TableName = "__LEFTTABLE__" Then
-            ds.Tables.Remove(LeftTable)
+            LeftTable.DataSet?.Tables.Remove(LeftTable)
         End If
         If RightTable.TableName = "__RIGHTTABLE__" Then
-            ds.Tables.Remove(RightTable)
+            RightTable.DataSet?.Tables.Remove(RightTable)
         End If
         Return JoinTbl
 
@@ -624,8 +624,8 @@ Public Module clsDataSetUtility
         Dim JoinTemp As DataTable
         JoinTemp = New DataTable()
 
-        ' Entries without a table part get an Integer column. Others copy DataType and MaxLength
-        ' from the named table in ds.
+        ' Entries without a table part get an Integer column. Others are named Table_Column and
+        ' copy DataType and MaxLength from the named table in ds.
         For Each buf As String In ColumnList
             tableName = ParseNextToLastDot(buf)
             ColumnName = ParseLastDot(buf)
@@ -634,7 +634,7 @@ Public Module clsDataSetUtility
                 col.DataType = GetType(Integer)
             Else
                 leftCol = ds.Tables(tableName).Columns(ColumnName)
-                col = New DataColumn(ColumnName)
+                col = New DataColumn(TabColName(tableName, ColumnName))
                 col.DataType = leftCol.DataType
                 col.MaxLength = leftCol.MaxLength
             End If
