@@ -55,10 +55,11 @@ Public Class clsDGV_to_XLS
 
 
                 'initialize variables
-                Dim iTotalNumberOfSheets As Integer = CInt(Int(dgv.Rows.Count - 1) / 65000) + 1 'Xls format supports up to 65536 rows
+                Dim iTotalNumberOfSheets As Integer = CInt(Int(dgv.Rows.Count - 1) / 50000) + 1 'Xls format supports up to 65536 rows
                 If iTotalNumberOfSheets < 1 Then iTotalNumberOfSheets = 1
-                ' Each title is later used as the key in row.Cells, which looks cells up by column
-                ' Name.
+                ' Each given title is later used as the key in row.Cells, which looks cells up by
+                ' column Name; titles taken from the headers use the columns' names as keys.
+                Dim sCellKeys() As String = sColumnTitles
                 If sColumnTitles Is Nothing Then
                     ReDim Preserve sColumnTitles(0)
                     Dim k As Integer = 0
@@ -69,6 +70,7 @@ Public Class clsDGV_to_XLS
                         End If
                         sColumnTitles(UBound(sColumnTitles)) = dgvc.HeaderText
                     Next
+                    sCellKeys = dgv.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name).ToArray()
                 End If
 
                 ' Builds the INSERT column list, e.g. titles {"Name","Size"} give "[Name],[Size]";
@@ -162,12 +164,12 @@ Public Class clsDGV_to_XLS
 
                                 For j = 0 To UBound(sColumnTitles)
                                     ' A cell with no value is inserted as an empty string.
-                                    If row.Cells(sColumnTitles(j)).Value Is Nothing Then
+                                    If row.Cells(sCellKeys(j)).Value Is Nothing Then
                                         ReturnTableList = ReturnTableList & "'" & String.Empty & "',"
                                     Else
                                         ' Single quotes are doubled so the value stays inside the
                                         ' SQL literal, e.g. O'Brien becomes 'O''Brien'.
-                                        ReturnTableList = ReturnTableList & "'" & Replace(row.Cells(sColumnTitles(j)).Value.ToString, "'", "''") & "',"
+                                        ReturnTableList = ReturnTableList & "'" & Replace(row.Cells(sCellKeys(j)).Value.ToString, "'", "''") & "',"
                                     End If
                                 Next
 
@@ -261,7 +263,7 @@ Public Class clsDGV_to_XLS
                 Call objExcel.AddSheet(CStr(i), True)
 
                 ' Resizing to one element clears the array on every sheet pass, so the final list
-                ' holds each header once.
+                ' holds each column's name once.
                 ReDim Preserve sColumnTitles(0)
                 Dim iCol As Integer = 0
                 For Each dgvc As DataGridViewColumn In dgv.Columns()
@@ -275,7 +277,7 @@ Public Class clsDGV_to_XLS
                     If iCol > 1 Then
                         ReDim Preserve sColumnTitles(UBound(sColumnTitles) + 1)
                     End If
-                    sColumnTitles(UBound(sColumnTitles)) = dgvc.HeaderText
+                    sColumnTitles(UBound(sColumnTitles)) = dgvc.Name
                 Next
             Next
         Else
@@ -312,9 +314,8 @@ Public Class clsDGV_to_XLS
             RaiseEvent clsDGV_to_XLS_Event("Row: " & CStr(k - 1) & " of " & dgv.Rows.Count.ToString)
             Try
                 For iColumnTitles As Integer = 0 To UBound(sColumnTitles)
-                    ' A cell whose Value is Nothing throws on ToString, and the remaining cells of
-                    ' that row are left empty.
-                    objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1) = row.Cells(sColumnTitles(iColumnTitles)).Value.ToString
+                    ' A cell whose Value is Nothing is written as an empty string.
+                    objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1) = Convert.ToString(row.Cells(sColumnTitles(iColumnTitles)).Value)
                 Next
             Catch ex As Exception
                 'Prevent corrupt rows from killing the export process
@@ -375,7 +376,7 @@ Public Class clsDGV_to_XLS
                     If iCol > 1 Then
                         ReDim Preserve sColumnTitles(UBound(sColumnTitles) + 1)
                     End If
-                    sColumnTitles(UBound(sColumnTitles)) = dgvc.HeaderText
+                    sColumnTitles(UBound(sColumnTitles)) = dgvc.Name
                 Next
             Next
         Else
@@ -408,13 +409,13 @@ Public Class clsDGV_to_XLS
             RaiseEvent clsDGV_to_XLS_Event("Row: " & CStr(k - 1) & " of " & dgv.Rows.Count.ToString)
             Try
                 For iColumnTitles As Integer = 0 To UBound(sColumnTitles)
-                    objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1) = row.Cells(sColumnTitles(iColumnTitles)).Value.ToString
+                    objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1) = Convert.ToString(row.Cells(sColumnTitles(iColumnTitles)).Value)
                     ' Link column indexes are zero-based positions in sColumnTitles.
                     If iLinkOnColumn1 = iColumnTitles Then
                         objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Hyperlinks.Add( _
                             Anchor:=objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1), _
-                            Address:=row.Cells(sColumnTitles(iColumnTitles)).Value.ToString, _
-                            TextToDisplay:=row.Cells(sColumnTitles(iColumnTitles)).Value.ToString)
+                            Address:=Convert.ToString(row.Cells(sColumnTitles(iColumnTitles)).Value), _
+                            TextToDisplay:=Convert.ToString(row.Cells(sColumnTitles(iColumnTitles)).Value))
                     End If
 
                     ' The address joins the previous column's value and this one, e.g. "docs" and
@@ -423,8 +424,8 @@ Public Class clsDGV_to_XLS
                     If iLinkOnColumn2 = iColumnTitles AndAlso iColumnTitles > 0 Then
                         objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Hyperlinks.Add( _
                             Anchor:=objExcel.MyWorkBook.Sheets(CStr(iSheetNumber)).Cells(iRow, iColumnTitles + 1), _
-                            Address:=row.Cells(sColumnTitles(iColumnTitles - 1)).Value.ToString & "/" & row.Cells(sColumnTitles(iColumnTitles)).Value.ToString, _
-                            TextToDisplay:=row.Cells(sColumnTitles(iColumnTitles)).Value.ToString)
+                            Address:=Convert.ToString(row.Cells(sColumnTitles(iColumnTitles - 1)).Value) & "/" & Convert.ToString(row.Cells(sColumnTitles(iColumnTitles)).Value), _
+                            TextToDisplay:=Convert.ToString(row.Cells(sColumnTitles(iColumnTitles)).Value))
                     End If
                 Next
             Catch ex As Exception

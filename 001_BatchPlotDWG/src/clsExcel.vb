@@ -1258,8 +1258,8 @@ Public Class clsExcel
         Dim p As System.Diagnostics.Process
         For Each p In System.Diagnostics.Process.GetProcessesByName("Excel")
             Try
-                p.Close()
                 p.Kill()
+                p.Close()
                 iReturn += 1
             Catch ex As Exception
             End Try
@@ -1341,15 +1341,17 @@ Public Class clsExcel
 
         '----------
 
-        GetSheet(iSheetNumber)
-
-
-        'do the following for each row on the sheet, until the last row:
-        For iLastRow = 1 To Me.GetLastRow(m_oMySheet.Name)
-            ' No last column is passed, so the last used column is looked up again for each row.
-            ' The first row fixes the table's column count.
-            ReadRow(iLastRow, ImportSheetData, 1)
-        Next iLastRow
+        ' A sheet number the workbook lacks gives Nothing, as a workbook that cannot be opened does.
+        If GetSheet(iSheetNumber) Then
+            'do the following for each row on the sheet, until the last row:
+            For iLastRow = 1 To Me.GetLastRow(m_oMySheet.Name)
+                ' No last column is passed, so the last used column is looked up again for each row.
+                ' The first row fixes the table's column count.
+                ReadRow(iLastRow, ImportSheetData, 1)
+            Next iLastRow
+        Else
+            ImportSheetData = Nothing
+        End If
 
         If bFileWasOpen = False Then CloseWorkbook(False)
         Me.DisplayAlerts = True
@@ -1439,6 +1441,8 @@ Public Class clsExcel
         Do While m_oMySheet.Columns(ColNo + 1).Left - m_oMySheet.Columns(ColNo).Left + 0.1 < nWidth
             m_oMySheet.Columns(ColNo).ColumnWidth = m_oMySheet.Columns(ColNo).ColumnWidth + 0.1    'plus 0.1
         Loop
+
+        m_oExcelApp.ScreenUpdating = True
     End Sub
 
     Public Sub SetRowHeightMM(ByVal RowNo As Long, ByVal mmHeight As Integer)
@@ -1513,7 +1517,7 @@ Public Class clsExcel
                     ' or the workbook is protected.
                     If (objXL.Locked _
                         And objXL.Parent.ProtectContents) _
-                             Or IsProtected(objXL.Parent.Parent) Then Return True
+                             Or objXL.Parent.Parent.ProtectStructure Then Return True
                 Else
                     ' Check every locked cell in the range.                    
                     For Each objElement In objXL
@@ -1521,7 +1525,7 @@ Public Class clsExcel
                         ' or the workbook is protected.
                         If (objElement.Locked _
                             And objElement.Parent.ProtectContents) _
-                            Or IsProtected(objElement.Parent.Parent) Then Return True
+                            Or objElement.Parent.Parent.ProtectStructure Then Return True
                     Next
                 End If
         End Select
