@@ -14,7 +14,7 @@ Partial Public Class Form1
     Private m_cExcel As New clsExcel
     Sub New()
         '--- No need to change anything here! 
-        m_cDGV_to_XLS = New clsDGV_to_XLS("")
+        m_cDGV_to_XLS = New clsDGV_to_XLS(Nothing)
 
         ' Int32.Parse throws if either size or count key is missing or not a whole number; this
         ' runs in the constructor, so the form never opens in that case.

@@ -90,7 +90,14 @@ Partial Public Class Form1
                     ' In preview mode the search result is recorded but the drawing is never
                     ' saved.
                     If radReplace_Text__Replace.Checked = True Then
-                        m_oDBX.Save()
+                        ' A save that fails is reported, as a file that cannot be opened is.
+                        If Not m_oDBX.Save() Then
+                            Dim drNewRow As DataRow = dtResultsByFile.Rows.Add()
+                            drNewRow("Path and File Name") = m_cBatch.dtFiles.Rows(iRow)("Path and File Name").ToString
+                            drNewRow("Status") = "Cannot save file."
+                            m_cBatch.dtFiles.Rows(iRow)("Status") = "Cannot save file."
+                            drNewRow("Date") = Now
+                        End If
                     End If
                 Else
                     'No text match in this file
@@ -162,8 +169,9 @@ Partial Public Class Form1
                                 row.Cells("Status").Value = "Text not found"
                             End If
                         End If
-                        ' Save runs after every selected row, whatever the replace result.
-                        m_oDBX.Save()
+                        ' Save runs after every selected row, whatever the replace result; a save that
+                        ' fails is the row's status.
+                        If Not m_oDBX.Save() Then row.Cells("Status").Value = "Cannot save file"
                     Else
                         row.Cells("Status").Value = "No change"
                     End If
@@ -295,7 +303,7 @@ Partial Public Class Form1
             DisableInterface()
             btnExit.Enabled = True
             btnExit.Text = "Cancel"
-            m_cDGV_to_XLS = New clsDGV_to_XLS(btnExit.Text)
+            m_cDGV_to_XLS = New clsDGV_to_XLS(btnExit)
             If e.Button = MouseButtons.Left Then
                 m_cDGV_to_XLS.WriteDataGridViewToXLS_COM(UserDGV_DragDrop.DataGridView1, 0, 0, Nothing, "")
             ElseIf e.Button = MouseButtons.Right Then

@@ -35,9 +35,8 @@ Partial Public Class Form1
             btnExit.Enabled = True
             btnExit.Text = "Cancel"
 
-            ' The exporter receives the button text at construction, so the text has to be
-            ' "Cancel" before this line.
-            m_cDGV_to_XLS = New clsDGV_to_XLS(btnExit.Text)
+            ' The exporter reads the button's text at each row, so a click on Cancel stops it.
+            m_cDGV_to_XLS = New clsDGV_to_XLS(btnExit)
 
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 m_cDGV_to_XLS.WriteDataGridViewToXLS_COM(Me.UserDGV1_SearchFolders.DataGridView1, 0, 0)
@@ -69,7 +68,7 @@ Partial Public Class Form1
             btnExit.Enabled = True
             btnExit.Text = "Cancel"
 
-            m_cDGV_to_XLS = New clsDGV_to_XLS(btnExit.Text)
+            m_cDGV_to_XLS = New clsDGV_to_XLS(btnExit)
 
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 m_cDGV_to_XLS.WriteDataGridViewToXLS_COM(Me.UserDGV1_BatchResults.DataGridView1, 0, 0)

@@ -1885,9 +1885,12 @@ Public Class clsBatch
                             sOverallErrorDescription = m_oDBX.Change_Xref_Path(dr.Item("FileName").ToString, dr.Item("FileName").ToString, clsUtil.Path_FixTrailingSeparator(m_oForm1.txtXref_RePath__New_Path.Text, "") & Path.GetFileName(dr.Item("FullPath").ToString))
                             If sOverallErrorDescription = "" Then
                                 ' The drawing is saved after each xref that changed. A later
-                                ' failure does not undo earlier changes.
-                                m_oDBX.Save()
-                                dr_Results.Item("Status") = "Xref changed."
+                                ' failure does not undo earlier changes. A save that fails is the status.
+                                If m_oDBX.Save() Then
+                                    dr_Results.Item("Status") = "Xref changed."
+                                Else
+                                    dr_Results.Item("Status") = "Cannot save file."
+                                End If
                             Else
                                 dr_Results.Item("Status") = sOverallErrorDescription
                             End If

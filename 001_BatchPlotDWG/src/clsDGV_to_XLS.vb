@@ -7,10 +7,12 @@ Imports System.IO
 ''' </summary>
 Public Class clsDGV_to_XLS
     Public Event clsDGV_to_XLS_Event(ByVal Text As String)
-    Private m_s_btnExit_Text As String
+    ' The Exit/Cancel button itself: its text is read at each check, so a Cancel click during the
+    ' export is seen.
+    Private m_btnExit As Control
 
-    Public Sub New(ByRef s_btnExit_Text As String)
-        m_s_btnExit_Text = s_btnExit_Text
+    Public Sub New(ByVal btnExit As Control)
+        m_btnExit = btnExit
     End Sub
 
     'export to XLS file using ODBC
@@ -144,7 +146,7 @@ Public Class clsDGV_to_XLS
                             ' Lets the form repaint progress and process button clicks between
                             ' rows.
                             Application.DoEvents()
-                            If m_s_btnExit_Text = "Exit" Then
+                            If m_btnExit.Text = "Exit" Then
                                 ' Exit Sub inside the Try still runs the Finally block, so the
                                 ' connection is closed.
                                 Exit Sub
@@ -306,7 +308,7 @@ Public Class clsDGV_to_XLS
             k += 1
             iRow += 1
             Application.DoEvents()
-            If m_s_btnExit_Text = "Exit" Then
+            If m_btnExit.Text = "Exit" Then
                 ' Leaving the loop early still shows Excel and the finish message with the rows
                 ' written so far.
                 Exit For
@@ -403,7 +405,7 @@ Public Class clsDGV_to_XLS
             k += 1
             iRow += 1
             Application.DoEvents()
-            If m_s_btnExit_Text = "Exit" Then
+            If m_btnExit.Text = "Exit" Then
                 Exit For
             End If
             RaiseEvent clsDGV_to_XLS_Event("Row: " & CStr(k - 1) & " of " & dgv.Rows.Count.ToString)

@@ -14,7 +14,7 @@ Public Class ExcelTests
         dgv.Rows.Add("/tmp/d/B202.dwg", "File not found.")
         ' OK to the "Finished exporting" message.
         Using oCloser As Timer = Closer("OK")
-            Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, Nothing, "")
+            Call New clsDGV_to_XLS(New Button).WriteDataGridViewToXLS_COM(dgv, Nothing, "")
         End Using
 
         Dim oExcel As New clsExcel
@@ -41,9 +41,9 @@ Public Class ExcelTests
         For Each bLinks As Boolean In {False, True}
             Using oCloser As Timer = Closer("OK")
                 If bLinks Then
-                    Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, 0, 0)
+                    Call New clsDGV_to_XLS(New Button).WriteDataGridViewToXLS_COM(dgv, 0, 0)
                 Else
-                    Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, Nothing, "")
+                    Call New clsDGV_to_XLS(New Button).WriteDataGridViewToXLS_COM(dgv, Nothing, "")
                 End If
             End Using
 

@@ -199,13 +199,30 @@ Public Class FileSourcesTests
         dgv.Rows.Add("/d/A101.dwg", "Printed OK.", "2024-05-06")
         dgv.Rows.Add("/d/B202.dwg", "File not found.", "2024-05-07")
         Using oCloser As Timer = Closer("OK")
-            Call New clsDGV_to_XLS("").WriteDataGridViewToXLS_COM(dgv, 0, 0)
+            Call New clsDGV_to_XLS(New Button).WriteDataGridViewToXLS_COM(dgv, 0, 0)
         End Using
 
         Dim oSheet As IXLWorksheet = Book(RunningObjectTable.GetObject(, "Excel.Application").ActiveWorkbook.Name).Worksheet("1")
         Assert.Equal({"/d/B202.dwg", "File not found.", "2024-05-07"}, {oSheet.Cell("A3").GetText(), oSheet.Cell("B3").GetText(), oSheet.Cell("C3").GetText()})
         Assert.Equal("/d/B202.dwg", oSheet.Cell("A3").GetHyperlink().ExternalAddress.OriginalString)
         Assert.False(oSheet.Cell("B3").HasHyperlink)
+    End Sub
+
+    ''' <summary>Cancel clicked once the Drag and Drop list's export has started stops it before its rows.</summary>
+    <Fact>
+    Public Sub ExportToExcel_CancelClickedDuringTheExport_StopsIt()
+        Raise(C(Of UserDGV)("UserDGV_DragDrop").DataGridView1, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {"/d/a.dwg", "/d/b.dwg"}), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+        Dim btnExit As Button = C(Of Button)("btnExit")
+        Using oCancel As New Timer With {.Interval = 1}, oCloser As Timer = Closer("OK")
+            AddHandler oCancel.Tick, Sub()
+                                         If btnExit.Text = "Cancel" Then oCancel.Stop() : Invoke("btnExit_Click", btnExit, EventArgs.Empty)
+                                     End Sub
+            oCancel.Start()
+            Invoke("btnDragDrop_ExportToExcel_MouseUp", Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+        End Using
+
+        Dim oSheet As IXLWorksheet = Book(RunningObjectTable.GetObject(, "Excel.Application").ActiveWorkbook.Name).Worksheet("1")
+        Assert.Equal({"Path and File Name", ""}, {oSheet.Cell("A1").GetFormattedString(), oSheet.Cell("A2").GetFormattedString()})
     End Sub
 
     <Fact>
