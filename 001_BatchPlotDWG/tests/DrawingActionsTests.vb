@@ -369,15 +369,20 @@ Public Class DrawingActionsTests
         Assert.Equal({"0,-28 10,-5", "0,-38 30,-33", "0,-83 40,-43", "0,-89 1,-88"}, asBoxes)
     End Sub
 
-    <Fact>
-    Public Sub InsertAllBlocks_DeletesAnEmptyDefinitionOnYes_AndInsertsTheRest()
-        Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK", "") & Block("WINDOW", Rect(30, 5)))
+    ' The session on sFile, with Insert All Blocks set to offsets 5, 2 and 0, star blocks skipped, no names, no dynamic states.
+    Private Sub StartInsertAllBlocks(sFile As String)
         Start(sFile)
         C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
         C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
         C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
         Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", False)
         Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
+    End Sub
+
+    <Fact>
+    Public Sub InsertAllBlocks_DeletesAnEmptyDefinitionOnYes_AndInsertsTheRest()
+        Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK", "") & Block("WINDOW", Rect(30, 5)))
+        StartInsertAllBlocks(sFile)
 
         Dim dtFiles As DataTable
         Using oYes As Timer = Closer("Yes")
@@ -394,12 +399,7 @@ Public Class DrawingActionsTests
     <Fact>
     Public Sub InsertAllBlocks_AsksAboutEachEmptyDefinition_AfterACancel()
         Dim sFile As String = Drawing("ins.dwg", "", "", "", Block("BLANK1", "") & Block("BLANK2", ""))
-        Start(sFile)
-        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocks").Text = "5"
-        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenBlocksAndBlocksNames").Text = "2"
-        C(Of TextBox)("txtInsertAllBlocks_OffsetBetweenDynamicBlocksStates").Text = "0"
-        Check("chkInsertAllBlocks_SkipStarBlocks", True) : Check("chkInsertAllBlocks_InsertTextWithBlockNames", False)
-        Check("chkInsertAllBlocks_InsertDynamicBlocksInAllTheirStates", False)
+        StartInsertAllBlocks(sFile)
 
         Using oCancel As Timer = Closer("Cancel")
             Run("Active Drawing", "Insert All Blocks")
