@@ -124,7 +124,7 @@ namespace QuariRo.Publish
             DataTable dt = (DataTable)o;
             for (int i = 0; i <= 0; i++)
             {
-                string PublishedURL = PublishData(ref dt);
+                PublishData(ref dt);
             }
         }
 
@@ -179,27 +179,27 @@ namespace QuariRo.Publish
 
                 var jsonSerialiser = new JavaScriptSerializer();
                 string json = jsonSerialiser.Serialize(DataPub1);
-                HttpWebRequest httpWebRequest2 = (HttpWebRequest)WebRequest.Create(PublishURL);
-                httpWebRequest2.Method = "POST";
-                httpWebRequest2.ContentType = "application/json";
+                HttpWebRequest httpWebRequest = (HttpWebRequest)WebRequest.Create(PublishURL);
+                httpWebRequest.Method = "POST";
+                httpWebRequest.ContentType = "application/json";
                 // JSON with no charset declared is UTF-8; the length is that of the UTF-8 bytes.
-                httpWebRequest2.ContentLength = Encoding.UTF8.GetByteCount(json);
+                httpWebRequest.ContentLength = Encoding.UTF8.GetByteCount(json);
 
-                StreamWriter requestWriter2 = new StreamWriter(httpWebRequest2.GetRequestStream(), new UTF8Encoding(false));
-                requestWriter2.Write(json);
-                requestWriter2.Close();
+                StreamWriter requestWriter = new StreamWriter(httpWebRequest.GetRequestStream(), new UTF8Encoding(false));
+                requestWriter.Write(json);
+                requestWriter.Close();
 
-                WebResponse webResponse2 = httpWebRequest2.GetResponse();
-                if (((HttpWebResponse)webResponse2).StatusDescription != "Created")
+                WebResponse webResponse = httpWebRequest.GetResponse();
+                if (((HttpWebResponse)webResponse).StatusDescription != "Created")
                 {
-                    WriteToErrorLog(LogCategory.Warning, ((HttpWebResponse)webResponse2).StatusDescription);
+                    WriteToErrorLog(LogCategory.Warning, ((HttpWebResponse)webResponse).StatusDescription);
                 }
-                Stream webStream2 = webResponse2.GetResponseStream();
-                StreamReader responseReader2 = new StreamReader(webStream2);
-                Console.WriteLine(responseReader2.ReadToEnd());
-                responseReader2.Close();
-                webStream2.Close();
-                webResponse2.Close();
+                Stream webStream = webResponse.GetResponseStream();
+                StreamReader responseReader = new StreamReader(webStream);
+                Console.WriteLine(responseReader.ReadToEnd());
+                responseReader.Close();
+                webStream.Close();
+                webResponse.Close();
                 return PublishURL;
             }
             catch (Exception x)
@@ -234,7 +234,7 @@ namespace QuariRo.Publish
                         m_streamWriter2.Write("Log Type: Start Program");
                         m_streamWriter2.Write("User Name: " + Environment.UserName);
                         m_streamWriter2.Write("Machine Name: " + Environment.MachineName);
-                        m_streamWriter2.Write("OS Version: " + Environment.OSVersion?.ToString() + ", OS SP: " + Environment.OSVersion.ServicePack + ", OS Platform: " + Environment.OSVersion.Platform.ToString() + "-bit, OS Version String: " + Environment.OSVersion.VersionString.ToString());
+                        m_streamWriter2.Write("OS Version: " + Environment.OSVersion?.ToString() + ", OS SP: " + Environment.OSVersion.ServicePack + ", OS Platform: " + Environment.OSVersion.Platform.ToString() + "-bit, OS Version String: " + Environment.OSVersion.VersionString);
                         if (sMsg != string.Empty) m_streamWriter2.Write("Message: " + sMsg);
                         m_streamWriter2.Write("Date/Time: " + DateTime.Now.ToString(sTimeFormat));
                         m_streamWriter2.Write("------------------------------------------------------------------------------------------");
