@@ -1,7 +1,5 @@
 Imports System.Configuration
 Imports LogDataNet
-Imports ClsAcadLateBind
-Imports clsDGV_to_XLS
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
