@@ -270,7 +270,7 @@ AutoCADConnected:
 
         '------ Plot AREAs
         lstPlotArea.Items.Clear()
-        ' The trailing numbers are the values ConvertPlotAreaToListIndex returns, not list
+        ' The trailing numbers are the values ConvertPlotAreaToPlotType returns, not list
         ' positions.
         lstPlotArea.Items.Add("Display") '0
         lstPlotArea.Items.Add("Extents") '1
@@ -372,25 +372,25 @@ AutoCADConnected:
     Private Sub lstPlotArea_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lstPlotArea.SelectedIndexChanged
         ' An empty text, as after a cleared selection, leaves iPlotArea unchanged.
         If Len(lstPlotArea.Text) > 0 Then
-            m_cBatch.iPlotArea = ConvertPlotAreaToListIndex(lstPlotArea.Text)
+            m_cBatch.iPlotArea = ConvertPlotAreaToPlotType(lstPlotArea.Text)
         End If
     End Sub
     ''' <summary>
     ''' Maps the displayed name to the stored value, not to its list position: Layout is 5, Window
     ''' is 4, nothing gives 3, and an unknown name gives -1.
     ''' </summary>
-    Private Function ConvertPlotAreaToListIndex(ByRef sPlotArea As String) As Integer
+    Private Function ConvertPlotAreaToPlotType(ByRef sPlotArea As String) As Integer
         Select Case sPlotArea
             Case "Display"
-                Return 0
+                Return ClsAcadLateBind.acDisplay
             Case "Extents"
-                Return 1
+                Return ClsAcadLateBind.acExtents
             Case "Limits"
-                Return 2
+                Return ClsAcadLateBind.acLimits
             Case "Layout"
-                Return 5
+                Return ClsAcadLateBind.acLayout
             Case "Window"
-                Return 4
+                Return ClsAcadLateBind.acWindow
             Case Else
                 Return -1
         End Select
