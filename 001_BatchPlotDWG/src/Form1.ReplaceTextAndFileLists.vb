@@ -243,10 +243,10 @@ Partial Public Class Form1
                 ' "4", and SelectedValue returns a string.
                 dtBar_Code_Types.Columns.Add("User_Code")
                 dtBar_Code_Types.Columns.Add("Internal_Code")
-                dtBar_Code_Types.Rows.Add("Code 39", 4)
-                dtBar_Code_Types.Rows.Add("Code 128", 16)
-                dtBar_Code_Types.Rows.Add("PDF 417", 1024)
-                dtBar_Code_Types.Rows.Add("QR code", 2048)
+                dtBar_Code_Types.Rows.Add("Code 39", CInt(ZXing.BarcodeFormat.CODE_39))
+                dtBar_Code_Types.Rows.Add("Code 128", CInt(ZXing.BarcodeFormat.CODE_128))
+                dtBar_Code_Types.Rows.Add("PDF 417", CInt(ZXing.BarcodeFormat.PDF_417))
+                dtBar_Code_Types.Rows.Add("QR code", CInt(ZXing.BarcodeFormat.QR_CODE))
                 cboBarCodes_Type.DisplayMember = "User_Code"
                 cboBarCodes_Type.ValueMember = "Internal_Code"
                 ' Binding the DataSource changes the displayed text, so the current text is saved
