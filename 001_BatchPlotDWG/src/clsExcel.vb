@@ -1116,7 +1116,7 @@ Public Class clsExcel
 
                 ' Saving first binds the workbook to a_sFilename, so the plain Save at the end
                 ' writes there.
-                oBook.SaveAs(a_sFilename, , , , , , 1, , , , )
+                oBook.SaveAs(a_sFilename, , , , , , xlNoChange, , , , )
 
                 oSheet = oExcel.ActiveWorkbook.ActiveSheet
                 Dim l_sStartRange As String = "A1"
