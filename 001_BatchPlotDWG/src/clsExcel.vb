@@ -1318,7 +1318,7 @@ Public Class clsExcel
     Public Function ImportSheetData(ByVal sFilePathAndName As String, _
                                 ByVal iSheetNumber As Int32) As DataTable
         'this function is OBSOLETE, for back-compatibility:
-        Dim bFileWasOpen As Boolean, iLastRow As Integer
+        Dim bFileWasOpen As Boolean, iRow As Integer
 
         'This functon returns a datatable 'object' :
         ImportSheetData = New DataTable
@@ -1344,11 +1344,11 @@ Public Class clsExcel
         ' A sheet number the workbook lacks gives Nothing, as a workbook that cannot be opened does.
         If GetSheet(iSheetNumber) Then
             'do the following for each row on the sheet, until the last row:
-            For iLastRow = 1 To Me.GetLastRow(m_oMySheet.Name)
+            For iRow = 1 To Me.GetLastRow(m_oMySheet.Name)
                 ' No last column is passed, so the last used column is looked up again for each row.
                 ' The first row fixes the table's column count.
-                ReadRow(iLastRow, ImportSheetData, 1)
-            Next iLastRow
+                ReadRow(iRow, ImportSheetData, 1)
+            Next iRow
         Else
             ImportSheetData = Nothing
         End If
