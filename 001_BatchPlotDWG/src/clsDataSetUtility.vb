@@ -48,7 +48,7 @@ Public Module clsDataSetUtility
         If FieldNames Is Nothing OrElse FieldNames.Length = 0 Then Throw New ArgumentNullException("FieldNames")
 
         ' All entries start as Nothing, so the first sorted row never matches and is always added.
-        Dim DGVlastValues() As Object = New Object(FieldNames.Length - 1) {}
+        Dim lastValues() As Object = New Object(FieldNames.Length - 1) {}
         Dim dt As DataTable = New DataTable()
 
         ' Add the New columns to the DataTable.
@@ -58,9 +58,9 @@ Public Module clsDataSetUtility
 
         ' Populate the table With distinct values.
         For Each dr As DataRow In SourceTable.Select("", String.Join(", ", FieldNames))
-            If Not fieldValuesAreEqual(DGVlastValues, dr, FieldNames) Then
+            If Not fieldValuesAreEqual(lastValues, dr, FieldNames) Then
                 dt.Rows.Add(createRowClone(dr, dt.NewRow(), FieldNames))
-                setLastValues(DGVlastValues, dr, FieldNames)
+                setLastValues(lastValues, dr, FieldNames)
             End If
         Next
 
