@@ -16,7 +16,6 @@ Public Class clsError
         Dim sMessage As String = ""
 
         If sCustomMessage <> "" Then
-            Dim sT As String = sCustomMessage & vbNewLine
             sMessage = sCustomMessage & vbNewLine
         End If
 
