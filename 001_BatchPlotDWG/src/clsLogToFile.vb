@@ -159,7 +159,7 @@ Public Module clsLogToFile
         For Each a As Assembly In My.Application.Info.LoadedAssemblies
             userAssemblies.Add(a)
         Next
-        Dim a1 As New AsmComparer
+        Dim oAsmComparer As New AsmComparer
 
         For Each asm As Assembly In userAssemblies
             ' The program's own executable is left out. Paths are compared without regard to case,
