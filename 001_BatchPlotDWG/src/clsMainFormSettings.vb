@@ -81,14 +81,14 @@ Public Class clsMainFormSettings
         ' A property passed ByRef is written back by VB when the call returns, which is how each
         ' form property is restored.
         AddGetMySetting(FormName & SN_WinState, CType(MyForm, Form).WindowState, , True)
-        AddGetMySetting(FormName & SN_WinLocation, CType(MyForm, Control).Location, , True)
-        AddGetMySetting(FormName & SN_WinSize, CType(MyForm, Control).Size, , True)
+        AddGetMySetting(FormName & SN_WinLocation, MyForm.Location, , True)
+        AddGetMySetting(FormName & SN_WinSize, MyForm.Size, , True)
         ' Example: a saved location of (-8, 40) becomes (0, 40). A saved size below 200 x 100 is
         ' raised to that minimum.
-        If (CType(MyForm, Control).Location.X < 0) Then CType(MyForm, Control).Location = New Point(0, CType(MyForm, Control).Location.Y)
-        If (CType(MyForm, Control).Location.Y < 0) Then CType(MyForm, Control).Location = New Point(CType(MyForm, Control).Location.X, 0)
-        If (CType(MyForm, Control).Size.Width < 200) Then CType(MyForm, Control).Size = New Size(200, CType(MyForm, Control).Size.Height)
-        If (CType(MyForm, Control).Size.Height < 100) Then CType(MyForm, Control).Size = New Size(CType(MyForm, Control).Size.Width, 100)
+        If (MyForm.Location.X < 0) Then MyForm.Location = New Point(0, MyForm.Location.Y)
+        If (MyForm.Location.Y < 0) Then MyForm.Location = New Point(MyForm.Location.X, 0)
+        If (MyForm.Size.Width < 200) Then MyForm.Size = New Size(200, MyForm.Size.Height)
+        If (MyForm.Size.Height < 100) Then MyForm.Size = New Size(MyForm.Size.Width, 100)
 
         GetSettingsReccursive(MyForm)
 
