@@ -482,7 +482,7 @@ Public Class AcadDocument
     ' <page setup> [Yes] (copies a named page setup from the drawing's file, replacing one of that
     ' name). Each vbCr ends one input, as Enter would.
     Public Sub SendCommand(Command As String)
-        Dim asInput As New Queue(Of String)(Command.Split(ChrW(13)))
+        Dim asInput As New Queue(Of String)(Command.Split(ControlChars.Cr))
         Do While asInput.Count > 0
             Select Case asInput.Dequeue().Trim().ToUpperInvariant()
                 Case "LAYOUT"
