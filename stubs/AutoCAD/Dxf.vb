@@ -83,20 +83,9 @@ Friend Class DxfItem
         Values.Insert(iAt, Dxf.Str(oValue))
     End Sub
 
-    Public Sub Remove(iCode As Integer)
-        Dim i As Integer = Find(iCode)
-        If i >= 0 Then Codes.RemoveAt(i) : Values.RemoveAt(i)
-    End Sub
-
     Public Function Point(iCode As Integer) As Double()
         Return New Double() {GetD(iCode, 0), GetD(iCode + 10, 0), GetD(iCode + 20, 0)}
     End Function
-
-    Public Sub SetPoint(iCode As Integer, adPoint As Double())
-        SetV(iCode, adPoint(0))
-        SetV(iCode + 10, adPoint(1))
-        SetV(iCode + 20, If(adPoint.Length > 2, adPoint(2), 0.0))
-    End Sub
 
     Public Function Clone() As DxfItem
         Dim o As New DxfItem
