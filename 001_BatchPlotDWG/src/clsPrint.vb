@@ -297,8 +297,7 @@ Public Class clsPrint
                 ' Matches the PaperKind name, e.g. "A4". The last match wins, and with no match
                 ' the printer's default paper stays.
                 If PrintDocument1.PrinterSettings.PaperSizes(i).Kind.ToString() = sPaperName Then
-                    Dim changed As PaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
-                    PrintDocument1.DefaultPageSettings.PaperSize = CType(changed, PaperSize)
+                    PrintDocument1.DefaultPageSettings.PaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
                 End If
             Next
             PrintDocument1.Print()
@@ -315,30 +314,30 @@ Public Class clsPrint
     Friend Shared WithEvents PrintDocument1 As New System.Drawing.Printing.PrintDocument
 
     Private Shared Sub GraphicPrint(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
-        Dim image = Global.System.Drawing.Image.FromFile(CType(m_sPathFileNameExt, String))
+        Dim image = Global.System.Drawing.Image.FromFile(m_sPathFileNameExt)
         ' Converts pixels to hundredths of an inch, the unit of MarginBounds. For example, 3000 px
         ' at 300 dpi gives 1000, which is 10 inches.
         Dim imgWidth As Double = image.Width * 100 / image.HorizontalResolution
         Dim imgHeight As Double = image.Height * 100 / image.VerticalResolution
 
-        Dim xc As Double = CType(imgWidth / e.MarginBounds.Width, Double)
-        Dim yc As Double = CType(imgHeight / e.MarginBounds.Height, Double)
+        Dim xc As Double = imgWidth / e.MarginBounds.Width
+        Dim yc As Double = imgHeight / e.MarginBounds.Height
         ' Both sides are divided by the larger factor, so both fit, keeping the aspect ratio. Images
         ' within the margins are drawn at natural size and never enlarged.
         If xc > 1 Or yc > 1 Then
             If xc > yc Then
-                imgWidth = CType(imgWidth / xc, Double)
-                imgHeight = CType(imgHeight / xc, Double)
+                imgWidth = imgWidth / xc
+                imgHeight = imgHeight / xc
             Else
-                imgWidth = CType(imgWidth / yc, Double)
-                imgHeight = CType(imgHeight / yc, Double)
+                imgWidth = imgWidth / yc
+                imgHeight = imgHeight / yc
             End If
         End If
 
         ' The page being printed keeps the orientation set before Print (bLandscape): a change here
         ' comes too late for it. PrintPage never sets HasMorePages, so each Print call produces one
         ' page.
-        If CType((image.Width), Integer) > CType(image.Height, Integer) Then
+        If image.Width > image.Height Then
             e.PageSettings.Landscape = True
         Else
             e.PageSettings.Landscape = False
