@@ -77,27 +77,27 @@ Public Class clsPrint
 
     Shared Function SendBytesToPrinter(ByVal szPrinterName As String, ByVal pBytes As IntPtr,
     ByVal dwCount As Int32, ByVal szFileName As String) As Boolean
-        Dim sFile As IntPtr
-        Dim fi As DOCINFOW = New DOCINFOW() With {
+        Dim hPrinter As IntPtr
+        Dim di As DOCINFOW = New DOCINFOW() With {
     .pDocName = szFileName,
     .pDataType = "RAW"
 }
-        Dim retVal As Int32
+        Dim dwWritten As Int32
         Dim bSuccess As Boolean = False
 
         ' Try opening printer and if successful - do more.
-        If OpenPrinter(szPrinterName, sFile, 0) Then
+        If OpenPrinter(szPrinterName, hPrinter, 0) Then
             ' Each End or Close call runs only when its matching Start or Open succeeded. The
             ' result is True only if WritePrinter itself succeeded.
-            If StartDocPrinter(sFile, 1, fi) Then
-                If StartPagePrinter(sFile) Then
-                    bSuccess = WritePrinter(sFile, pBytes, dwCount, retVal)
-                    EndPagePrinter(sFile)
+            If StartDocPrinter(hPrinter, 1, di) Then
+                If StartPagePrinter(hPrinter) Then
+                    bSuccess = WritePrinter(hPrinter, pBytes, dwCount, dwWritten)
+                    EndPagePrinter(hPrinter)
                 End If
-                EndDocPrinter(sFile)
+                EndDocPrinter(hPrinter)
             End If
 
-            ClosePrinter(sFile)
+            ClosePrinter(hPrinter)
         End If
 
         If bSuccess = False Then
@@ -114,19 +114,19 @@ Public Class clsPrint
 
         Dim fs = New FileStream(szFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         ' The length is later converted to Int32, so files must be under 2 GB.
-        Dim constBytes = New BinaryReader(fs).ReadBytes(fs.Length)
+        Dim bytes = New BinaryReader(fs).ReadBytes(fs.Length)
         fs.Close()
 
         ' Open the file.
         Dim pUnmanagedBytes As IntPtr
         Dim bSuccess As Boolean
 
-        pUnmanagedBytes = Marshal.AllocCoTaskMem(constBytes.Length)
-        Marshal.Copy(constBytes, 0, pUnmanagedBytes, constBytes.Length)
+        pUnmanagedBytes = Marshal.AllocCoTaskMem(bytes.Length)
+        Marshal.Copy(bytes, 0, pUnmanagedBytes, bytes.Length)
 
         ' Send the file to the printer.
         For i As Int32 = 1 To iCopies
-            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, constBytes.Length, szFileName)
+            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, bytes.Length, szFileName)
         Next
 
         Marshal.FreeCoTaskMem(pUnmanagedBytes)
