@@ -224,9 +224,7 @@ Public Class clsBatch
             ' opening the CAD application, and none of the sheet options below apply to them.
             If Path.GetExtension(dtFiles.Rows(i).Item("Path and File Name").ToString).ToUpper = ".PLT" Then
 
-                Dim sPrinter As String = m_sPrinterName
-                Dim sDrawing As String = dtFiles.Rows(i).Item("Path and File Name").ToString
-                If SendToPloter(sPrinter, sDrawing) Then
+                If SendToPloter(m_sPrinterName, dtFiles.Rows(i).Item("Path and File Name").ToString) Then
                     dtFiles.Rows(i).Item("Status") = "Printed OK."
                     System.Windows.Forms.Application.DoEvents()
                 Else
