@@ -266,8 +266,8 @@ Public Class clsBatch
                     ' case leaves the loop with Exit For, so only one mode runs per drawing.
                     For Each cNtrl As Control In m_cntrPrintSheetOptions
                         If cNtrl.GetType Is GetType(System.Windows.Forms.RadioButton) Then
-                            Dim st As System.Windows.Forms.RadioButton = CType(cNtrl, System.Windows.Forms.RadioButton)
-                            If st.Checked = True Then
+                            Dim radOption As System.Windows.Forms.RadioButton = CType(cNtrl, System.Windows.Forms.RadioButton)
+                            If radOption.Checked = True Then
                                 Select Case cNtrl.Name
                                     Case "Option21"
                                         SetOrAddActiveDoc() : SetStatusAndPrint(dtFiles.Rows(i), m_oForm1)
@@ -409,8 +409,8 @@ Public Class clsBatch
 
                 For Each cNtrl As Control In m_cntrPrintSheetOptions
                     If cNtrl.GetType Is GetType(System.Windows.Forms.RadioButton) Then
-                        Dim st As System.Windows.Forms.RadioButton = CType(cNtrl, System.Windows.Forms.RadioButton)
-                        If st.Checked = True Then
+                        Dim radOption As System.Windows.Forms.RadioButton = CType(cNtrl, System.Windows.Forms.RadioButton)
+                        If radOption.Checked = True Then
                             Select Case cNtrl.Name
                                 Case "Option21"
                                     SetOrAddActiveDoc() : SetStatusAndPrint(dtFiles.Rows(i), m_oForm1)
