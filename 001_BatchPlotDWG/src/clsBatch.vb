@@ -863,7 +863,7 @@ Public Class clsBatch
 
         ' The clone has dtFiles' columns but no rows. It collects failed openings and the values
         ' read, and the grid shows it instead of dtFiles.
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
 
         System.Windows.Forms.Application.DoEvents()
@@ -872,7 +872,7 @@ Public Class clsBatch
 
         ' Rebinding happens after SetUserDGV1_BatchResults, because that call binds dtFiles and
         ' sets column widths that need its columns.
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
         For i = 0 To dtFiles.Rows.Count - 1
 
@@ -887,7 +887,7 @@ Public Class clsBatch
                     System.Windows.Forms.Application.DoEvents()
                     If Not OpenDWG(dtFiles.Rows(i).Item("Path and File Name").ToString, False) Then
                         dtFiles.Rows(i).Item("Status") = "Cannot open file."
-                        Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                        Dim dr As DataRow = dtBatchResults.Rows.Add
                         dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                         dr.Item("Status") = "Cannot open file."
                         dr.Item("Date") = Now()
@@ -903,7 +903,7 @@ Public Class clsBatch
                 dtFiles.Rows(i).Item("Status") = "Reading..."
                 System.Windows.Forms.Application.DoEvents()
 
-                If Get_All_Variables(dtFiles.Rows(i).Item("Path and File Name").ToString, dtVars, dtFiles_Reults) Then
+                If Get_All_Variables(dtFiles.Rows(i).Item("Path and File Name").ToString, dtVars, dtBatchResults) Then
                     dtFiles.Rows(i).Item("Status") = "Read OK."
                 Else
                     dtFiles.Rows(i).Item("Status") = "Error!"
@@ -1069,13 +1069,13 @@ Public Class clsBatch
 
         ' Built after the optional columns are added, so the results table has the entity columns
         ' only when that box is checked.
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
         System.Windows.Forms.Application.DoEvents()
 
         SetUserDGV1_BatchResults(m_oForm1.UserDGV1_BatchResults.DataGridView1) ' 1. Must set the properties of the Datagrid before anything else.
 
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
         For i = 0 To dtFiles.Rows.Count - 1
 
@@ -1090,7 +1090,7 @@ Public Class clsBatch
                     System.Windows.Forms.Application.DoEvents()
                     If Not OpenDWG(dtFiles.Rows(i).Item("Path and File Name").ToString, False) Then
                         dtFiles.Rows(i).Item("Status") = "Cannot open file."
-                        Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                        Dim dr As DataRow = dtBatchResults.Rows.Add
                         dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                         dr.Item("Status") = "Cannot open file."
                         dr.Item("Date") = Now()
@@ -1108,7 +1108,7 @@ Public Class clsBatch
                 dtFiles.Rows(i).Item("Status") = "Reading..."
                 System.Windows.Forms.Application.DoEvents()
 
-                Dim sRet As String = List_Block_Definitions(dtFiles_Reults, m_oForm1.chkListBlockDefinitions_IncludeXref, m_oForm1.chkListBlockDefinitions_ListEntitiesPropertiesInsideBlocks, m_oForm1.chkListBlockDefinitions_DetectEmptyBlockDefinition)
+                Dim sRet As String = List_Block_Definitions(dtBatchResults, m_oForm1.chkListBlockDefinitions_IncludeXref, m_oForm1.chkListBlockDefinitions_ListEntitiesPropertiesInsideBlocks, m_oForm1.chkListBlockDefinitions_DetectEmptyBlockDefinition)
 
                 If sRet = "" Then
                     dtFiles.Rows(i).Item("Status") = "Read OK."
@@ -1150,13 +1150,13 @@ Public Class clsBatch
         dtFiles.Columns.Add("Old block definition name", GetType(System.String))
         dtFiles.Columns.Add("New block definition name", GetType(System.String))
 
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
         System.Windows.Forms.Application.DoEvents()
 
         SetUserDGV1_BatchResults(m_oForm1.UserDGV1_BatchResults.DataGridView1) ' 1. Must set the properties of the Datagrid before anything else.
 
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
         Dim dtOldKey As New DataTable
         Dim dtNewKey As New DataTable
@@ -1203,7 +1203,7 @@ Public Class clsBatch
 
                 ' The rename result is not written to the row, so on success the status stays
                 ' "Reading...".
-                Dim sRet As String = Rename_Block_Definitions(dtFiles_Reults, dtOldKey, dtNewKey, m_oForm1.UserDGV1_BatchResults.DataGridView1)
+                Dim sRet As String = Rename_Block_Definitions(dtBatchResults, dtOldKey, dtNewKey, m_oForm1.UserDGV1_BatchResults.DataGridView1)
 
             End If
 
@@ -1223,7 +1223,7 @@ Public Class clsBatch
 #Region " Batch  - List Block References "
 
     ''' <summary>
-    ''' Lists every block reference into dtFiles_Reults. dtFiles must not already have any of the
+    ''' Lists every block reference into dtBatchResults. dtFiles must not already have any of the
     ''' columns added below.
     ''' </summary>
     Public Function StartBatch_List_Block_References() As Boolean
@@ -1273,13 +1273,13 @@ Public Class clsBatch
 
 
 
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
         System.Windows.Forms.Application.DoEvents()
 
         SetUserDGV1_BatchResults(m_oForm1.UserDGV1_BatchResults.DataGridView1) ' 1. Must set the properties of the Datagrid before anything else.
 
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
         For i = 0 To dtFiles.Rows.Count - 1
 
@@ -1294,7 +1294,7 @@ Public Class clsBatch
                     System.Windows.Forms.Application.DoEvents()
                     If Not OpenDWG(dtFiles.Rows(i).Item("Path and File Name").ToString, False) Then
                         dtFiles.Rows(i).Item("Status") = "Cannot open file."
-                        Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                        Dim dr As DataRow = dtBatchResults.Rows.Add
                         dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                         dr.Item("Status") = "Cannot open file."
                         dr.Item("Date") = Now()
@@ -1310,7 +1310,7 @@ Public Class clsBatch
                 dtFiles.Rows(i).Item("Status") = "Reading..."
                 System.Windows.Forms.Application.DoEvents()
 
-                Dim sRet As String = List_Block_References(dtFiles_Reults, m_oForm1.chkListBlockReferences_ListAttributes, m_oForm1.chkListBlockReferences_DetectEmptyBlockReferences)
+                Dim sRet As String = List_Block_References(dtBatchResults, m_oForm1.chkListBlockReferences_ListAttributes, m_oForm1.chkListBlockReferences_DetectEmptyBlockReferences)
 
                 If sRet = "" Then
                     dtFiles.Rows(i).Item("Status") = "Read OK."
@@ -1359,13 +1359,13 @@ Public Class clsBatch
         dtFiles.Columns.Add("Model or Paper Space", GetType(System.String))
         dtFiles.Columns.Add("Layer", GetType(System.String))
 
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
         System.Windows.Forms.Application.DoEvents()
 
         SetUserDGV1_BatchResults(m_oForm1.UserDGV1_BatchResults.DataGridView1) ' 1. Must set the properties of the Datagrid before anything else.
 
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
         For i = 0 To dtFiles.Rows.Count - 1
 
@@ -1380,7 +1380,7 @@ Public Class clsBatch
                     System.Windows.Forms.Application.DoEvents()
                     If Not OpenDWG(dtFiles.Rows(i).Item("Path and File Name").ToString, False) Then
                         dtFiles.Rows(i).Item("Status") = "Cannot open file."
-                        Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                        Dim dr As DataRow = dtBatchResults.Rows.Add
                         dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                         dr.Item("Status") = "Cannot open file."
                         dr.Item("Date") = Now()
@@ -1399,7 +1399,7 @@ Public Class clsBatch
 
                 ' Called right before Replace_Blocks on the drawing that is active at this point.
                 GetObjectLayoutName()
-                Dim sRet As String = Replace_Blocks(dtFiles_Reults, m_oForm1.txtReplaceBlocks_SourceDrawing.Text, m_oForm1.chkReplaceBlocks_ModelSpace, m_oForm1.chkReplaceBlocks_AllPaperSpaces, m_oForm1.radReplaceBlocks_PreserveExistingAttValues, m_oForm1.chkReplaceBlocks_DeleteMatchedReferences, m_oForm1.chkReplaceBlocks_DeleteMatchedDefinitions, m_oForm1.chkReplaceBlocks_PreserveDynamicPropValues, m_oForm1.txtReplaceBlocks_Suffix.Text)
+                Dim sRet As String = Replace_Blocks(dtBatchResults, m_oForm1.txtReplaceBlocks_SourceDrawing.Text, m_oForm1.chkReplaceBlocks_ModelSpace, m_oForm1.chkReplaceBlocks_AllPaperSpaces, m_oForm1.radReplaceBlocks_PreserveExistingAttValues, m_oForm1.chkReplaceBlocks_DeleteMatchedReferences, m_oForm1.chkReplaceBlocks_DeleteMatchedDefinitions, m_oForm1.chkReplaceBlocks_PreserveDynamicPropValues, m_oForm1.txtReplaceBlocks_Suffix.Text)
 
                 If sRet = "" Then
                     dtFiles.Rows(i).Item("Status") = "Read OK."
@@ -1603,13 +1603,13 @@ Public Class clsBatch
         dtFiles.Columns.Add("Data Type", GetType(System.String))
         dtFiles.Columns.Add("Data Value", GetType(System.String))
 
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
         System.Windows.Forms.Application.DoEvents()
 
         SetUserDGV1_BatchResults(m_oForm1.UserDGV1_BatchResults.DataGridView1) ' 1. Must set the properties of the Datagrid before anything else.
 
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
         For i = 0 To dtFiles.Rows.Count - 1
 
@@ -1624,7 +1624,7 @@ Public Class clsBatch
                     System.Windows.Forms.Application.DoEvents()
                     If Not OpenDWG(dtFiles.Rows(i).Item("Path and File Name").ToString, False) Then
                         dtFiles.Rows(i).Item("Status") = "Cannot open file."
-                        Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                        Dim dr As DataRow = dtBatchResults.Rows.Add
                         dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                         dr.Item("Status") = "Cannot open file."
                         dr.Item("Date") = Now()
@@ -1640,7 +1640,7 @@ Public Class clsBatch
                 dtFiles.Rows(i).Item("Status") = "Reading..."
                 System.Windows.Forms.Application.DoEvents()
 
-                Dim sRet As String = List_XData(dtFiles_Reults, m_oForm1.txtListXData_ApplicationName.Text)
+                Dim sRet As String = List_XData(dtBatchResults, m_oForm1.txtListXData_ApplicationName.Text)
 
                 If sRet = "" Then
                     dtFiles.Rows(i).Item("Status") = "Read OK."
@@ -1818,13 +1818,13 @@ Public Class clsBatch
         dtFiles.Columns.Add("Old Xref Path", GetType(System.String))
         dtFiles.Columns.Add("New Xref Path", GetType(System.String))
 
-        Dim dtFiles_Reults As DataTable = dtFiles.Clone
+        Dim dtBatchResults As DataTable = dtFiles.Clone
 
         System.Windows.Forms.Application.DoEvents()
 
         SetUserDGV1_BatchResults(m_oForm1.UserDGV1_BatchResults.DataGridView1) ' 1. Must set the properties of the Datagrid before anything else.
 
-        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtFiles_Reults
+        m_oForm1.UserDGV1_BatchResults.DataGridView1.DataSource = dtBatchResults
 
 
         For i = 0 To dtFiles.Rows.Count - 1
@@ -1843,13 +1843,13 @@ Public Class clsBatch
                 System.Windows.Forms.Application.DoEvents()
                 If m_oDBX.OpenDoc(dtFiles.Rows(i).Item("Path and File Name").ToString) = False Then
                     dtFiles.Rows(i).Item("Status") = "Cannot open file."
-                    Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                    Dim dr As DataRow = dtBatchResults.Rows.Add
                     dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                     dr.Item("Status") = "Cannot open file."
                     dr.Item("Date") = Now()
                 End If
             Else
-                Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                Dim dr As DataRow = dtBatchResults.Rows.Add
                 dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                 dr.Item("Status") = "File not found."
                 dr.Item("Date") = Now()
@@ -1869,7 +1869,7 @@ Public Class clsBatch
                     If Not dt Is Nothing Then
                         For Each dr As DataRow In dt.Rows
                             sOverallErrorDescription = ""
-                            Dim dr_Results As DataRow = dtFiles_Reults.Rows.Add
+                            Dim dr_Results As DataRow = dtBatchResults.Rows.Add
                             dr_Results.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                             dr_Results.Item("Status") = "Read OK."
                             dr_Results.Item("Old Xref Path") = dr.Item("FullPath").ToString
@@ -1896,7 +1896,7 @@ Public Class clsBatch
                         Next
                     Else
 
-                        Dim dr As DataRow = dtFiles_Reults.Rows.Add
+                        Dim dr As DataRow = dtBatchResults.Rows.Add
                         dr.Item("Path and File Name") = dtFiles.Rows(i).Item("Path and File Name").ToString
                         dr.Item("Status") = "No Xref found."
                         dr.Item("Date") = Now()
