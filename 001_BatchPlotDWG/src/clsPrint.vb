@@ -77,27 +77,27 @@ Public Class clsPrint
 
     Shared Function SendBytesToPrinter(ByVal szPrinterName As String, ByVal pBytes As IntPtr,
     ByVal dwCount As Int32, ByVal szFileName As String) As Boolean
-        Dim sFile As IntPtr
-        Dim fi As DOCINFOW = New DOCINFOW() With {
+        Dim hPrinter As IntPtr
+        Dim di As DOCINFOW = New DOCINFOW() With {
     .pDocName = szFileName,
     .pDataType = "RAW"
 }
-        Dim retVal As Int32
+        Dim dwWritten As Int32
         Dim bSuccess As Boolean = False
 
         ' Try opening printer and if successful - do more.
-        If OpenPrinter(szPrinterName, sFile, 0) Then
+        If OpenPrinter(szPrinterName, hPrinter, 0) Then
             ' Each End or Close call runs only when its matching Start or Open succeeded. The
             ' result is True only if WritePrinter itself succeeded.
-            If StartDocPrinter(sFile, 1, fi) Then
-                If StartPagePrinter(sFile) Then
-                    bSuccess = WritePrinter(sFile, pBytes, dwCount, retVal)
-                    EndPagePrinter(sFile)
+            If StartDocPrinter(hPrinter, 1, di) Then
+                If StartPagePrinter(hPrinter) Then
+                    bSuccess = WritePrinter(hPrinter, pBytes, dwCount, dwWritten)
+                    EndPagePrinter(hPrinter)
                 End If
-                EndDocPrinter(sFile)
+                EndDocPrinter(hPrinter)
             End If
 
-            ClosePrinter(sFile)
+            ClosePrinter(hPrinter)
         End If
 
         If bSuccess = False Then
@@ -114,19 +114,19 @@ Public Class clsPrint
 
         Dim fs = New FileStream(szFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         ' The length is later converted to Int32, so files must be under 2 GB.
-        Dim constBytes = New BinaryReader(fs).ReadBytes(fs.Length)
+        Dim bytes = New BinaryReader(fs).ReadBytes(fs.Length)
         fs.Close()
 
         ' Open the file.
         Dim pUnmanagedBytes As IntPtr
         Dim bSuccess As Boolean
 
-        pUnmanagedBytes = Marshal.AllocCoTaskMem(constBytes.Length)
-        Marshal.Copy(constBytes, 0, pUnmanagedBytes, constBytes.Length)
+        pUnmanagedBytes = Marshal.AllocCoTaskMem(bytes.Length)
+        Marshal.Copy(bytes, 0, pUnmanagedBytes, bytes.Length)
 
         ' Send the file to the printer.
         For i As Int32 = 1 To iCopies
-            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, constBytes.Length, szFileName)
+            bSuccess = SendBytesToPrinter(szPrinterName, pUnmanagedBytes, bytes.Length, szFileName)
         Next
 
         Marshal.FreeCoTaskMem(pUnmanagedBytes)
@@ -297,8 +297,7 @@ Public Class clsPrint
                 ' Matches the PaperKind name, e.g. "A4". The last match wins, and with no match
                 ' the printer's default paper stays.
                 If PrintDocument1.PrinterSettings.PaperSizes(i).Kind.ToString() = sPaperName Then
-                    Dim changed As PaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
-                    PrintDocument1.DefaultPageSettings.PaperSize = CType(changed, PaperSize)
+                    PrintDocument1.DefaultPageSettings.PaperSize = PrintDocument1.PrinterSettings.PaperSizes(i)
                 End If
             Next
             PrintDocument1.Print()
@@ -315,30 +314,30 @@ Public Class clsPrint
     Friend Shared WithEvents PrintDocument1 As New System.Drawing.Printing.PrintDocument
 
     Private Shared Sub GraphicPrint(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
-        Dim image = Global.System.Drawing.Image.FromFile(CType(m_sPathFileNameExt, String))
+        Dim image = Global.System.Drawing.Image.FromFile(m_sPathFileNameExt)
         ' Converts pixels to hundredths of an inch, the unit of MarginBounds. For example, 3000 px
         ' at 300 dpi gives 1000, which is 10 inches.
         Dim imgWidth As Double = image.Width * 100 / image.HorizontalResolution
         Dim imgHeight As Double = image.Height * 100 / image.VerticalResolution
 
-        Dim xc As Double = CType(imgWidth / e.MarginBounds.Width, Double)
-        Dim yc As Double = CType(imgHeight / e.MarginBounds.Height, Double)
+        Dim xc As Double = imgWidth / e.MarginBounds.Width
+        Dim yc As Double = imgHeight / e.MarginBounds.Height
         ' Both sides are divided by the larger factor, so both fit, keeping the aspect ratio. Images
         ' within the margins are drawn at natural size and never enlarged.
         If xc > 1 Or yc > 1 Then
             If xc > yc Then
-                imgWidth = CType(imgWidth / xc, Double)
-                imgHeight = CType(imgHeight / xc, Double)
+                imgWidth = imgWidth / xc
+                imgHeight = imgHeight / xc
             Else
-                imgWidth = CType(imgWidth / yc, Double)
-                imgHeight = CType(imgHeight / yc, Double)
+                imgWidth = imgWidth / yc
+                imgHeight = imgHeight / yc
             End If
         End If
 
         ' The page being printed keeps the orientation set before Print (bLandscape): a change here
         ' comes too late for it. PrintPage never sets HasMorePages, so each Print call produces one
         ' page.
-        If CType((image.Width), Integer) > CType(image.Height, Integer) Then
+        If image.Width > image.Height Then
             e.PageSettings.Landscape = True
         Else
             e.PageSettings.Landscape = False
