@@ -180,7 +180,7 @@ Partial Public Class ClsAcadLateBind
 
     Public ReadOnly Property GetActiveSpace() As Integer
         Get
-            For iRetries As Integer = 1 To acInsertUnitsYards
+            For iRetries As Integer = 1 To 10
                 Try
                     Return oActiveDoc.ActiveSpace
                 Catch ex As Exception
@@ -195,7 +195,7 @@ Partial Public Class ClsAcadLateBind
 
     Public Function SetActiveSpace(Value As Integer) As String
         Dim sOut As String = ""
-        For iRetries As Integer = 1 To acInsertUnitsYards
+        For iRetries As Integer = 1 To 10
             Try
                 oActiveDoc.ActiveSpace = Value
                 Return ""
@@ -203,7 +203,7 @@ Partial Public Class ClsAcadLateBind
                 ' Only the last failure's text is returned. Success returns "".
                 sOut = ex.ToString
                 ' Sleeps only between attempts, so the last failure returns without waiting.
-                If iRetries < acInsertUnitsYards Then clsUtil.ResponsiveSleep(1000)
+                If iRetries < 10 Then clsUtil.ResponsiveSleep(1000)
             End Try
         Next iRetries
         Return sOut
@@ -234,7 +234,7 @@ Partial Public Class ClsAcadLateBind
             Dim sLayoutNames(0) As String
             Dim iLayout As Short
 
-            For iRetries As Integer = 1 To acInsertUnitsYards
+            For iRetries As Integer = 1 To 10
                 Try
                     For iLayout = 0 To m_oActiveDoc.Layouts.Count - 1
                         ' Grows the array one slot per layout. The Layouts collection is read here
@@ -248,7 +248,7 @@ Partial Public Class ClsAcadLateBind
                     ' partial lists. If every attempt fails, the caller gets a one-element array
                     ' holding Nothing.
                     ReDim sLayoutNames(0)
-                    If iRetries < acInsertUnitsYards Then clsUtil.ResponsiveSleep(1000)
+                    If iRetries < 10 Then clsUtil.ResponsiveSleep(1000)
                 End Try
             Next iRetries
             Return sLayoutNames

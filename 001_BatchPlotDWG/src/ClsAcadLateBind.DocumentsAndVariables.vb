@@ -274,7 +274,7 @@ Partial Public Class ClsAcadLateBind
                 System.Threading.Thread.Sleep(1000)
             End Try
             i = i + 1
-        Loop Until i > acInsertUnitsYards
+        Loop Until i > 10
 
 
         Return False
@@ -391,10 +391,10 @@ Partial Public Class ClsAcadLateBind
                     ' under its own name). CloseActiveDocument reports failures through its return
                     ' value, which is ignored here.
                     SetMyDocumentAndActiveLayout = k
-                    CloseActiveDocument(bSaveDocument, k, acInsertUnitsYards, 300)
+                    CloseActiveDocument(bSaveDocument, k, 10, 300)
                 Catch ex As Exception
                     Try
-                        CloseActiveDocument(bSaveDocument, k, acInsertUnitsYards, 300)
+                        CloseActiveDocument(bSaveDocument, k, 10, 300)
                     Catch ex2 As Exception
 
                     End Try

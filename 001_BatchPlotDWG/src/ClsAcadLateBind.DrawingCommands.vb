@@ -11,9 +11,9 @@ Partial Public Class ClsAcadLateBind
     '--------DRAWING ORIENTATION-----------
     Public Sub GetDrawingExtentsDimention(ByRef dX As Double, ByRef dY As Double, ByRef dZ As Double)
         Dim vExtMIN, vExtMAX As Object
-        ' Tries up to acInsertUnitsYards (10) times, one second apart. If every try fails, no
+        ' Tries up to 10 times, one second apart. If every try fails, no
         ' error is raised.
-        For i As Integer = 1 To acInsertUnitsYards
+        For i As Integer = 1 To 10
             Try
                 m_oActiveDoc.Regen(1)
                 Exit For
@@ -22,7 +22,7 @@ Partial Public Class ClsAcadLateBind
             End Try
         Next
         ' If EXTMIN/EXTMAX cannot be read, dX, dY and dZ keep whatever the caller passed in.
-        For i As Integer = 1 To acInsertUnitsYards
+        For i As Integer = 1 To 10
             Try
                 vExtMIN = m_oActiveDoc.GetVariable("EXTMIN")  'EXTMIN
                 vExtMAX = m_oActiveDoc.GetVariable("EXTMAX")  'EXTMAX

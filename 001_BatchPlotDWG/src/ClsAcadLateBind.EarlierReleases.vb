@@ -10,7 +10,7 @@ Partial Public Class ClsAcadLateBind
     Private Function GetAutoCAD2022(Optional ByRef AcVisiblity As Boolean = True) As Boolean
         ' The limit is 10 and the loop starts at 2, so there are nine attempts in all. The
         ' progress message counts them as 2/10 up to 10/10.
-        Dim iAttempts As Integer = acInsertUnitsYards
+        Dim iAttempts As Integer = 10
 
         For nLoop As Integer = 2 To iAttempts
             Try
@@ -56,7 +56,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2021"
     Private Function GetAutoCAD2021(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttempts As Integer = acInsertUnitsYards
+        Dim iAttempts As Integer = 10
 
         For nLoop As Integer = 2 To iAttempts
             Try
@@ -106,7 +106,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2018"
     Private Function GetAutoCAD2018(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             ' The process check happens only once, before the first try. The retries in the Catch
@@ -149,7 +149,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2017"
     Private Function GetAutoCAD2017(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             If IsProcessRunning("acad") > 0 Then
@@ -186,7 +186,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2016"
     Private Function GetAutoCAD2016(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             If IsProcessRunning("acad") > 0 Then
@@ -223,7 +223,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2015"
     Private Function GetAutoCAD2015(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             If IsProcessRunning("acad") > 0 Then

@@ -132,7 +132,7 @@ HandleError:
 
         With AddTextStyle
             ' Every new style gets a fixed height of 10.
-            .height = acInsertUnitsYards
+            .height = 10
         End With
 
     End Function

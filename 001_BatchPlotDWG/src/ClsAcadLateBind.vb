@@ -475,9 +475,7 @@ Partial Public Class ClsAcadLateBind
     Private Function GetAutoCAD2025(Optional ByRef AcVisiblity As Boolean = True) As Boolean
 
         Dim AcadMaxLoop As Integer
-        ' AcadMaxLoop is 10 because acInsertUnitsYards is 10. Changing that constant changes the
-        ' number of attempts.
-        AcadMaxLoop = acInsertUnitsYards
+        AcadMaxLoop = 10
         Dim getAcad As Integer
 
         ' Stops at the first successful attach. A failure at any step inside the Try counts as one
@@ -531,7 +529,7 @@ Partial Public Class ClsAcadLateBind
     Private Function GetAutoCAD2024(Optional ByRef AcVisiblity As Boolean = True) As Boolean
 
         Dim AcadMaxLoop As Integer
-        AcadMaxLoop = acInsertUnitsYards
+        AcadMaxLoop = 10
         Dim getAcad As Integer
 
         For getAcad = 1 To AcadMaxLoop
@@ -564,7 +562,7 @@ Partial Public Class ClsAcadLateBind
     Private Function GetAutoCAD2023(Optional ByRef AcVisiblity As Boolean = True) As Boolean
 
         Dim AcadMaxLoop As Integer
-        AcadMaxLoop = acInsertUnitsYards
+        AcadMaxLoop = 10
         Dim getAcad As Integer
 
         For getAcad = 1 To AcadMaxLoop
