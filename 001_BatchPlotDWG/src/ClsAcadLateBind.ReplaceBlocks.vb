@@ -82,13 +82,11 @@ Partial Public Class ClsAcadLateBind
                         rowBlockName("Model or Paper Space") = m_oActiveDoc.ObjectIdToObject(oBlkRef.OwnerID).Name 'Active document
                         rowBlockName("Layer") = oBlkRef.Layer
                         objLayout = ThisDrawing.ObjectIdToObject(oBlkRef.OwnerID)
-                        Dim iMODEL_SPACE As Integer = 1
-                        Dim iPAPER_SPACE As Integer = 1
                         'Only process blocks that are in paper space "*PAPER_SPACE*"
                         'OR in model space "*MODEL_SPACE*"
 
-                        If (InStr(iMODEL_SPACE, UCase(objLayout.Name), "MODEL", CompareMethod.Text) > 0 And chkReplaceBlocks_ModelSpace.Checked) Or
-                        (InStr(iPAPER_SPACE, UCase(objLayout.Name), "PAPER", CompareMethod.Text) > 0 And chkReplaceBlocks_AllPaperSpaces.Checked) Then
+                        If (InStr(1, UCase(objLayout.Name), "MODEL", CompareMethod.Text) > 0 And chkReplaceBlocks_ModelSpace.Checked) Or
+                        (InStr(1, UCase(objLayout.Name), "PAPER", CompareMethod.Text) > 0 And chkReplaceBlocks_AllPaperSpaces.Checked) Then
                             ' References whose name contains a colon are never processed and keep
                             ' their "Read OK." status.
                             If InStr(1, oBlkRef.Name, ":", CompareMethod.Text) <= 0 Then
