@@ -174,47 +174,47 @@ Partial Public Class ClsAcadLateBind
     End Sub
     Private Function ConvertBlockUnits(ByVal iUnits As Integer) As String
         Select Case iUnits
-            Case 11
+            Case acInsertUnitsAngstroms
                 Return "Angstroms"
-            Case 18
+            Case acInsertUnitsAstronomicalUnits
                 Return "Astronomical Units"
-            Case 5
+            Case acInsertUnitsCentimeters
                 Return "Centimeters"
-            Case 15
+            Case acInsertUnitsDecameters
                 Return "Decameters"
-            Case 14
+            Case acInsertUnitsDecimeters
                 Return "Decimeters"
-            Case 2
+            Case acInsertUnitsFeet
                 Return "Feet"
-            Case 17
+            Case acInsertUnitsGigameters
                 Return "Gigameters"
-            Case 16
+            Case acInsertUnitsHectometers
                 Return "Hectometers"
-            Case 1
+            Case acInsertUnitsInches
                 Return "Inches"
-            Case 7
+            Case acInsertUnitsKilometers
                 Return "Kilometers"
-            Case 19
+            Case acInsertUnitsLightYears
                 Return "Light Years"
-            Case 6
+            Case acInsertUnitsMeters
                 Return "Meters"
-            Case 8
+            Case acInsertUnitsMicroinches
                 Return "Microinches"
-            Case 13
+            Case acInsertUnitsMicrons
                 Return "Microns"
-            Case 3
+            Case acInsertUnitsMiles
                 Return "Miles"
-            Case 4
+            Case acInsertUnitsMillimeters
                 Return "Millimeters"
-            Case 9
+            Case acInsertUnitsMils
                 Return "Mils"
-            Case 12
+            Case acInsertUnitsNanometers
                 Return "Nanometers"
-            Case 20
+            Case acInsertUnitsParsecs
                 Return "Parsecs"
-            Case 0
+            Case acInsertUnitsUnitless
                 Return "Unitless"
-            Case 10
+            Case acInsertUnitsYards
                 Return "Yards"
             ' Values outside 0 to 20 map to an empty string.
             Case Else
