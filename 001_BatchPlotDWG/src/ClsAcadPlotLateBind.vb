@@ -123,16 +123,16 @@ Public Class ClsAcadPlotLateBind
         Set(ByVal value As Integer)
             ' In paper space (GetActiveSpace 0) a request for 2 is sent as 5. In model space (1) a
             ' request for 5 is sent as 2.
-            If value = 2 And GetActiveSpace = 0 Then
-                value = 5
-            ElseIf value = 5 And GetActiveSpace = 1 Then
-                value = 2
-            ElseIf value = 4 Then
+            If value = acLimits And GetActiveSpace = acPaperSpace Then
+                value = acLayout
+            ElseIf value = acLayout And GetActiveSpace = acModelSpace Then
+                value = acLimits
+            ElseIf value = acWindow Then
                 Dim ExtMin As Object = Nothing
                 Dim ExtMax As Object = Nothing
                 oActiveDoc.ActiveLayout.GetWindowToPlot(ExtMin, ExtMax)
                 If ExtMin(0) = ExtMax(0) And ExtMin(1) = ExtMax(1) Then
-                    value = 0
+                    value = acDisplay
                 End If
             End If
 
