@@ -242,7 +242,7 @@ Partial Public Class ClsAcadLateBind
         'Returns the minimum and maximum x, y, z of the drawing extents
 
         ' Regenerate the DWG to get proper extents
-        m_oActiveDoc.Regen(1)
+        m_oActiveDoc.Regen(acAllViewports)
 
         ' Get the extents of the DWG
         Dim oExtentMin As Object = m_oActiveDoc.GetVariable("EXTMIN")
@@ -265,7 +265,7 @@ Partial Public Class ClsAcadLateBind
     Public Sub GetDrawingExtents(ByRef dX As Double, ByRef dY As Double, ByRef dZ As Double)
 
         ' Regenerate the DWG to get proper extents
-        m_oActiveDoc.Regen(1)
+        m_oActiveDoc.Regen(acAllViewports)
 
         ' Get the extents of the DWG
         Dim oExtentMin As Object = m_oActiveDoc.GetVariable("EXTMIN")

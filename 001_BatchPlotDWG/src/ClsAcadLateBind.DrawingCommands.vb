@@ -15,7 +15,7 @@ Partial Public Class ClsAcadLateBind
         ' error is raised.
         For i As Integer = 1 To 10
             Try
-                m_oActiveDoc.Regen(1)
+                m_oActiveDoc.Regen(acAllViewports)
                 Exit For
             Catch ex As Exception
                 clsUtil.ResponsiveSleep(1000)
@@ -39,10 +39,10 @@ Partial Public Class ClsAcadLateBind
     Public Sub GetDrawingExtentsDimentionOLD(ByRef dX As Double, ByRef dY As Double, ByRef dZ As Double)
         Dim vExtMIN, vExtMAX As Object
         Try
-            m_oActiveDoc.Regen(1)
+            m_oActiveDoc.Regen(acAllViewports)
         Catch ex As Exception
             MessageBox.Show("AutoCAD is not responding!" + Chr(13) + Chr(10) + "Please verify if AutoCAD is waiting for a user input, and then click the OK button to try again.", "Attention! Error 06", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            m_oActiveDoc.Regen(1)
+            m_oActiveDoc.Regen(acAllViewports)
         End Try
         vExtMIN = m_oActiveDoc.GetVariable("EXTMIN")  'EXTMIN
         vExtMAX = m_oActiveDoc.GetVariable("EXTMAX")  'EXTMAX
@@ -107,7 +107,7 @@ Partial Public Class ClsAcadLateBind
             With m_oActiveDoc
                 ' Group 67 is the DXF space flag: 0 is model space, 1 is paper space. Model space
                 ' is used while a viewport is active.
-                If .ActiveSpace = 1 Then
+                If .ActiveSpace = acModelSpace Then
                     oSset = CreateSSet(False, "oSset", 5, iSSetType, New Object() {67, 0, 0, "INSERT"})
                 ElseIf .MSpace = True Then
                     oSset = CreateSSet(False, "oSset", 5, iSSetType, New Object() {67, 0, 0, "INSERT"})
@@ -211,7 +211,7 @@ Partial Public Class ClsAcadLateBind
         Vertices(6) = CType(Point1(0), Double)
         Vertices(7) = CType(Point2(1), Double)
         ' The outline goes to the space Arrange_Blocks_Alphabetical_Order takes the blocks from.
-        Dim oRetangle As Object = If(ThisDrawing.ActiveSpace = 1 Or ThisDrawing.MSpace = True, ThisDrawing.ModelSpace, ThisDrawing.PaperSpace).AddLightWeightPolyline(Vertices)
+        Dim oRetangle As Object = If(ThisDrawing.ActiveSpace = acModelSpace Or ThisDrawing.MSpace = True, ThisDrawing.ModelSpace, ThisDrawing.PaperSpace).AddLightWeightPolyline(Vertices)
         oRetangle.Closed = True
         Return oRetangle
     End Function

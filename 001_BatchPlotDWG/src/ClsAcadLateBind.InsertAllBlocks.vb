@@ -130,7 +130,7 @@ Partial Public Class ClsAcadLateBind
 
                             If blnSkip = False Then
                                 Added = Nothing
-                                If ThisDrawing.ActiveSpace = 1 Then 'model space
+                                If ThisDrawing.ActiveSpace = acModelSpace Then 'model space
                                     Added = ThisDrawing.ModelSpace.InsertBlock(BasePoint, acadBlock.Name, 1.0, 1.0, 1.0, 0)
                                 Else
                                     Added = ThisDrawing.PaperSpace.InsertBlock(BasePoint, acadBlock.Name, 1.0, 1.0, 1.0, 0)
@@ -175,7 +175,7 @@ Partial Public Class ClsAcadLateBind
                                         InsertionPoint(2) = retPoint2(2)
                                         ' A height of zero or less inserts no label.
                                         If dHeight_BlockName > 0 Then
-                                            If ThisDrawing.ActiveSpace = 1 Then 'model space
+                                            If ThisDrawing.ActiveSpace = acModelSpace Then 'model space
                                                 ' EffectiveName gives the definition's name even for
                                                 ' a dynamic reference.
                                                 ThisDrawing.ModelSpace.AddText(Added.EffectiveName, InsertionPoint, dHeight_BlockName)
@@ -225,7 +225,7 @@ Partial Public Class ClsAcadLateBind
 
                                                         'Insert block
                                                         acadBlockRef = Nothing
-                                                        If ThisDrawing.ActiveSpace = 1 Then 'model space
+                                                        If ThisDrawing.ActiveSpace = acModelSpace Then 'model space
                                                             ' Each state gets a fresh reference at the
                                                             ' original's insertion point, so the original's own
                                                             ' values are not changed.
@@ -288,7 +288,7 @@ Partial Public Class ClsAcadLateBind
                                                             BasePointDynStateNew(1) = retPoint1DynState(1)
                                                             BasePointDynStateNew(2) = retPoint1DynState(2)
                                                             If dHeight_BlockState > 0 Then
-                                                                If ThisDrawing.ActiveSpace = 1 Then 'model space
+                                                                If ThisDrawing.ActiveSpace = acModelSpace Then 'model space
                                                                     ThisDrawing.ModelSpace.AddText(acadBlockProperties(iDynBlock).Value,
                                                                                                         BasePointDynStateNew, dHeight_BlockState)
                                                                 Else

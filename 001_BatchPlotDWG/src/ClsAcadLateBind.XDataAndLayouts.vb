@@ -174,13 +174,13 @@ Partial Public Class ClsAcadLateBind
         v = m_oActiveDoc.Viewports(0)
         t = v.Target
         ' An ActiveSpace of 1 means model space; in paper space the target is left unchanged.
-        If m_oActiveDoc.ActiveSpace = 1 Then
+        If m_oActiveDoc.ActiveSpace = acModelSpace Then
             p = New Double(2) {x, y, z}
             v.Target = p
             ' The changed viewport takes effect only once it is assigned back as the active
             ' viewport.
             m_oActiveDoc.ActiveViewport = v
-            m_oActiveDoc.Regen(1)
+            m_oActiveDoc.Regen(acAllViewports)
             m_oAcadApp.ZoomExtents()
         End If
     End Sub
