@@ -10,9 +10,6 @@ Partial Public Class ClsAcadLateBind
         Dim lCounter As Long
         Dim dRotation_degress As Double
 
-        ' Use this value to convert radians to degrees.
-        Dim conPi As Double = 4 * Math.Atan(1)
-
         Try
             For Each oBlockReference In oBlockReferences
                 ' The row is added before it is filled, so an error partway through leaves a

@@ -202,14 +202,14 @@ Partial Public Class ClsAcadLateBind
         ' These are x,y pairs for the four corners, anticlockwise from Point1. Closed supplies the
         ' fourth side.
         Dim Vertices(7) As Double
-        Vertices(0) = CType(Point1(0), Double)
-        Vertices(1) = CType(Point1(1), Double)
-        Vertices(2) = CType(Point2(0), Double)
-        Vertices(3) = CType(Point1(1), Double)
-        Vertices(4) = CType(Point2(0), Double)
-        Vertices(5) = CType(Point2(1), Double)
-        Vertices(6) = CType(Point1(0), Double)
-        Vertices(7) = CType(Point2(1), Double)
+        Vertices(0) = Point1(0)
+        Vertices(1) = Point1(1)
+        Vertices(2) = Point2(0)
+        Vertices(3) = Point1(1)
+        Vertices(4) = Point2(0)
+        Vertices(5) = Point2(1)
+        Vertices(6) = Point1(0)
+        Vertices(7) = Point2(1)
         ' The outline goes to the space Arrange_Blocks_Alphabetical_Order takes the blocks from.
         Dim oRetangle As Object = If(ThisDrawing.ActiveSpace = acModelSpace Or ThisDrawing.MSpace = True, ThisDrawing.ModelSpace, ThisDrawing.PaperSpace).AddLightWeightPolyline(Vertices)
         oRetangle.Closed = True

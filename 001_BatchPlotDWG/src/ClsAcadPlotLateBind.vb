@@ -378,8 +378,7 @@ ErrMsg:
             With oActiveDoc.ActiveLayout
                 .RefreshPlotDeviceInfo()
                 PlotPaperUnits = iPlotPaperUnits
-                Dim Result As String = .CanonicalMediaName
-                Return Result
+                Return .CanonicalMediaName
             End With
         End Get
         Set(ByVal value As String)
