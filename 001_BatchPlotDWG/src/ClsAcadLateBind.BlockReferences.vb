@@ -4,8 +4,8 @@ Partial Public Class ClsAcadLateBind
     'Function to list all block references in current drawing
     Public Function List_Block_References(ByRef dtFiles_Reults As DataTable, ByRef chkListBlockReferences_ListAttributes As CheckBox, ByRef chkListBlockReferences_DetectEmptyBlockReferences As CheckBox) As String
         Dim oSharedActiveDoc As Object = m_oActiveDoc
-        Dim lIndex As Integer
-        Dim oBlockReferences As Object = CreateSSet(False, "oSset", 5, lIndex, 0, "INSERT")
+        Dim iCount As Integer
+        Dim oBlockReferences As Object = CreateSSet(False, "oSset", 5, iCount, 0, "INSERT")
         Dim oBlockReference As Object
         Dim lCounter As Long
         Dim dRotation_degress As Double

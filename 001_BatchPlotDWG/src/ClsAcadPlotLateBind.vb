@@ -548,8 +548,8 @@ ErrMsg:
                 Next
                 Dim oSSet = oSS.Add("MySelSet")
 
-                Dim errorCode As Integer
-                Dim oSSet2 = CreateSSet(False, "oSset", 5, errorCode)
+                Dim iCount As Integer
+                Dim oSSet2 = CreateSSet(False, "oSset", 5, iCount)
                 ' An empty layout returns False at once, without using the remaining tries.
                 If oSSet2.Count < 1 Then
                     sReturnMessage = "Layout is empty and cannot be processed!"
