@@ -22,7 +22,7 @@ Partial Public Class ClsAcadLateBind
                 Dim iRowsBefore As Integer = dtBlockAttributeValuesAndTags.Rows.Count
                 Try
                     ' Define a selection filter for Block Reference (INSERT) entities, in ModelSpace
-                    For Each oBlockReference In CreateSSet(False, "oSset", 5, Nothing, {67, 0, 2, sBlockReferenceNames})
+                    For Each oBlockReference In CreateSSet(False, "oSset", acSelectionSetAll, Nothing, {67, 0, 2, sBlockReferenceNames})
                         ' Cancelling is checked once per block reference. Rows added before the
                         ' exit stay in the table.
                         If s_btnExit_Text = "Exit" Then
@@ -66,7 +66,7 @@ Partial Public Class ClsAcadLateBind
                 Dim iRowsBefore As Integer = dtBlockAttributeValuesAndTags.Rows.Count
                 Try
                     ' Define a selection filter for Block Reference (INSERT) entities, in PaperSpace
-                    For Each oBlockReference In CreateSSet(False, "oSset", 5, Nothing, {67, 1, 2, sBlockReferenceNames})
+                    For Each oBlockReference In CreateSSet(False, "oSset", acSelectionSetAll, Nothing, {67, 1, 2, sBlockReferenceNames})
                         If s_btnExit_Text = "Exit" Then
                             Exit Function
                         End If
@@ -123,7 +123,7 @@ Partial Public Class ClsAcadLateBind
             Try
                 If bModelSpaceAttributes Then
                     ' Define a selection filter for Block Reference (INSERT) entities, in ModelSpace
-                    Dim oMSblockReferenceSet = CreateSSet(False, "oSset", 5, Nothing, {67, 0, 2, sBlockReferenceNames})
+                    Dim oMSblockReferenceSet = CreateSSet(False, "oSset", acSelectionSetAll, Nothing, {67, 0, 2, sBlockReferenceNames})
                     ' A set of Nothing is skipped, so no matches counts as success, with both
                     ' counters at zero.
                     If Not oMSblockReferenceSet Is Nothing Then
@@ -184,7 +184,7 @@ Partial Public Class ClsAcadLateBind
 
                 If bPaperSpaceAttributes Then
                     ' Define a selection filter for Block Reference (INSERT) entities, in PaperLayout
-                    Dim oPSblockReferenceSet = CreateSSet(False, "oSset", 5, Nothing, {67, 1, 2, sBlockReferenceNames})
+                    Dim oPSblockReferenceSet = CreateSSet(False, "oSset", acSelectionSetAll, Nothing, {67, 1, 2, sBlockReferenceNames})
                     If Not oPSblockReferenceSet Is Nothing Then
                         For Each oPSblockReference As Object In oPSblockReferenceSet
                             ' This is the same per-block-reference cancel check as in model space.

@@ -25,7 +25,7 @@ Partial Public Class ClsAcadLateBind
         If bModelSpaceAttributes Then
             ' Group code 67 picks the space (0 model, 1 paper) and group code 2 the block name, as
             ' in the other calls below.
-            Dim oSset As Object = CreateSSet(False, "oSset", 5, iCount, 67, 0, 2, sBlockReferenceNames) 'selects entities in modelspace 
+            Dim oSset As Object = CreateSSet(False, "oSset", acSelectionSetAll, iCount, 67, 0, 2, sBlockReferenceNames) 'selects entities in modelspace 
 
             If Not oSset Is Nothing Then
                 For Each oEnt In oSset
@@ -66,7 +66,7 @@ Partial Public Class ClsAcadLateBind
 
         If bPaperSpaceAttributes Then
 
-            Dim oSset As Object = CreateSSet(False, "oSset", 5, iCount, 67, 1, 2, sBlockReferenceNames) 'selects entities in paperspace 
+            Dim oSset As Object = CreateSSet(False, "oSset", acSelectionSetAll, iCount, 67, 1, 2, sBlockReferenceNames) 'selects entities in paperspace 
 
             If Not oSset Is Nothing Then
                 For Each oEnt In oSset
@@ -113,7 +113,7 @@ Partial Public Class ClsAcadLateBind
         Dim foundRows() As System.Data.DataRow
 
         If bModelSpaceAttributes Then
-            Dim oSset As Object = CreateSSet(False, "oSset", 5, iCount, 67, 0, 2, sBlockReferenceNames) '67 - space (0 model), 2 - block name, sBlockReferenceNames - the name of the block
+            Dim oSset As Object = CreateSSet(False, "oSset", acSelectionSetAll, iCount, 67, 0, 2, sBlockReferenceNames) '67 - space (0 model), 2 - block name, sBlockReferenceNames - the name of the block
             ' No set could be built: there is nothing to update in model space.
             If oSset Is Nothing Then oSset = New Object() {}
             For Each oEnt In oSset
@@ -179,7 +179,7 @@ Partial Public Class ClsAcadLateBind
         End If
         If bPaperSpaceAttributes Then
 
-            Dim oSset As Object = CreateSSet(False, "oSset", 5, iCount, 67, 1, 2, sBlockReferenceNames)  '67 - space (1 paper), 2 - block name, sBlockReferenceNames - the name of the block
+            Dim oSset As Object = CreateSSet(False, "oSset", acSelectionSetAll, iCount, 67, 1, 2, sBlockReferenceNames)  '67 - space (1 paper), 2 - block name, sBlockReferenceNames - the name of the block
             If Not oSset Is Nothing Then
                 For Each oEnt In oSset
 

@@ -5,7 +5,7 @@ Partial Public Class ClsAcadLateBind
     Public Function List_Block_References(ByRef dtFiles_Reults As DataTable, ByRef chkListBlockReferences_ListAttributes As CheckBox, ByRef chkListBlockReferences_DetectEmptyBlockReferences As CheckBox) As String
         Dim oSharedActiveDoc As Object = m_oActiveDoc
         Dim iCount As Integer
-        Dim oBlockReferences As Object = CreateSSet(False, "oSset", 5, iCount, 0, "INSERT")
+        Dim oBlockReferences As Object = CreateSSet(False, "oSset", acSelectionSetAll, iCount, 0, "INSERT")
         Dim oBlockReference As Object
         Dim lCounter As Long
         Dim dRotation_degress As Double

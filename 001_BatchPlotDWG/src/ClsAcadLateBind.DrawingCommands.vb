@@ -108,11 +108,11 @@ Partial Public Class ClsAcadLateBind
                 ' Group 67 is the DXF space flag: 0 is model space, 1 is paper space. Model space
                 ' is used while a viewport is active.
                 If .ActiveSpace = acModelSpace Then
-                    oSset = CreateSSet(False, "oSset", 5, iCount, New Object() {67, 0, 0, "INSERT"})
+                    oSset = CreateSSet(False, "oSset", acSelectionSetAll, iCount, New Object() {67, 0, 0, "INSERT"})
                 ElseIf .MSpace = True Then
-                    oSset = CreateSSet(False, "oSset", 5, iCount, New Object() {67, 0, 0, "INSERT"})
+                    oSset = CreateSSet(False, "oSset", acSelectionSetAll, iCount, New Object() {67, 0, 0, "INSERT"})
                 Else
-                    oSset = CreateSSet(False, "oSset", 5, iCount, New Object() {67, 1, 0, "INSERT"})
+                    oSset = CreateSSet(False, "oSset", acSelectionSetAll, iCount, New Object() {67, 1, 0, "INSERT"})
                 End If
 
                 For Each oBlockTable As Object In oSset

@@ -43,7 +43,7 @@ Partial Public Class ClsAcadLateBind
                 Dim oSSet As Object
                 Dim iTotalCount As Integer
 
-                oSSet = CreateSSet(False, "oSset", 5, iTotalCount, 0, "INSERT")
+                oSSet = CreateSSet(False, "oSset", acSelectionSetAll, iTotalCount, 0, "INSERT")
 
                 ' Index 0 of each of these arrays is an unused placeholder. Every loop over them
                 ' starts at LBound + 1, and new entries are appended with ReDim Preserve.

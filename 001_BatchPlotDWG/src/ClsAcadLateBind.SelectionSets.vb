@@ -130,18 +130,18 @@ Partial Public Class ClsAcadLateBind
     ''' </summary>
     Public Sub CreateSSetTest()
         Dim iCountObjectsReturned As Integer
-        Me.CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 1)
-        Me.CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 0)
-        Me.CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 0, 0, "INSERT")
-        Me.CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 1, 0, "INSERT")
-        Me.CreateSSet(0, "oSset", 5, iCountObjectsReturned, 0, "INSERT")
-        Me.CreateSSet(0, "oSset2", 5, iCountObjectsReturned)
-        Me.CreateSSet(1, "oSset3", 0, iCountObjectsReturned)
-        Me.CreateSSet(0, "oSset4", 5, iCountObjectsReturned, 8, "L*", 0, "LWPOLYLINE")
-        Me.CreateSSet(1, "oSset4", 5, iCountObjectsReturned, 8, "L*", 0, "LWPOLYLINE")
-        Me.CreateSSet(0, "oSset4", 5, iCountObjectsReturned, 0, "TEXT")
-        Me.CreateSSet(0, "oSset4", 5, iCountObjectsReturned, 0, "INSERT", 2, "ti1*")
-        Me.CreateSSet(0, "oSset4", 5, iCountObjectsReturned, 0, "LWPOLYLINE")
+        Me.CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 67, 1)
+        Me.CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 67, 0)
+        Me.CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 67, 0, 0, "INSERT")
+        Me.CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 67, 1, 0, "INSERT")
+        Me.CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 0, "INSERT")
+        Me.CreateSSet(0, "oSset2", acSelectionSetAll, iCountObjectsReturned)
+        Me.CreateSSet(1, "oSset3", acSelectionSetWindow, iCountObjectsReturned)
+        Me.CreateSSet(0, "oSset4", acSelectionSetAll, iCountObjectsReturned, 8, "L*", 0, "LWPOLYLINE")
+        Me.CreateSSet(1, "oSset4", acSelectionSetAll, iCountObjectsReturned, 8, "L*", 0, "LWPOLYLINE")
+        Me.CreateSSet(0, "oSset4", acSelectionSetAll, iCountObjectsReturned, 0, "TEXT")
+        Me.CreateSSet(0, "oSset4", acSelectionSetAll, iCountObjectsReturned, 0, "INSERT", 2, "ti1*")
+        Me.CreateSSet(0, "oSset4", acSelectionSetAll, iCountObjectsReturned, 0, "LWPOLYLINE")
 
     End Sub
 
@@ -163,7 +163,7 @@ Partial Public Class ClsAcadLateBind
         If bModelSpaceAttributes = True Then
             ' Group code 67 with 0 limits the set to model space, and group code 0 with INSERT
             ' limits it to block inserts.
-            oSSet = CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 0, 0, "INSERT")
+            oSSet = CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 67, 0, 0, "INSERT")
             ' No set could be built: no model-space match, paper space is still searched.
             If oSSet Is Nothing Then GoTo SearchAttributes
             For Each oEnt In oSSet
@@ -220,7 +220,7 @@ SearchAttributes:
         If bPaperSpaceAttributes = True Then
             ' This reuses the name "oSset", so the model-space set built above is deleted and
             ' replaced here.
-            oSSet = CreateSSet(0, "oSset", 5, iCountObjectsReturned, 67, 1, 0, "INSERT")
+            oSSet = CreateSSet(0, "oSset", acSelectionSetAll, iCountObjectsReturned, 67, 1, 0, "INSERT")
             If oSSet Is Nothing Then Return bSearchMatch
             For Each oEnt In oSSet
                 If s_btnExit_Text = "Exit" Then Return bSearchMatch

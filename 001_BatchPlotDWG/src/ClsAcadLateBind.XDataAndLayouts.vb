@@ -34,7 +34,7 @@ Partial Public Class ClsAcadLateBind
                 ' The file row is added before any entity rows, so the per-entity XData rows
                 ' follow it in the table.
                 dr_value = dtFiles_Reults.Rows.Add
-                oSelElementSet = CreateSSet(False, "oSset", 5, nIndex_Count)
+                oSelElementSet = CreateSSet(False, "oSset", acSelectionSetAll, nIndex_Count)
 
                 dr_value("Path and File Name") = GetActiveDocFullName
                 dr_value("Status") = "Read OK."
