@@ -1,13 +1,10 @@
 Option Explicit On
 
-Imports BatchPlotDWG.Applications.Common
 Imports System.Drawing
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Security.Cryptography
 Imports System.Windows.Forms
 Imports System.Runtime.InteropServices
-
-Imports BatchPlotDWG.Applications
 
 
 Partial Public Class ClsAcadLateBind

@@ -9,11 +9,8 @@ Imports System.Linq
 Imports System.Threading
 Imports System.Globalization.CultureInfo
 Imports System.Runtime.InteropServices
-Imports Growl
-Imports BatchPlotDWG.Growl
 Imports System.Net.Mail
 Imports System.Net.NetworkInformation
-Imports BatchPlotDWG.LogData
 Imports System.Xml.XPath
 Partial Public Class ClsAcadLateBind
 
