@@ -412,26 +412,26 @@ Partial Public Class ClsAcadLateBind
 
     Public Function GetAutoCAD(Optional ByRef AcVisiblity As Boolean = True) As String
         Try
-            Dim LditStatus As String = "EXIT"
-            Dim LiprocessId As Integer = 0
+            Dim sStatus As String = "EXIT"
+            Dim iProcessCount As Integer = 0
 
             'To check that if AutoCAD is not Running at the moment.
-            LiprocessId = IsProcessRunning("acad")
+            iProcessCount = IsProcessRunning("acad")
             ' A count of 0 gives "NO", exactly 1 attaches and gives "OK", and more than one gives
             ' "EXIT" without attaching. The version-independent ProgID cannot choose among several
             ' running instances.
-            If LiprocessId = 0 Then
-                LditStatus = "NO"
-            ElseIf LiprocessId = 1 Then
+            If iProcessCount = 0 Then
+                sStatus = "NO"
+            ElseIf iProcessCount = 1 Then
 
                 m_oAcadApp = GetObject(, "AutoCAD.Application")
                 m_oAcadApp.Visible = AcVisiblity
-                LditStatus = "OK"
-            ElseIf LiprocessId > 1 Then
-                LditStatus = "EXIT"
+                sStatus = "OK"
+            ElseIf iProcessCount > 1 Then
+                sStatus = "EXIT"
             End If
 
-            GetAutoCAD = LditStatus
+            GetAutoCAD = sStatus
 
         Catch ex As Exception
             ' The message box is modal and blocks until the user clicks OK. The caller then
