@@ -11,18 +11,18 @@ Partial Public Class ClsAcadLateBind
     '--------DRAWING ORIENTATION-----------
     Public Sub GetDrawingExtentsDimention(ByRef dX As Double, ByRef dY As Double, ByRef dZ As Double)
         Dim vExtMIN, vExtMAX As Object
-        ' Tries up to acInsertUnitsYards (10) times, one second apart. If every try fails, no
+        ' Tries up to 10 times, one second apart. If every try fails, no
         ' error is raised.
-        For i As Integer = 1 To acInsertUnitsYards
+        For i As Integer = 1 To 10
             Try
-                m_oActiveDoc.Regen(1)
+                m_oActiveDoc.Regen(acAllViewports)
                 Exit For
             Catch ex As Exception
                 clsUtil.ResponsiveSleep(1000)
             End Try
         Next
         ' If EXTMIN/EXTMAX cannot be read, dX, dY and dZ keep whatever the caller passed in.
-        For i As Integer = 1 To acInsertUnitsYards
+        For i As Integer = 1 To 10
             Try
                 vExtMIN = m_oActiveDoc.GetVariable("EXTMIN")  'EXTMIN
                 vExtMAX = m_oActiveDoc.GetVariable("EXTMAX")  'EXTMAX
@@ -39,10 +39,10 @@ Partial Public Class ClsAcadLateBind
     Public Sub GetDrawingExtentsDimentionOLD(ByRef dX As Double, ByRef dY As Double, ByRef dZ As Double)
         Dim vExtMIN, vExtMAX As Object
         Try
-            m_oActiveDoc.Regen(1)
+            m_oActiveDoc.Regen(acAllViewports)
         Catch ex As Exception
             MessageBox.Show("AutoCAD is not responding!" + Chr(13) + Chr(10) + "Please verify if AutoCAD is waiting for a user input, and then click the OK button to try again.", "Attention! Error 06", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            m_oActiveDoc.Regen(1)
+            m_oActiveDoc.Regen(acAllViewports)
         End Try
         vExtMIN = m_oActiveDoc.GetVariable("EXTMIN")  'EXTMIN
         vExtMAX = m_oActiveDoc.GetVariable("EXTMAX")  'EXTMAX
@@ -98,7 +98,7 @@ Partial Public Class ClsAcadLateBind
 
     Public Function Arrange_Blocks_Alphabetical_Order(ByRef iBlocksFoundCount As Integer, ByRef s_btnExit_Text As String) As String
         Dim oSset As Object
-        Dim iSSetType As Integer
+        Dim iCount As Integer
         Dim dtBlockNames As New DataTable
         Try
             dtBlockNames.Columns.Add("Block Reference Names", GetType(String))
@@ -107,12 +107,12 @@ Partial Public Class ClsAcadLateBind
             With m_oActiveDoc
                 ' Group 67 is the DXF space flag: 0 is model space, 1 is paper space. Model space
                 ' is used while a viewport is active.
-                If .ActiveSpace = 1 Then
-                    oSset = CreateSSet(False, "oSset", 5, iSSetType, New Object() {67, 0, 0, "INSERT"})
+                If .ActiveSpace = acModelSpace Then
+                    oSset = CreateSSet(False, "oSset", acSelectionSetAll, iCount, New Object() {67, 0, 0, "INSERT"})
                 ElseIf .MSpace = True Then
-                    oSset = CreateSSet(False, "oSset", 5, iSSetType, New Object() {67, 0, 0, "INSERT"})
+                    oSset = CreateSSet(False, "oSset", acSelectionSetAll, iCount, New Object() {67, 0, 0, "INSERT"})
                 Else
-                    oSset = CreateSSet(False, "oSset", 5, iSSetType, New Object() {67, 1, 0, "INSERT"})
+                    oSset = CreateSSet(False, "oSset", acSelectionSetAll, iCount, New Object() {67, 1, 0, "INSERT"})
                 End If
 
                 For Each oBlockTable As Object In oSset
@@ -202,16 +202,16 @@ Partial Public Class ClsAcadLateBind
         ' These are x,y pairs for the four corners, anticlockwise from Point1. Closed supplies the
         ' fourth side.
         Dim Vertices(7) As Double
-        Vertices(0) = CType(Point1(0), Double)
-        Vertices(1) = CType(Point1(1), Double)
-        Vertices(2) = CType(Point2(0), Double)
-        Vertices(3) = CType(Point1(1), Double)
-        Vertices(4) = CType(Point2(0), Double)
-        Vertices(5) = CType(Point2(1), Double)
-        Vertices(6) = CType(Point1(0), Double)
-        Vertices(7) = CType(Point2(1), Double)
+        Vertices(0) = Point1(0)
+        Vertices(1) = Point1(1)
+        Vertices(2) = Point2(0)
+        Vertices(3) = Point1(1)
+        Vertices(4) = Point2(0)
+        Vertices(5) = Point2(1)
+        Vertices(6) = Point1(0)
+        Vertices(7) = Point2(1)
         ' The outline goes to the space Arrange_Blocks_Alphabetical_Order takes the blocks from.
-        Dim oRetangle As Object = If(ThisDrawing.ActiveSpace = 1 Or ThisDrawing.MSpace = True, ThisDrawing.ModelSpace, ThisDrawing.PaperSpace).AddLightWeightPolyline(Vertices)
+        Dim oRetangle As Object = If(ThisDrawing.ActiveSpace = acModelSpace Or ThisDrawing.MSpace = True, ThisDrawing.ModelSpace, ThisDrawing.PaperSpace).AddLightWeightPolyline(Vertices)
         oRetangle.Closed = True
         Return oRetangle
     End Function

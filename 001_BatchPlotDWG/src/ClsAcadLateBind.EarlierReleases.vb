@@ -10,7 +10,7 @@ Partial Public Class ClsAcadLateBind
     Private Function GetAutoCAD2022(Optional ByRef AcVisiblity As Boolean = True) As Boolean
         ' The limit is 10 and the loop starts at 2, so there are nine attempts in all. The
         ' progress message counts them as 2/10 up to 10/10.
-        Dim iAttempts As Integer = acInsertUnitsYards
+        Dim iAttempts As Integer = 10
 
         For nLoop As Integer = 2 To iAttempts
             Try
@@ -56,7 +56,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2021"
     Private Function GetAutoCAD2021(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttempts As Integer = acInsertUnitsYards
+        Dim iAttempts As Integer = 10
 
         For nLoop As Integer = 2 To iAttempts
             Try
@@ -106,7 +106,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2018"
     Private Function GetAutoCAD2018(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             ' The process check happens only once, before the first try. The retries in the Catch
@@ -149,7 +149,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2017"
     Private Function GetAutoCAD2017(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             If IsProcessRunning("acad") > 0 Then
@@ -186,7 +186,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2016"
     Private Function GetAutoCAD2016(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             If IsProcessRunning("acad") > 0 Then
@@ -223,7 +223,7 @@ Partial Public Class ClsAcadLateBind
 
 #Region "2015"
     Private Function GetAutoCAD2015(Optional ByRef AcVisiblity As Boolean = True) As Boolean
-        Dim iAttemts As Integer = acInsertUnitsYards
+        Dim iAttemts As Integer = 10
 
         Try
             If IsProcessRunning("acad") > 0 Then
@@ -412,26 +412,26 @@ Partial Public Class ClsAcadLateBind
 
     Public Function GetAutoCAD(Optional ByRef AcVisiblity As Boolean = True) As String
         Try
-            Dim LditStatus As String = "EXIT"
-            Dim LiprocessId As Integer = 0
+            Dim sStatus As String = "EXIT"
+            Dim iProcessCount As Integer = 0
 
             'To check that if AutoCAD is not Running at the moment.
-            LiprocessId = IsProcessRunning("acad")
+            iProcessCount = IsProcessRunning("acad")
             ' A count of 0 gives "NO", exactly 1 attaches and gives "OK", and more than one gives
             ' "EXIT" without attaching. The version-independent ProgID cannot choose among several
             ' running instances.
-            If LiprocessId = 0 Then
-                LditStatus = "NO"
-            ElseIf LiprocessId = 1 Then
+            If iProcessCount = 0 Then
+                sStatus = "NO"
+            ElseIf iProcessCount = 1 Then
 
                 m_oAcadApp = GetObject(, "AutoCAD.Application")
                 m_oAcadApp.Visible = AcVisiblity
-                LditStatus = "OK"
-            ElseIf LiprocessId > 1 Then
-                LditStatus = "EXIT"
+                sStatus = "OK"
+            ElseIf iProcessCount > 1 Then
+                sStatus = "EXIT"
             End If
 
-            GetAutoCAD = LditStatus
+            GetAutoCAD = sStatus
 
         Catch ex As Exception
             ' The message box is modal and blocks until the user clicks OK. The caller then

@@ -9,11 +9,8 @@ Imports System.Linq
 Imports System.Threading
 Imports System.Globalization.CultureInfo
 Imports System.Runtime.InteropServices
-Imports Growl
-Imports BatchPlotDWG.Growl
 Imports System.Net.Mail
 Imports System.Net.NetworkInformation
-Imports BatchPlotDWG.LogData
 Imports System.Xml.XPath
 Partial Public Class ClsAcadLateBind
 
@@ -34,7 +31,7 @@ Partial Public Class ClsAcadLateBind
                 ' The file row is added before any entity rows, so the per-entity XData rows
                 ' follow it in the table.
                 dr_value = dtFiles_Reults.Rows.Add
-                oSelElementSet = CreateSSet(False, "oSset", 5, nIndex_Count)
+                oSelElementSet = CreateSSet(False, "oSset", acSelectionSetAll, nIndex_Count)
 
                 dr_value("Path and File Name") = GetActiveDocFullName
                 dr_value("Status") = "Read OK."
@@ -174,13 +171,13 @@ Partial Public Class ClsAcadLateBind
         v = m_oActiveDoc.Viewports(0)
         t = v.Target
         ' An ActiveSpace of 1 means model space; in paper space the target is left unchanged.
-        If m_oActiveDoc.ActiveSpace = 1 Then
+        If m_oActiveDoc.ActiveSpace = acModelSpace Then
             p = New Double(2) {x, y, z}
             v.Target = p
             ' The changed viewport takes effect only once it is assigned back as the active
             ' viewport.
             m_oActiveDoc.ActiveViewport = v
-            m_oActiveDoc.Regen(1)
+            m_oActiveDoc.Regen(acAllViewports)
             m_oAcadApp.ZoomExtents()
         End If
     End Sub

@@ -123,16 +123,16 @@ Public Class ClsAcadPlotLateBind
         Set(ByVal value As Integer)
             ' In paper space (GetActiveSpace 0) a request for 2 is sent as 5. In model space (1) a
             ' request for 5 is sent as 2.
-            If value = 2 And GetActiveSpace = 0 Then
-                value = 5
-            ElseIf value = 5 And GetActiveSpace = 1 Then
-                value = 2
-            ElseIf value = 4 Then
+            If value = acLimits And GetActiveSpace = acPaperSpace Then
+                value = acLayout
+            ElseIf value = acLayout And GetActiveSpace = acModelSpace Then
+                value = acLimits
+            ElseIf value = acWindow Then
                 Dim ExtMin As Object = Nothing
                 Dim ExtMax As Object = Nothing
                 oActiveDoc.ActiveLayout.GetWindowToPlot(ExtMin, ExtMax)
                 If ExtMin(0) = ExtMax(0) And ExtMin(1) = ExtMax(1) Then
-                    value = 0
+                    value = acDisplay
                 End If
             End If
 
@@ -378,8 +378,7 @@ ErrMsg:
             With oActiveDoc.ActiveLayout
                 .RefreshPlotDeviceInfo()
                 PlotPaperUnits = iPlotPaperUnits
-                Dim Result As String = .CanonicalMediaName
-                Return Result
+                Return .CanonicalMediaName
             End With
         End Get
         Set(ByVal value As String)
@@ -549,8 +548,8 @@ ErrMsg:
                 Next
                 Dim oSSet = oSS.Add("MySelSet")
 
-                Dim errorCode As Integer
-                Dim oSSet2 = CreateSSet(False, "oSset", 5, errorCode)
+                Dim iCount As Integer
+                Dim oSSet2 = CreateSSet(False, "oSset", 5, iCount)
                 ' An empty layout returns False at once, without using the remaining tries.
                 If oSSet2.Count < 1 Then
                     sReturnMessage = "Layout is empty and cannot be processed!"
